@@ -1,11 +1,12 @@
 #!/usr/bin/env bash
 # Starts PostgreSQL on 127.0.0.1 and creates the program's databases, loading every SQL file
 # of db/<name>/ in name order into the database <name>. A database that exists is kept,
-# unless --fresh is given, which drops and reloads it.
+# unless --fresh is given, which drops and reloads it (all, or the databases named after it).
 # Used by the start commands, the test command and .ci/run alike.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
-fresh=0; [ "${1:-}" = "--fresh" ] && fresh=1
+fresh=0; [ "${1:-}" = "--fresh" ] && { fresh=1; shift; }
+only=" $* "
 if ! pg_lsclusters -h 2>/dev/null | grep -q online; then
   service postgresql start >/dev/null
 fi
@@ -16,7 +17,7 @@ for dir in "$here"/*/; do
   name=$(basename "$dir")
   ls "$dir"*.sql >/dev/null 2>&1 || continue
   exists=$(psql_pg "-c \"SELECT 1 FROM pg_database WHERE datname='$name'\"")
-  if [ "$fresh" = 1 ] && [ -n "$exists" ]; then
+  if [ "$fresh" = 1 ] && [ -n "$exists" ] && { [ "$only" = "  " ] || [[ "$only" == *" $name "* ]]; }; then
     psql_pg "-c 'DROP DATABASE $name WITH (FORCE)'" >/dev/null; exists=""
   fi
   [ -n "$exists" ] && continue
