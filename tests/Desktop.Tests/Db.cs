@@ -1,0 +1,35 @@
+using System.Data;
+using Shared;
+using Xunit;
+
+namespace Desktop.Tests
+{
+    /// <summary>The session the tests sign in with: the program's settings, on the correspondence database.</summary>
+    static class Db
+    {
+        public const string Connection = "Host=127.0.0.1;Port=5432;Database=correspondence;Username=app;Password=app";
+
+        public static Tools NewTools()
+        {
+            return new Tools(Connection, "demo", "Correspondence", System.IO.Path.GetTempPath());
+        }
+
+        /// <summary>Runs the statements, failing the test if they fail.</summary>
+        public static void Exec(params string[] sSql)
+        {
+            string[] sOut = new string[sSql.Length];
+            string sErr = string.Empty;
+            Tools oTools = NewTools();
+            Assert.True(oTools.ExecuteSQL(oTools.Native, sSql, ref sOut, ref sErr) == 1, sErr);
+        }
+
+        public static DataSet Get(params string[] sSql)
+        {
+            DataSet oDs = null;
+            string sErr = string.Empty;
+            Tools oTools = NewTools();
+            Assert.True(oTools.GetData(oTools.Native, sSql, ref oDs, ref sErr) == 1, sErr);
+            return oDs;
+        }
+    }
+}
