@@ -1,0 +1,54 @@
+#region |Using directives|
+
+using System;
+using System.Configuration;
+using System.IO;
+using System.Windows.Forms;
+
+using Shared;
+
+#endregion
+
+namespace Correspondence
+{
+    /// <summary>
+    /// The program's start: signs in with the settings of App.config (LoginName stands in for the
+    /// suite's sign-in) and opens the form named on the command line.
+    /// </summary>
+    public static class Program
+    {
+        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID>";
+
+        [STAThread]
+        static int Main(string[] args)
+        {
+            System.Collections.Specialized.NameValueCollection oSettings = ConfigurationManager.AppSettings;
+            Tools oTools = new Tools(ConfigurationManager.ConnectionStrings["Correspondence"].ConnectionString,
+                                     oSettings["LoginName"],
+                                     oSettings["ApplicationName"],
+                                     Path.Combine(Application.StartupPath, oSettings["ApplicationPath"]));
+            oTools.Locale = oSettings["Locale"];
+            oTools.sLocalDateTimeFormat = oSettings["LocalDateTimeFormat"];
+            oTools.LogOnServerID = Convert.ToInt32(oSettings["LogOnServerID"]);
+
+            Application.EnableVisualStyles();
+            Form oForm = OpenForm(ref oTools, args);
+            if (oForm == null)
+            {
+                Console.Error.WriteLine(sUsage);
+                return 1;
+            }
+            Application.Run(oForm);
+            return 0;
+        }
+
+        /// <summary>The form that the command line names, or null.</summary>
+        public static Form OpenForm(ref Tools oTools, string[] args)
+        {
+            int iId = 0;
+            if (args.Length == 2 && args[0] == "tracking" && int.TryParse(args[1], out iId))
+                return new frmCorrespondenceTracking(ref oTools, iId);
+            return null;
+        }
+    }
+}
