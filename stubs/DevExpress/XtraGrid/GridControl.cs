@@ -5,6 +5,9 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
+using DevExpress.Data;
+using DevExpress.XtraEditors.Repository;
+using DevExpress.XtraGrid.Columns;
 using DevExpress.XtraGrid.Views.Base;
 
 namespace DevExpress.XtraGrid
@@ -54,6 +57,7 @@ namespace DevExpress.XtraGrid
         }
 
         public List<BaseView> ViewCollection { get; } = new List<BaseView>();
+        public List<RepositoryItem> RepositoryItems { get; } = new List<RepositoryItem>();
 
         public void RefreshDataSource()
         {
@@ -69,5 +73,27 @@ namespace DevExpress.XtraGrid
         {
             RefreshDataSource();
         }
+    }
+
+    public class GridSummaryItem
+    {
+    }
+
+    public class GridGroupSummaryItem : GridSummaryItem
+    {
+        public GridGroupSummaryItem(SummaryItemType summaryType, string fieldName, GridColumn showInColumn, string displayFormat)
+        {
+        }
+    }
+
+    public class GridColumnSortInfo
+    {
+        public GridColumnSortInfo(GridColumn column, ColumnSortOrder sortOrder)
+        {
+            Column = column;
+        }
+
+        /// <summary>Rows are sorted ascending on this column; the only order the forms ask for.</summary>
+        public GridColumn Column { get; }
     }
 }

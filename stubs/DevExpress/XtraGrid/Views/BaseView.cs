@@ -1,8 +1,10 @@
 // Stand-in for DevExpress.XtraGrid.Views.Base: what the forms reach through any view of a grid.
 // GridView is the only view there is; it does the work behind these members.
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
+using DevExpress.XtraEditors;
 using DevExpress.XtraGrid.Columns;
 
 namespace DevExpress.XtraGrid.Views.Base
@@ -14,6 +16,12 @@ namespace DevExpress.XtraGrid.Views.Base
 
         /// <summary>The bound DataView (a bound DataTable's DefaultView).</summary>
         public abstract object DataSource { get; }
+
+        /// <summary>The editor open on a cell, or null.</summary>
+        public abstract BaseEdit ActiveEditor { get; }
+
+        /// <summary>Writes the open editor's changed value to its data row.</summary>
+        public abstract bool PostEditor();
 
         /// <summary>Reads the grid's data source again and shows it.</summary>
         public abstract void RefreshData();
@@ -29,7 +37,13 @@ namespace DevExpress.XtraGrid.Views.Base
 
     public abstract class ColumnView : BaseView
     {
+        protected ColumnView()
+        {
+            ActiveFilter = new ViewFilter(this);
+        }
+
         public GridColumnCollection Columns { get; } = new GridColumnCollection();
+        public ViewFilter ActiveFilter { get; }
 
         public event FocusedRowChangedEventHandler FocusedRowChanged;
 
@@ -44,6 +58,32 @@ namespace DevExpress.XtraGrid.Views.Base
         {
             if (FocusedRowChanged != null)
                 FocusedRowChanged(this, new FocusedRowChangedEventArgs());
+        }
+    }
+
+    /// <summary>The view's row filters: a row is shown when it fits every filter's expression.</summary>
+    public class ViewFilter
+    {
+        readonly ColumnView view;
+        internal readonly List<ColumnFilterInfo> Filters = new List<ColumnFilterInfo>();
+
+        internal ViewFilter(ColumnView view)
+        {
+            this.view = view;
+        }
+
+        public int Count
+        {
+            get { return Filters.Count; }
+        }
+
+        public void Add(GridColumn column, ColumnFilterInfo filter)
+        {
+            DataView rows = view.DataSource as DataView;
+            if (rows != null)
+                rows.Table.Select(filter.FilterString); // an expression that doesn't evaluate throws here
+            Filters.Add(filter);
+            view.RefreshData();
         }
     }
 
