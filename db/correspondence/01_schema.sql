@@ -55,7 +55,20 @@ CREATE TABLE SYS_CONFIG (
 );
 
 CREATE TABLE SYS_COUNTERS (
-  NEXT_SIGN_ID integer NOT NULL
+  NEXT_SIGN_ID integer NOT NULL,
+  NEXT_FILE_ID integer NOT NULL
+);
+
+-- screen access rights (Shared.CWEIManager): per module (e.g. Correspondence.exe), form and control, what a
+-- user group may see and use; 1 shows/enables, 0 hides/disables, NULL leaves the control as the form has it
+CREATE TABLE SCREEN_RIGHTS (
+  MODULE_NAME varchar(100) NOT NULL,
+  FORM_NAME varchar(100) NOT NULL,
+  CONTROL_NAME varchar(100) NOT NULL,
+  GROUP_CODE integer NOT NULL REFERENCES USER_GROUP_MSTR,
+  IS_VISIBLE integer,
+  IS_ENABLED integer,
+  PRIMARY KEY (MODULE_NAME, FORM_NAME, CONTROL_NAME, GROUP_CODE)
 );
 
 CREATE TABLE SERVER_MST (

@@ -54,6 +54,12 @@ namespace Shared
         /// <summary>2 = the host lists communications only (sent mail).</summary>
         public int CRITERIAID { get; set; }
 
+        /// <summary>The folder of the file store (FileManager.FileManager).</summary>
+        public string FileStorePath { get; set; }
+
+        /// <summary>The suite's main program, handed in by the start.</summary>
+        public IShowObj oIShowObj { get; set; }
+
         /// <summary>The signed-in user's name from USER_MSTR (the login name if there is none).</summary>
         public string UserName
         {
@@ -148,8 +154,8 @@ namespace Shared
             }
         }
 
-        /// <summary>Runs one PostgreSQL query with values as parameters @p0, @p1 ... (for the libraries' own SQL).</summary>
-        internal int Query(string sSql, object[] oValues, ref DataSet oDs, ref string sErr)
+        /// <summary>Runs one PostgreSQL query with values as parameters @p0, @p1 ... (for the new code's own SQL).</summary>
+        public int Query(string sSql, object[] oValues, ref DataSet oDs, ref string sErr)
         {
             oDs = new DataSet();
             try
