@@ -17,7 +17,7 @@ namespace Correspondence
     /// </summary>
     public static class Program
     {
-        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID>";
+        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID> | signatures [LOGIN]";
 
         [STAThread]
         static int Main(string[] args)
@@ -30,6 +30,7 @@ namespace Correspondence
             oTools.Locale = oSettings["Locale"];
             oTools.sLocalDateTimeFormat = oSettings["LocalDateTimeFormat"];
             oTools.LogOnServerID = Convert.ToInt32(oSettings["LogOnServerID"]);
+            oTools.FileStorePath = Path.Combine(Application.StartupPath, oSettings["FileStorePath"]);
 
             Application.EnableVisualStyles();
             Form oForm = OpenForm(ref oTools, args);
@@ -42,12 +43,25 @@ namespace Correspondence
             return 0;
         }
 
-        /// <summary>The form that the command line names, or null.</summary>
+        /// <summary>The form that the command line names, or null. The session gets the main program's
+        /// object (ShowObj) here. "signatures LOGIN" opens LOGIN's signatures as the user master does: only an
+        /// administrator may change them.</summary>
         public static Form OpenForm(ref Tools oTools, string[] args)
         {
             int iId = 0;
+            oTools.oIShowObj = new ShowObj(ref oTools);
             if (args.Length == 2 && args[0] == "tracking" && int.TryParse(args[1], out iId))
                 return new frmCorrespondenceTracking(ref oTools, iId);
+            if ((args.Length == 1 || args.Length == 2) && args[0] == "signatures")
+            {
+                frmSignatures oSignatures = new frmSignatures(ref oTools);
+                if (args.Length == 2)
+                {
+                    oSignatures.bUserMaster = true;
+                    oSignatures.sLoginName = args[1];
+                }
+                return oSignatures;
+            }
             return null;
         }
     }

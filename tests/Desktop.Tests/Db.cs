@@ -2,6 +2,9 @@ using System.Data;
 using Shared;
 using Xunit;
 
+// the forms' tests share one X display and WinForms' state: one test at a time
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Desktop.Tests
 {
     /// <summary>The session the tests sign in with: the program's settings, on the correspondence database.</summary>
@@ -9,9 +12,11 @@ namespace Desktop.Tests
     {
         public const string Connection = "Host=127.0.0.1;Port=5432;Database=correspondence;Username=app;Password=app";
 
-        public static Tools NewTools()
+        public static Tools NewTools(string sLoginName = "demo")
         {
-            return new Tools(Connection, "demo", "Correspondence", System.IO.Path.GetTempPath());
+            Tools oTools = new Tools(Connection, sLoginName, "Correspondence", System.IO.Path.GetTempPath());
+            oTools.FileStorePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "FileStore");
+            return oTools;
         }
 
         /// <summary>Runs the statements, failing the test if they fail.</summary>
