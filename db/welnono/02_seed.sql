@@ -18,23 +18,23 @@ INSERT INTO sam_user VALUES
   ('auditor', encode(sha256(convert_to('welnono', 'UTF8')), 'hex'), 'Vikram Joshi',   'AUD', '102');
 
 INSERT INTO gen_report VALUES
-  ('IndBndIss',            'Indemnity Bond Issue',          '~/Correspondence/Xsl/IndBndIss.xsl'),
-  ('JLNotice1',            'Jewel Loan Notice 1',           '~/Correspondence/Xsl/JLNotice1.xsl'),
-  ('JLNotice2',            'Jewel Loan Notice 2',           '~/Correspondence/Xsl/JLNotice2.xsl'),
-  ('LON_ExpInt',           'Loan Expiry Intimation',        '~/Correspondence/Xsl/LON_ExpInt.xsl'),
-  ('LckCorrLckrRentRmndr', 'Locker Rent Reminder',          '~/Correspondence/Xsl/LckCorrLckrRentRmndr.xsl'),
-  ('LglOpn',               'Legal Opinion Covering Letter', '~/Correspondence/Xsl/LglOpn.xsl'),
-  ('LoanClaimPetn',        'Loan Claim Petition',           '~/Correspondence/Xsl/LoanClaimPetn.xsl'),
-  ('LonArcFilPerm',        'Loan ARC Filing Permission',    '~/Correspondence/Xsl/LonArcFilPerm.xsl'),
-  ('LonCorrArbFiling',     'Arbitration Filing Notice',     '~/Correspondence/Xsl/LonCorrArbFiling.xsl'),
-  ('LonCorrEP',            'Execution Petition Filing',     '~/Correspondence/Xsl/LonCorrEP.xsl'),
-  ('LonForeclosePerm',     'Loan Foreclosure Permission',   '~/Correspondence/Xsl/LonForeclosePerm.xsl'),
-  ('LonRemndrNotice1',     'Loan Reminder Notice 1',        '~/Correspondence/Xsl/LonRemndrNotice1.xsl'),
-  ('LonRemndrNotice2',     'Loan Reminder Notice 2',        '~/Correspondence/Xsl/LonRemndrNotice2.xsl'),
-  ('LonRemndrNotice3',     'Loan Reminder Notice 3',        '~/Correspondence/Xsl/LonRemndrNotice3.xsl'),
-  ('LonSecurtReq',         'Securitisation Request',        '~/Correspondence/Xsl/LonSecurtReq.xsl'),
-  ('OTSProposal',          'One Time Settlement Proposal',  '~/Correspondence/Xsl/OTSProposal.xsl'),
-  ('RemitConfirm',         'Remit Confirm',                 '~/Correspondence/Xsl/RemitConfirm.xsl');
+  ('IndBndIss',            'Indemnity Bond Issue',          '~/Correspondence/Xsl/Letter.xsl'),
+  ('JLNotice1',            'Jewel Loan Notice 1',           '~/Correspondence/Xsl/Letter.xsl'),
+  ('JLNotice2',            'Jewel Loan Notice 2',           '~/Correspondence/Xsl/Letter.xsl'),
+  ('LON_ExpInt',           'Loan Expiry Intimation',        '~/Correspondence/Xsl/Letter.xsl'),
+  ('LckCorrLckrRentRmndr', 'Locker Rent Reminder',          '~/Correspondence/Xsl/Letter.xsl'),
+  ('LglOpn',               'Legal Opinion Covering Letter', '~/Correspondence/Xsl/Letter.xsl'),
+  ('LoanClaimPetn',        'Loan Claim Petition',           '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonArcFilPerm',        'Loan ARC Filing Permission',    '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonCorrArbFiling',     'Arbitration Filing Notice',     '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonCorrEP',            'Execution Petition Filing',     '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonForeclosePerm',     'Loan Foreclosure Permission',   '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonRemndrNotice1',     'Loan Reminder Notice 1',        '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonRemndrNotice2',     'Loan Reminder Notice 2',        '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonRemndrNotice3',     'Loan Reminder Notice 3',        '~/Correspondence/Xsl/Letter.xsl'),
+  ('LonSecurtReq',         'Securitisation Request',        '~/Correspondence/Xsl/Letter.xsl'),
+  ('OTSProposal',          'One Time Settlement Proposal',  '~/Correspondence/Xsl/Letter.xsl'),
+  ('RemitConfirm',         'Remit Confirm',                 '~/Correspondence/Xsl/Letter.xsl');
 
 INSERT INTO sam_menu (mnu_id, parent_id, mnu_type, mnu_name, menu_path, link) VALUES
   ('M0000', NULL,    'M', 'Main Menu',      'Main Menu',                    '/UI_login.aspx'),

@@ -25,7 +25,7 @@ Public Class CorresMainTests
         Assert.Equal("Loan Reminder Notice 1", objRow("RptTitle").InnerText)
         Assert.Equal("RN/2025/17", objRow("RefNo").InnerText)
         Assert.Equal("66000.00", objRow("OverdueAmt").InnerText)
-        Assert.Equal("~/Correspondence/Xsl/LonRemndrNotice1.xsl", objScreen.FnValue("evOMSessionValue"))
+        Assert.Equal("~/Correspondence/Xsl/Letter.xsl", objScreen.FnValue("evOMSessionValue"))
         Assert.Equal("Ravi Kumar", objScreen.dsFlds.Tables("TBLCONTROL").Rows(0)("DAcctID"))
     End Sub
 
