@@ -15,9 +15,9 @@ namespace Correspondence
     /// The program's start: signs in with the settings of App.config (LoginName stands in for the
     /// suite's sign-in) and opens the form named on the command line.
     /// </summary>
-    public static class Program
+    public static partial class Program
     {
-        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID> | signatures [LOGIN]";
+        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID> | signatures [LOGIN] | preview <IDOC_ID>";
 
         [STAThread]
         static int Main(string[] args)
@@ -44,12 +44,16 @@ namespace Correspondence
         }
 
         /// <summary>The form that the command line names, or null. The session gets the main program's
-        /// object (ShowObj) here. "signatures LOGIN" opens LOGIN's signatures as the user master does: only an
+        /// objects (ShowObj; CorrObj in OpenPreview) here. "signatures LOGIN" opens LOGIN's signatures as the user master does: only an
         /// administrator may change them.</summary>
         public static Form OpenForm(ref Tools oTools, string[] args)
         {
             int iId = 0;
             oTools.oIShowObj = new ShowObj(ref oTools);
+            Form oForm = null;
+            OpenPreview(ref oTools, args, ref oForm);
+            if (oForm != null)
+                return oForm;
             if (args.Length == 2 && args[0] == "tracking" && int.TryParse(args[1], out iId))
                 return new frmCorrespondenceTracking(ref oTools, iId);
             if ((args.Length == 1 || args.Length == 2) && args[0] == "signatures")
@@ -64,5 +68,9 @@ namespace Correspondence
             }
             return null;
         }
+
+        /// <summary>The preview's part of the start (PreviewStart.cs): sets Tools.oICorrObj and opens "preview IDOC_ID".
+        /// It joins the build with frmMailPreview (README, files left out).</summary>
+        static partial void OpenPreview(ref Tools oTools, string[] args, ref Form oForm);
     }
 }

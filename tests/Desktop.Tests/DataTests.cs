@@ -25,6 +25,10 @@ namespace Desktop.Tests
             // the callers written against the newer library pass out arguments
             Assert.Equal(1, oTools.GetData(oTools.Native, sSql, out DataSet oDsOut, out sErr));
             Assert.Equal(4, oDsOut.Tables.Count);
+
+            // the preview sizes its array before it knows how many queries it has: null entries give no table
+            Assert.Equal(1, oTools.GetData(oTools.Native, new[] { "*,SELECT 1 AS A", null }, ref oDs, ref sErr));
+            Assert.Single(oDs.Tables);
         }
 
         [Fact]

@@ -30,6 +30,7 @@ namespace Shared
             LoginName = sLoginName;
             ApplicationName = sApplicationName;
             ApplicationPath = sApplicationPath;
+            WMsg.MsgManager.Native = sNative;
         }
 
         #endregion
@@ -60,6 +61,9 @@ namespace Shared
         /// <summary>The suite's main program, handed in by the start.</summary>
         public IShowObj oIShowObj { get; set; }
 
+        /// <summary>The suite's correspondence module, handed in by the start.</summary>
+        public ICorrObj oICorrObj { get; set; }
+
         /// <summary>The signed-in user's name from USER_MSTR (the login name if there is none).</summary>
         public string UserName
         {
@@ -85,7 +89,7 @@ namespace Shared
         /// <summary>
         /// Runs the queries and returns their result tables in order in oDs (a new DataSet): each element is
         /// "*," followed by SQL, which may hold several statements (one table each) or a stored procedure
-        /// called by name with its arguments. Column names come back in upper case. 1 on success, -1 with
+        /// called by name with its arguments; null elements are skipped. Column names come back in upper case. 1 on success, -1 with
         /// the error text in sErr.
         /// </summary>
         public int GetData(string sNative, string[] sSql, ref DataSet oDs, ref string sErr)
@@ -98,6 +102,9 @@ namespace Shared
                     oCon.Open();
                     foreach (string sQuery in sSql)
                     {
+                        // callers size the array before they know how many queries they have: no entry, no table
+                        if (string.IsNullOrEmpty(sQuery))
+                            continue;
                         // the token before the first comma is "*"
                         string sText = sQuery.Substring(sQuery.IndexOf(',') + 1);
                         using (NpgsqlCommand oCmd = new NpgsqlCommand(TSql.TSqlToPostgres.Translate(sText), oCon))
@@ -244,6 +251,16 @@ namespace Shared
         {
             int iValue;
             return int.TryParse(sValue, out iValue) ? iValue : 0;
+        }
+
+        /// <summary>The name without the characters that a Windows file name may not hold.</summary>
+        public string RemoveIllegalCharacters_In_FileNames(string sFileName)
+        {
+            string sName = string.Empty;
+            foreach (char c in sFileName)
+                if (c >= ' ' && "\\/:*?\"<>|".IndexOf(c) < 0)
+                    sName += c;
+            return sName;
         }
 
         #endregion
