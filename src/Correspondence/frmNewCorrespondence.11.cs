@@ -5,7 +5,6 @@ using System.Text;
 using System.Windows.Forms;
 using System.Data;
 using Shared;
-using WorkFlow;
 using Nucleus_GateWay;
 using FileManager;
 using Search;
@@ -577,7 +576,7 @@ namespace Correspondence
                     odsInsert = null;
                     odsInsert = new DataSet();
                     oDr = null;
-                    if (oDcTools.GetSchema_Document(NucleusEnumerators.Document.Operations.RELEASE_DOC, ref odsInsert, ref sErr) == -1) throw (new Exception(sErr));
+                    if ((int)oDcTools.GetSchema_Document(NucleusEnumerators.Document.Operations.RELEASE_DOC, ref odsInsert, ref sErr) == -1) throw (new Exception(sErr));
                     oDr = odsInsert.Tables[Shared.GatewaySchema.INPUT_MAIN].NewRow();
                     oDr["PROCESS_ID"] = (int)Shared.NucleusEnumerators.BusinessLogics.UPDATE_OBJECT;
                     oDr["IDOC_ID"] = DocumentID;

@@ -12,7 +12,6 @@ using WSecurity;
 using FileManager;
 using Nucleus_GateWay;
 using Search;
-using WorkFlow;
 
 using MailBee;
 using MailBee.Security;

@@ -3,7 +3,6 @@ using System.Data;
 using System.Text;
 using System.Windows.Forms;
 using CustomProperties;
-using Nucleus;
 
 namespace Correspondence
 {

@@ -11,6 +11,7 @@ using DevExpress.XtraRichEdit;
 using System.Globalization;
 using System.Web;
 using Document;
+using DocumentTools = Document.DocumentTools;
 
 namespace Correspondence
 {

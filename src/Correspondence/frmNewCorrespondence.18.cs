@@ -16,7 +16,7 @@ using DevExpress.XtraLayout;
 using DevExpress.XtraLayout.Utils;
 using DevExpress.XtraNavBar;
 using DevExpress.XtraGrid.Views.Grid.Handler;
-using Shared.NucleusEnumerators;
+using static Shared.NucleusEnumerators;
 using System.Reflection;
 using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraEditors.Controls;

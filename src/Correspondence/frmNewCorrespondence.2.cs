@@ -11,19 +11,16 @@ using System.Globalization;
 
 
 using Shared;
-using NucleusUtilities;
 using System.Linq;
 using DevExpress.Utils;
 using DevExpress.XtraRichEdit.Model;
 using NumberGenerator;
-using WCustomizedControls;
 using System.Runtime.Remoting;
 using System.Net.WebSockets;
 using Nucleus_GateWay;
 using DevExpress.XtraGrid;
 using DevExpress.XtraGrid.Views.Grid;
 using DevExpress.XtraNavBar;
-using Nucleus;
 
 namespace Correspondence
 {

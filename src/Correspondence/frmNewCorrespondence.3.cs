@@ -11,6 +11,7 @@ using Nucleus_GateWay;
 using Utilities;
 using FileManager;
 using Document;
+using DocumentTools = Document.DocumentTools;
 using DevExpress.ExpressApp.HtmlPropertyEditor.Win;
 using DevExpress.XtraGrid.Views.Grid;
 using DevExpress.XtraGrid.Columns;

@@ -10,7 +10,6 @@ using System.Windows.Forms;
 using System.Data.SqlClient;
 
 using Workflow;
-using BizLogics;
 using Shared;
 using DevExpress.XtraEditors;
 using Search;

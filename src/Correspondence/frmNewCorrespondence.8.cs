@@ -8,13 +8,11 @@ using System.Linq;
 using DevExpress.Utils.Text;
 using DevExpress.Utils;
 using System.IO;
-using Shared.Procs;
 using System.Web;
 using System.Drawing.Imaging;
 using DevExpress.XtraEditors;
 using DevExpress.XtraRichEdit;
 using CustomizedControls;
-using Document.Properties;
 using Workflow;
 
 
