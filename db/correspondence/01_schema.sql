@@ -51,12 +51,18 @@ CREATE TABLE SYS_CONFIG (
   SMTP_PORT integer,
   SMTP_SENDER_ID varchar(255),
   EMAIL_PASSWORD varchar(500),
-  IS_SMTP_AUTH_ENABLED integer
+  IS_SMTP_AUTH_ENABLED integer,
+  MAX_FILE_SIZE_MB integer,
+  DEFAULT_REV_SERIES_ID integer
 );
 
 CREATE TABLE SYS_COUNTERS (
   NEXT_SIGN_ID integer NOT NULL,
-  NEXT_FILE_ID integer NOT NULL
+  NEXT_FILE_ID integer NOT NULL,
+  NEXT_DOC_ID integer NOT NULL DEFAULT 1,
+  NEXT_CORR_ID integer NOT NULL DEFAULT 1,
+  NEXT_ASSO_ID integer NOT NULL DEFAULT 1,
+  NEXT_MAIL_ID integer NOT NULL DEFAULT 1
 );
 
 -- screen access rights (Shared.CWEIManager): per module (e.g. Correspondence.exe), form and control, what a
@@ -312,7 +318,28 @@ CREATE TABLE DOC_INFO (
   CREATED_BY varchar(32),
   INT_REV_NO integer DEFAULT 0,
   VERSION_NO integer DEFAULT 0,
-  ORDER_ID integer
+  ORDER_ID integer,
+  SHEET_NO varchar(20),
+  SHEET_SIZE integer,
+  END_OF_LIFE timestamp,
+  REV_SERIES_ID integer,
+  REV_NO_VALUE varchar(20),
+  USER_REV_NO_VALUE varchar(20),
+  USER_REV_SERIES_ID integer,
+  USER_REV_NO_INDEX integer,
+  USER_REV_NO_STATUS integer,
+  CLIENT_DOC_NO varchar(100),
+  VENDOR_DOC_NO varchar(100),
+  IS_PHYSICAL_FILE_AVAILABLE integer,
+  TEMPLATE_FILE_NAME varchar(500),
+  DOC_TYPE integer,
+  EXT_AGENCY_TRN_NO varchar(250),
+  EXT_AGENCY_TRN_RCPT_DATE timestamp,
+  DOC_ORIGIN_TYPE integer,
+  DOC_ORIGIN varchar(100),
+  LCS_CODE varchar(50),
+  DOC_WF_TEAM_ID integer,
+  IS_RELEASED integer NOT NULL DEFAULT 0
 );
 
 CREATE TABLE DOC_INFO_REV (
@@ -337,7 +364,13 @@ CREATE TABLE DOC_INFO_ASSO (
   LINK_OBJECT_ID integer,
   ASSOCIATION_TYPE integer,
   LINK_OBJECT_INT_REV_NO integer DEFAULT 0,
-  LINK_OBJECT_VER_NO integer DEFAULT 0
+  LINK_OBJECT_VER_NO integer DEFAULT 0,
+  LINK_OBJECT_TYPE integer,
+  DESCRIPTION varchar(500),
+  ASSOC_PURPOSE varchar(255),
+  RUN_ID integer,
+  ROUTING_ID integer,
+  ROUTING_SUB_ID integer
 );
 
 CREATE TABLE DOC_REF_DOC (
@@ -360,7 +393,24 @@ CREATE TABLE DOC_CORRESPONDENCE (
   TRACK_MAIL integer DEFAULT 0,
   CORR_ISSUE_DATE timestamp,
   MAIL_DIRECTION integer,
-  CORR_MODE integer
+  CORR_MODE integer,
+  SHORT_MESSAGE varchar(500),
+  REPLY_REQUIRED integer,
+  EXPECTED_REPLY_RECEIPT_DATE timestamp,
+  REPLY_RECEIVED_BY varchar(32),
+  EXPECTED_REPLY_DATE timestamp,
+  TO_BE_REPLIED_BY varchar(32),
+  LETTER_DATE timestamp,
+  CORR_RECEIPT_DATE timestamp,
+  AGEING_DAYS_PRIORITY integer,
+  IS_CONFIDENTIAL integer,
+  IS_READ integer,
+  CORR_SOURCE integer,
+  FETCH_MODE integer,
+  HAS_ATTACHMENT integer,
+  REPLY_STATUS integer,
+  GROUP_CAPTION varchar(255),
+  CORRESPONDENCE_REF_NO varchar(100)
 );
 
 CREATE TABLE CORRESPONDENCE_RECIPIENTS (
@@ -368,7 +418,11 @@ CREATE TABLE CORRESPONDENCE_RECIPIENTS (
   RECIPIENTS_TYPE integer NOT NULL DEFAULT 0,
   RECIPIENTS varchar(255) NOT NULL,
   READ_STATUS integer NOT NULL DEFAULT 0,
-  READ_ON timestamp
+  READ_ON timestamp,
+  RECIPIENTS_MODE integer,
+  GROUP_TYPE integer,
+  GROUP_ID integer,
+  GROUP_NAME varchar(100)
 );
 
 CREATE TABLE CORRESPONDENCE_SIGNATURE (

@@ -1,5 +1,7 @@
 #region |Using directives|
 
+using System;
+using System.IO;
 using Shared;
 
 #endregion
@@ -35,6 +37,22 @@ namespace Nucleus_GateWay
         {
             FileManager.FileManager oFileManager = new FileManager.FileManager(ref oTools);
             return oFileManager.Copy(iFileId, sTargetPath, ref sErr);
+        }
+
+        /// <summary>
+        /// Uploads the file at sSourcePath into the file store under a new FILE_ID: sFileUrl gets where it is stored (for
+        /// cDocument.ManageFile, which files it for its document), iVersionNo its version (0; the store keeps one).
+        /// iGenoKey: the genealogy it is for (one store serves all). 1, or -1 with the error text.
+        /// </summary>
+        public int UploadFile(string sSourcePath, ref string sFileUrl, ref int iVersionNo, ref string sErr, int iGenoKey)
+        {
+            int iFileId = 0;
+            FileManager.FileManager oFileManager = new FileManager.FileManager(ref oTools);
+            if (oFileManager.Add(ref iFileId, sSourcePath, ref sErr) != 1)
+                return -1;
+            sFileUrl = new Uri(Path.GetFullPath(Path.Combine(oTools.FileStorePath, iFileId.ToString()))).AbsoluteUri;
+            iVersionNo = 0;
+            return 1;
         }
 
         /// <summary>DownloadFile for the callers that pass the error as out (C# cannot overload on ref and out alone,

@@ -12,8 +12,9 @@ namespace Shared
 
         public class Mail
         {
-            /// <summary>Which external addresses a mail goes to (the compose form passes 3).</summary>
-            public enum ExternalMailList { }
+            /// <summary>Which external addresses of a mail's list it goes to: To, Cc, or both (3, as the compose form passes).</summary>
+            [System.Flags]
+            public enum ExternalMailList { To = 1, Cc = 2 }
         }
     }
 

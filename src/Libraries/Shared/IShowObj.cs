@@ -11,5 +11,9 @@ namespace Shared
 
         /// <summary>Stores the file in the file store; iFileId gets its new FILE_ID.</summary>
         int Add_File(ref int iFileId, string sFilePath, ref string sErr, NucleusEnumerators.Document.DocumentType eDocumentType);
+
+        /// <summary>The upload manager: shows the queued file transfers of oDsFileTransport (Tools.CreateDSFileTransport)
+        /// and performs them (without showing them when Tools.NoNeedToShowProgress).</summary>
+        int ShowDownload(ref Tools oTools, System.Data.DataSet oDsFileTransport);
     }
 }

@@ -1,6 +1,7 @@
 #region |Using directives|
 
 using System;
+using System.Configuration;
 using System.Data;
 using System.IO;
 using Npgsql;
@@ -31,6 +32,11 @@ namespace Shared
             ApplicationName = sApplicationName;
             ApplicationPath = sApplicationPath;
             WMsg.MsgManager.Native = sNative;
+            // the settings of the program's App.config that the libraries take themselves
+            string sPickup = ConfigurationManager.AppSettings["MailPickupDirectory"];
+            if (!string.IsNullOrEmpty(sPickup))
+                MailPickupDirectory = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sPickup);
+            ShowUploadManager = ConvertToInt(ConfigurationManager.AppSettings["ShowUploadManager"]);
         }
 
         #endregion
@@ -57,6 +63,16 @@ namespace Shared
 
         /// <summary>The folder of the file store (FileManager.FileManager).</summary>
         public string FileStorePath { get; set; }
+
+        /// <summary>Where mails are written instead of going to the SMTP server of SYS_CONFIG (App.config
+        /// MailPickupDirectory; none = the SMTP server).</summary>
+        public string MailPickupDirectory { get; set; }
+
+        /// <summary>1: files are queued for the upload manager (IShowObj.ShowDownload), 0: uploaded at once.</summary>
+        public int ShowUploadManager { get; set; }
+
+        /// <summary>The upload manager performs the queued transfers without showing them.</summary>
+        public bool NoNeedToShowProgress { get; set; }
 
         /// <summary>The suite's main program, handed in by the start.</summary>
         public IShowObj oIShowObj { get; set; }
@@ -186,6 +202,36 @@ namespace Shared
             }
         }
 
+        /// <summary>Runs the PostgreSQL statements, each with its values as parameters @p0, @p1 ..., in one transaction:
+        /// 1, or -1 with the error text and nothing kept.</summary>
+        public int Execute(string[] sSql, object[][] oValues, ref string sErr)
+        {
+            try
+            {
+                using (NpgsqlConnection oCon = new NpgsqlConnection(Native))
+                {
+                    oCon.Open();
+                    using (NpgsqlTransaction oTran = oCon.BeginTransaction())
+                    {
+                        for (int i = 0; i < sSql.Length; i++)
+                            using (NpgsqlCommand oCmd = new NpgsqlCommand(sSql[i], oCon, oTran))
+                            {
+                                for (int j = 0; j < oValues[i].Length; j++)
+                                    oCmd.Parameters.AddWithValue("p" + j, oValues[i][j] ?? DBNull.Value);
+                                oCmd.ExecuteNonQuery();
+                            }
+                        oTran.Commit();
+                    }
+                }
+                return 1;
+            }
+            catch (Exception ex)
+            {
+                sErr = ex.Message;
+                return -1;
+            }
+        }
+
         static void Fill(NpgsqlCommand oCmd, DataSet oDs)
         {
             using (NpgsqlDataReader oReader = oCmd.ExecuteReader())
@@ -261,6 +307,68 @@ namespace Shared
                 if (c >= ' ' && "\\/:*?\"<>|".IndexOf(c) < 0)
                     sName += c;
             return sName;
+        }
+
+        #endregion
+
+        #region |Messages|
+
+        /// <summary>The message text followed by its code when bShowCode: "text (ENS_0000001)".</summary>
+        public string GetMessage(string sText, WMsg.ErrMsgEnum eCode, bool bShowCode)
+        {
+            return bShowCode ? sText + " (" + eCode + ")" : sText;
+        }
+
+        /// <summary>GetMessage with the code as a number.</summary>
+        public string GetMessage(string sText, int iCode, bool bShowCode)
+        {
+            return bShowCode ? sText + " (" + iCode + ")" : sText;
+        }
+
+        #endregion
+
+        #region |Files|
+
+        /// <summary>
+        /// The file types that may not be attached to an object of type eObject (sub type eSubType) of genealogy iGenoKey:
+        /// oDs.Tables[0] FILE_TYPE (".EXE") and IS_MODULE_RESTRICTION_EXIST (1: restricted for this kind of object,
+        /// 0: everywhere), from RESTRICTED_FILE_TYPES. 1, or -1 with the error text.
+        /// </summary>
+        public int GetRestrictedFileTypes(ref DataSet oDs, int iGenoKey, NucleusEnumerators.Document.Objects eObject, NucleusEnumerators.Document.ObjectSubType eSubType, ref string sErr)
+        {
+            return Query("SELECT DISTINCT UPPER(FILE_TYPE) AS FILE_TYPE, CASE WHEN OBJECT_TYPE IS NULL THEN 0 ELSE 1 END AS IS_MODULE_RESTRICTION_EXIST " +
+                         "FROM RESTRICTED_FILE_TYPES WHERE COALESCE(OBJECT_TYPE, @p0) = @p0 AND COALESCE(OBJECT_SUB_TYPE, @p1) = @p1 AND COALESCE(GENO_KEY, @p2) = @p2",
+                         new object[] { (int)eObject, (int)eSubType, iGenoKey }, ref oDs, ref sErr);
+        }
+
+        /// <summary>1 if a file of lFileSize bytes may be attached (SYS_CONFIG.MAX_FILE_SIZE_MB; none = any size), else -1
+        /// with the reason. bReserved: false in every call.</summary>
+        public int CheckFileSizeExceedsAllowedSize(long lFileSize, bool bReserved, ref string sErr)
+        {
+            DataSet oDs = null;
+            if (Query("SELECT MAX_FILE_SIZE_MB FROM SYS_CONFIG WHERE MAX_FILE_SIZE_MB > 0", new object[0], ref oDs, ref sErr) != 1)
+                return -1;
+            if (oDs.Tables[0].Rows.Count == 0 || lFileSize <= Convert.ToInt64(oDs.Tables[0].Rows[0][0]) * 1024 * 1024)
+                return 1;
+            sErr = "The file is larger than the " + oDs.Tables[0].Rows[0][0] + " MB that may be attached.";
+            return -1;
+        }
+
+        /// <summary>The queue of file transfers that IShowObj.ShowDownload performs: oDs.Tables[0] (FILE_TRANSPORT) with
+        /// IDOC_ID, FILE_ID (where the file goes), GENO_KEY, FILE_OPERATION_TYPE (0 a new file), FILE_COMPOSITION,
+        /// ORIGINAL_F_NAME, CLIENT_FILE_PATH (the file to upload), ASSOCIATED_DOC. bKeep: keep the rows already queued in
+        /// oDs (false: a new, empty queue).</summary>
+        public int CreateDSFileTransport(ref DataSet oDs, bool bKeep)
+        {
+            if (bKeep && oDs != null && oDs.Tables.Contains("FILE_TRANSPORT"))
+                return 1;
+            oDs = new DataSet();
+            DataTable oQueue = oDs.Tables.Add("FILE_TRANSPORT");
+            foreach (string sColumn in new[] { "IDOC_ID", "FILE_ID", "GENO_KEY", "FILE_OPERATION_TYPE", "FILE_COMPOSITION", "ASSOCIATED_DOC" })
+                oQueue.Columns.Add(sColumn, typeof(int));
+            oQueue.Columns.Add("ORIGINAL_F_NAME", typeof(string));
+            oQueue.Columns.Add("CLIENT_FILE_PATH", typeof(string));
+            return 1;
         }
 
         #endregion

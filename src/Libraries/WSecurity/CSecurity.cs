@@ -57,6 +57,13 @@ namespace WSecurity
             return false;
         }
 
+        /// <summary>True if sLoginName has access eAccess to genealogy iGenoKey (eObject: Nucleus_Objects.GENEALOGY), as
+        /// SM_CheckSecurity decides for any object.</summary>
+        public bool SM_CheckGenealogySecurity(NucleusEnumerators.Nucleus_Objects eObject, int iGenoKey, string sLoginName, SecurityAccess eAccess, ref string sErr)
+        {
+            return SM_CheckSecurity(eObject, iGenoKey, sLoginName, eAccess, ref sErr);
+        }
+
         /// <summary>SM_CheckSecurity for the callers that pass the error as out (C# cannot overload on ref and out
         /// alone, so this one takes the object id as long).</summary>
         public bool SM_CheckSecurity(NucleusEnumerators.Nucleus_Objects eObject, long iObjectId, string sLoginName, SecurityAccess eAccess, out string sErr)
