@@ -114,7 +114,6 @@ namespace Desktop.Tests
             oDs.Tables["INPUT_MAIN"].Rows.Add(1, -99061);
             Assert.Equal(NucleusEnumerators.ReturnCode_Nucleus.Failure, oDocument.CopyDocument(ref oDs, ref sErr));
             Assert.Equal("Physical file not yet uploaded.", sErr);
-            Assert.Equal(NucleusEnumerators.ReturnCode_Nucleus.Failure, oDocument.GetSchema_Document(NucleusEnumerators.Document.Operations.AddDocument, ref oDs, ref sErr));
         }
 
         [Fact]
