@@ -2,6 +2,7 @@
 
 using System;
 using System.Configuration;
+using System.Data;
 using System.IO;
 using System.Windows.Forms;
 
@@ -15,9 +16,9 @@ namespace Correspondence
     /// The program's start: signs in with the settings of App.config (LoginName stands in for the
     /// suite's sign-in) and opens the form named on the command line.
     /// </summary>
-    public static partial class Program
+    public static class Program
     {
-        const string sUsage = "usage: Correspondence.exe tracking <CORR_ID> | signatures [LOGIN] | preview <IDOC_ID>";
+        const string sUsage = "usage: Correspondence.exe preview <IDOC_ID> | tracking <CORR_ID> | signatures [LOGIN]";
 
         [STAThread]
         static int Main(string[] args)
@@ -44,16 +45,22 @@ namespace Correspondence
         }
 
         /// <summary>The form that the command line names, or null. The session gets the main program's
-        /// objects (ShowObj; CorrObj in OpenPreview) here. "signatures LOGIN" opens LOGIN's signatures as the user master does: only an
-        /// administrator may change them.</summary>
+        /// objects (ShowObj, CorrObj) here. "preview IDOC_ID" shows a correspondence, to its sender as its creator (no Reply, Reply All).
+        /// "signatures LOGIN" opens LOGIN's signatures as the user master does: only an administrator may change them.</summary>
         public static Form OpenForm(ref Tools oTools, string[] args)
         {
             int iId = 0;
             oTools.oIShowObj = new ShowObj(ref oTools);
-            Form oForm = null;
-            OpenPreview(ref oTools, args, ref oForm);
-            if (oForm != null)
-                return oForm;
+            oTools.oICorrObj = new CorrObj(ref oTools);
+            if (args.Length == 2 && args[0] == "preview" && int.TryParse(args[1], out iId))
+            {
+                DataSet oDs = null;
+                string sErr = string.Empty;
+                frmMailPreview oPreview = new frmMailPreview(ref oTools) { iCorrespondenceId = iId };
+                if (oTools.Query("SELECT 1 FROM DOC_CORRESPONDENCE WHERE IDOC_ID = @p0 AND MAIL_FROM = @p1", new object[] { iId, oTools.LoginName }, ref oDs, ref sErr) == 1)
+                    oPreview.bIsCreator = oDs.Tables[0].Rows.Count > 0;
+                return oPreview;
+            }
             if (args.Length == 2 && args[0] == "tracking" && int.TryParse(args[1], out iId))
                 return new frmCorrespondenceTracking(ref oTools, iId);
             if ((args.Length == 1 || args.Length == 2) && args[0] == "signatures")
@@ -68,9 +75,5 @@ namespace Correspondence
             }
             return null;
         }
-
-        /// <summary>The preview's part of the start (PreviewStart.cs): sets Tools.oICorrObj and opens "preview IDOC_ID".
-        /// It joins the build with frmMailPreview (README, files left out).</summary>
-        static partial void OpenPreview(ref Tools oTools, string[] args, ref Form oForm);
     }
 }
