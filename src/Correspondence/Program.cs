@@ -3,7 +3,9 @@
 using System;
 using System.Configuration;
 using System.Data;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using System.Windows.Forms;
 
 using Shared;
@@ -18,7 +20,7 @@ namespace Correspondence
     /// </summary>
     public static class Program
     {
-        const string sUsage = "usage: Correspondence.exe preview <IDOC_ID> | tracking <CORR_ID> | signatures [LOGIN]";
+        const string sUsage = "usage: Correspondence.exe new [GENO_KEY] | open <IDOC_ID> | preview <IDOC_ID> | tracking <CORR_ID> | signatures [LOGIN]";
 
         [STAThread]
         static int Main(string[] args)
@@ -30,6 +32,7 @@ namespace Correspondence
                                      Path.Combine(Application.StartupPath, oSettings["ApplicationPath"]));
             oTools.Locale = oSettings["Locale"];
             oTools.sLocalDateTimeFormat = oSettings["LocalDateTimeFormat"];
+            Thread.CurrentThread.CurrentCulture = new CultureInfo(oSettings["Culture"]);
             oTools.LogOnServerID = Convert.ToInt32(oSettings["LogOnServerID"]);
             oTools.FileStorePath = Path.Combine(Application.StartupPath, oSettings["FileStorePath"]);
 
@@ -45,13 +48,18 @@ namespace Correspondence
         }
 
         /// <summary>The form that the command line names, or null. The session gets the main program's
-        /// objects (ShowObj, CorrObj) here. "preview IDOC_ID" shows a correspondence, to its sender as its creator (no Reply, Reply All).
+        /// objects (ShowObj, CorrObj) here. "new [GENO_KEY]" composes a correspondence (in that genealogy), "open IDOC_ID"
+        /// reopens a saved draft; "preview IDOC_ID" shows one, to its sender as its creator (no Reply, Reply All).
         /// "signatures LOGIN" opens LOGIN's signatures as the user master does: only an administrator may change them.</summary>
         public static Form OpenForm(ref Tools oTools, string[] args)
         {
             int iId = 0;
             oTools.oIShowObj = new ShowObj(ref oTools);
             oTools.oICorrObj = new CorrObj(ref oTools);
+            if (args.Length >= 1 && args.Length <= 2 && args[0] == "new" && (args.Length == 1 || int.TryParse(args[1], out iId)))
+                return new frmNewCorrespondence(ref oTools) { DocGenKey = iId };
+            if (args.Length == 2 && args[0] == "open" && int.TryParse(args[1], out iId))
+                return new frmNewCorrespondence(ref oTools) { DocumentID = iId };
             if (args.Length == 2 && args[0] == "preview" && int.TryParse(args[1], out iId))
             {
                 DataSet oDs = null;

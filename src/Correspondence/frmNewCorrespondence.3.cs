@@ -383,9 +383,9 @@ namespace Correspondence
                             foreach (DataRow dr in dtMANDATORY_NON_CUSTOM.Rows)
                             {
                                 if (strFilter.Length < 1)
-                                    strFilter = "FIELD_NAME = N'" + dr["FIELD_NAME"].ToString() + "'";
+                                    strFilter = "FIELD_NAME = '" + dr["FIELD_NAME"].ToString() + "'";
                                 else
-                                    strFilter = strFilter + " OR FIELD_NAME = N'" + dr["FIELD_NAME"].ToString() + "'";
+                                    strFilter = strFilter + " OR FIELD_NAME = '" + dr["FIELD_NAME"].ToString() + "'";
                             }
                             if (strFilter.Length > 0)
                             {

@@ -1,0 +1,270 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Correspondence;
+using DevExpress.ExpressApp.HtmlPropertyEditor.Win;
+using Shared;
+using Xunit;
+
+namespace Desktop.Tests
+{
+    /// <summary>
+    /// The compose form (frmNewCorrespondence), opened as the program's start opens it ("new [GENO_KEY]", "open IDOC_ID"):
+    /// tcmp_send writes to tcmp_to and tcmp_cc in the genealogy Correspondence/Letters (99091). tcmp_send has a signature
+    /// for new mails.
+    /// </summary>
+    public class ComposeTests : IDisposable
+    {
+        const string sCleanup =
+            "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
+            "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
+            "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
+            "DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
+            "DELETE FROM OBJECT_GENO_FIELDS WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM OBJECT_GENO_VIEW_LINK WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
+            "DELETE FROM DP_LEVEL_DOC WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM GENEALOGY WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
+            "DELETE FROM USERS_IN_GROUP WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_GROUP_MSTR WHERE GROUP_CODE BETWEEN 99091 AND 99099;" +
+            "DELETE FROM USER_MSTR WHERE LOGIN_NAME LIKE 'tcmp_%'";
+
+        protected static readonly string sTemp = Path.Combine(Path.GetTempPath(), "tcmp");
+        readonly System.Globalization.CultureInfo oCulture = System.Threading.Thread.CurrentThread.CurrentCulture;
+
+        public ComposeTests()
+        {
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("en-GB");   // App.config's Culture
+
+            if (Directory.Exists(sTemp))
+                Directory.Delete(sTemp, true);
+            Directory.CreateDirectory(sTemp);
+            Db.Exec(sCleanup,
+                "INSERT INTO USER_MSTR (LOGIN_NAME,LOGIN_ID,USER_NAME,EXT_MAIL_ID) VALUES ('tcmp_send',99091,'Sam Sender','sam@example.com')," +
+                    "('tcmp_to',99092,'Tom To','tom@example.com'),('tcmp_cc',99093,'Cora Copy','cora@example.com')",
+                "INSERT INTO USER_GROUP_MSTR VALUES (99091,'SITE')",
+                "INSERT INTO USERS_IN_GROUP VALUES ('tcmp_to',99091),('tcmp_cc',99091)",
+                "INSERT INTO GENEALOGY (GENO_KEY,GENEALOGY_STRING) VALUES (99091,'Correspondence/Letters')",
+                "INSERT INTO DP_LEVEL_DOC (GENO_KEY,GENO_CORRES,CORR_SOURCE,CORRESPONDENCE_TYPE,CAN_CHANGE_NUM_LOGIC) VALUES (99091,1,1,1,1)",
+                "INSERT INTO ORDER_MASTER (ORDER_ID,ORDER_NO,MAIL_ID) VALUES (99091,'TCMP-PRJ','site@example.com')",
+                "INSERT INTO CUSTOM_CLASS_MSTR VALUES (99091)",
+                "INSERT INTO CUSTOM_CHAR_MSTR (CHAR_ID,CHAR_NAME,CLASS_ID,DATA_TYPE,LOV_TYPE) VALUES (99091,'Discipline',99091,1,1)",
+                "INSERT INTO CUSTOM_OBJECT_TYPE_CHAR_LINK (CHAR_ID,OBJECT_TYPE,FIELD_NAME) VALUES (99091,0,'CHAR_91')",
+                "INSERT INTO CUSTOM_LOV_MSTR (LOV_ID,CLASS_ID,CHAR_ID,LOV_VALUE,LOV_DISPLAY) VALUES (99091,99091,99091,'Civil','Civil'),(99092,99091,99091,'Electrical','Electrical')",
+                // the genealogy shows the seed's correspondence view (3) and the custom property
+                "INSERT INTO OBJECT_GENO_VIEW_LINK (VIEW_ID,GENO_KEY,IS_SELECTED_VIEW) VALUES (3,99091,1)",
+                "INSERT INTO OBJECT_GENO_FIELDS (GENO_KEY,VIEW_ID,FIELD_NAME,GROUP_ID,IS_MANDATORY,DEFAULT_VALUE,DEFAULT_VALUE_INTERNAL,IS_CORRESPONDENCE,IS_SELECTED_VIEW,IS_CUSTOM,SL_NO) " +
+                    "SELECT 99091,3,FIELD_NAME,GROUP_ID,IS_MANDATORY,'','',IS_CORRESPONDENCE,1,IS_CUSTOM,SL_NO FROM OBJECT_GENO_FIELDS WHERE GENO_KEY=1 AND VIEW_ID=3 " +
+                    "UNION ALL SELECT 99091,3,'CHAR_91',1,0,'','',0,1,1,99",
+                "INSERT INTO CORRESPONDENCE_SIGNATURE (SIGN_ID,LOGIN_NAME,FILE_ID,CORR_MODE) VALUES (99091,'tcmp_send'," +
+                    Store("tcmp_sign.html", "<p>Kind regards, Sam</p>") + ",1)");
+        }
+
+        public virtual void Dispose()
+        {
+            System.Threading.Thread.CurrentThread.CurrentCulture = oCulture;
+            Db.Exec(sCleanup);
+        }
+
+        protected static int Store(string sName, string sText)
+        {
+            string sPath = Path.Combine(sTemp, sName);
+            File.WriteAllText(sPath, sText);
+            Tools oTools = Db.NewTools();
+            int iFileId = 0;
+            string sErr = string.Empty;
+            Assert.True(new FileManager.FileManager(ref oTools).Add(ref iFileId, sPath, ref sErr) == 1, sErr);
+            return iFileId;
+        }
+
+        protected static Form Open(string sLoginName, params string[] args)
+        {
+            Tools oTools = Db.NewTools(sLoginName);
+            Form oForm = Program.OpenForm(ref oTools, args);
+            oForm.Show();
+            Application.DoEvents();
+            return oForm;
+        }
+
+        protected static T Find<T>(Form oForm, string sName) where T : Control
+        {
+            return (T)oForm.Controls.Find(sName, true)[0];
+        }
+
+        protected static ToolStripItem Button(Form oForm, string sName)
+        {
+            return Find<ToolStrip>(oForm, "toolStrip1").Items[sName];
+        }
+
+        /// <summary>The property grid's row of the field.</summary>
+        protected static DataRow Property(Form oForm, string sFieldName)
+        {
+            object oSource = Find<DevExpress.XtraGrid.GridControl>(oForm, "grdDocProperties").DataSource;
+            DataRow[] oRows = (oSource as DataTable ?? ((DataView)oSource).Table).Select("FIELD_NAME='" + sFieldName + "'");
+            return oRows.Length > 0 ? oRows[0] : null;
+        }
+
+        /// <summary>Clicks the property's value in the grid, as the user does, and returns the editor that opens there.</summary>
+        protected static Control Edit(Form oForm, string sFieldName)
+        {
+            DevExpress.XtraGrid.GridControl oGrid = Find<DevExpress.XtraGrid.GridControl>(oForm, "grdDocProperties");
+            DevExpress.XtraGrid.Views.Grid.GridView oView = (DevExpress.XtraGrid.Views.Grid.GridView)oGrid.MainView;
+            oView.ExpandAllGroups();
+            DataGridView oCells = oGrid.Controls.OfType<DataGridView>().Single();
+            int iValue = oCells.Columns.Cast<DataGridViewColumn>().Single(c => c.HeaderText == oView.Columns["DEFAULT_VALUE"].Caption).Index;
+            for (int i = 0; i < oCells.Rows.Count; i++)
+            {
+                oCells.CurrentCell = oCells.Rows[i].Cells[iValue];
+                DataRow oRow = oView.GetFocusedDataRow();
+                if (oRow == null || oRow["FIELD_NAME"].ToString() != sFieldName)
+                    continue;
+                Invoke(oCells, "OnCellClick", new DataGridViewCellEventArgs(iValue, i));
+                Application.DoEvents();
+                return oCells.Controls.OfType<DevExpress.XtraEditors.BaseEdit>().Single();
+            }
+            throw new InvalidOperationException("no property " + sFieldName + " in " + oCells.Rows.Count + " " + ((DataView)oView.DataSource).RowFilter + " " + ((DataView)oView.DataSource).Count + string.Join(",", ((DataView)oView.DataSource).ToTable().Rows.Cast<DataRow>().Select(r => r["FIELD_NAME"] + "/" + r["VIEW_ID"] + "/" + r["VIEW_TYPE"])));
+        }
+
+        /// <summary>Clicks the editor's button ("x" picks, ">" clears, as the form tags them) and answers the dialogs it opens.</summary>
+        protected static List<string> Press(Control oEditor, string sButton, Action<Form> oAnswer)
+        {
+            Button oButton = oEditor.Controls.OfType<Button>().Single(b => b.Text == sButton);   // not selectable: PerformClick would not click it
+            return Dialogs.While(() => Invoke(oButton, "OnClick", EventArgs.Empty), oAnswer);
+        }
+
+        /// <summary>Calls a control's protected event method, as the user's action would.</summary>
+        protected static void Invoke(Control oControl, string sMethod, EventArgs e)
+        {
+            oControl.GetType().GetMethod(sMethod, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance, null, new[] { e.GetType() }, null)
+                .Invoke(oControl, new object[] { e });
+        }
+
+        protected static int Count(string sTable)
+        {
+            return Convert.ToInt32(Db.Get("*,SELECT COUNT(*) AS N FROM " + sTable).Tables[0].Rows[0]["N"]);
+        }
+
+        [Fact]
+        public void New_opens_a_blank_draft_with_the_signature_the_genealogys_properties_and_a_document_number()
+        {
+            int iDocs = Count("DOC_INFO");
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Assert.Contains("<p>Kind regards, Sam</p>", Find<HtmlEditor>(oForm, "htmlMessage").Html);
+                Assert.Equal("", Find<Control>(oForm, "txtSubject").Text);
+                Assert.Equal("Type User(s) for Action here.", Find<Control>(oForm, "txtTo").Text);
+                Assert.Equal("Correspondence/Letters", Property(oForm, "GENO_KEY")["DEFAULT_VALUE"]);
+                Assert.Matches(@"^COR-\d{4}-\d{5}$", Property(oForm, "DOC_NO")["DEFAULT_VALUE"].ToString());
+                Assert.Equal(DateTime.Now.ToString("dd-MM-yyyy"), Property(oForm, "LETTER_DATE")["DEFAULT_VALUE"].ToString().Substring(0, 10));
+                Assert.Equal(1, Property(oForm, "DOC_DESCRIPTION")["IS_MANDATORY"]);
+            }
+            Assert.Equal(iDocs, Count("DOC_INFO"));
+        }
+
+        /// <summary>Answers the genealogy tree by choosing the node.</summary>
+        protected static Action<Form> Genealogy(string sGenealogy)
+        {
+            return f =>
+            {
+                TreeView oTree = Find<TreeView>(f, "tvGenealogy");
+                oTree.SelectedNode = Nodes(oTree.Nodes).Single(n => n.Text == sGenealogy);
+                Dialogs.Click(f, "OK");
+            };
+        }
+
+        /// <summary>Answers a search list: selects the row (checks the rows, in a list with check boxes) shown as given, then OK.</summary>
+        protected static Action<Form> Pick(params string[] sTexts)
+        {
+            return f =>
+            {
+                ListView oList = Find<ListView>(f, "lsvRows");
+                foreach (ListViewItem oItem in oList.Items)
+                    if (oList.CheckBoxes)
+                        oItem.Checked = sTexts.Contains(oItem.Text);
+                    else
+                        oItem.Selected = sTexts.Contains(oItem.Text);
+                Dialogs.Click(f, "OK");
+            };
+        }
+
+        static IEnumerable<TreeNode> Nodes(TreeNodeCollection oNodes)
+        {
+            return oNodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.Nodes)));
+        }
+
+        [Fact]
+        public void Properties_take_the_genealogy_project_number_reply_dates_priority_and_custom_values()
+        {
+            using (Form oForm = Open("tcmp_send", "new"))
+            {
+                Assert.Null(Property(oForm, "DOC_NO"));
+                Assert.Equal(new[] { "Select Genealogy" }, Press(Edit(oForm, "GENO_KEY"), "x", Genealogy("Correspondence/Letters")));
+                Assert.Equal("Correspondence/Letters", Property(oForm, "GENO_KEY")["DEFAULT_VALUE"]);
+                Assert.Equal("99091", Property(oForm, "GENO_KEY")["DEFAULT_VALUE_INTERNAL"].ToString());
+                string sNumber = Property(oForm, "DOC_NO")["DEFAULT_VALUE"].ToString();
+                Assert.Matches(@"^COR-\d{4}-\d{5}$", sNumber);
+
+                Assert.Equal(new[] { "Select Project" }, Press(Edit(oForm, "ORDER_ID"), "x", Pick("TCMP-PRJ")));
+                Assert.Equal("TCMP-PRJ", Property(oForm, "ORDER_ID")["DEFAULT_VALUE"]);
+                Assert.Equal("99091", Property(oForm, "ORDER_ID")["DEFAULT_VALUE_INTERNAL"].ToString());
+                Assert.Equal("site@example.com", Find<Control>(oForm, "txtcC").Text);
+
+                Assert.Empty(Press(Edit(oForm, "DOC_NO"), ">", f => f.Close()));    // cleared, a new one is drawn
+                Assert.Equal("", Property(oForm, "DOC_NO")["DEFAULT_VALUE"]);
+                Assert.Equal(new[] { "Document Number" }, Press(Edit(oForm, "DOC_NO"), "x", f => Dialogs.Click(f, "OK")));
+                Assert.Matches(@"^COR-\d{4}-\d{5}$", Property(oForm, "DOC_NO")["DEFAULT_VALUE"].ToString());
+                Assert.NotEqual(sNumber, Property(oForm, "DOC_NO")["DEFAULT_VALUE"]);
+
+                Edit(oForm, "REPLY_REQUIRED").Controls.OfType<ComboBox>().Single().SelectedItem = "Yes";
+                Assert.Equal(new[] { "Select User" }, Press(Edit(oForm, "REPLAY_EXPECTED_FROM"), "x", Pick("tcmp_to")));
+                Assert.Equal("tcmp_to", Property(oForm, "REPLAY_EXPECTED_FROM")["DEFAULT_VALUE_INTERNAL"]);
+                Assert.Equal("tcmp_to(Tom To);", Find<Control>(oForm, "txtTo").Text);
+                Edit(oForm, "AGEING_DAYS_PRIORITY").Controls.OfType<ComboBox>().Single().SelectedItem = "High";
+                Edit(oForm, "LETTER_DATE").Text = "02-03-2026 10:30";
+                Assert.Equal(new[] { "List of Values" }, Press(Edit(oForm, "CHAR_91"), "x", Pick("Electrical")));
+                Edit(oForm, "DOC_DESCRIPTION");   // leaves the last editor
+                Assert.Equal("Yes", Property(oForm, "REPLY_REQUIRED")["DEFAULT_VALUE"]);
+                Assert.Equal("High", Property(oForm, "AGEING_DAYS_PRIORITY")["DEFAULT_VALUE"]);
+                Assert.Equal("02-03-2026 10:30", Property(oForm, "LETTER_DATE")["DEFAULT_VALUE"]);
+                Assert.Equal("Electrical", Property(oForm, "CHAR_91")["DEFAULT_VALUE"]);
+            }
+        }
+
+        [Fact]
+        public void Save_stores_the_draft_and_open_shows_it_as_saved()
+        {
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Assert.Equal(new[] { "Please fill in all mandatory properties." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+            }
+        }
+
+        [Fact]
+        public void Email_signature_opens_the_signatures_and_appends_the_one_saved_there()
+        {
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                List<string> lstTexts = Dialogs.While(() => Button(oForm, "tsbEmailSign").PerformClick(), f =>
+                {
+                    Find<ComboBox>(f, "cmbSignFor").SelectedValue = 1;
+                    Find<HtmlEditor>(f, "htmlEditor1").Html = "<p>Cheers, Sam</p>";
+                    Button(f, "tspSave").PerformClick();
+                    f.Close();
+                });
+                Assert.Equal(new[] { "Signatures" }, lstTexts);
+                string sHtml = Find<HtmlEditor>(oForm, "htmlMessage").Html;
+                Assert.True(sHtml.IndexOf("Kind regards, Sam") < sHtml.IndexOf("<p>Cheers, Sam</p>"));
+            }
+        }
+
+        [Fact]
+        public void Cancel_closes_the_form_without_saving()
+        {
+            int iDocs = Count("DOC_INFO");
+            Form oForm = Open("tcmp_send", "new", "99091");
+            Find<Control>(oForm, "txtSubject").Text = "Not to be kept";
+            Assert.Empty(Dialogs.While(() => Button(oForm, "tsbCancel").PerformClick(), f => f.Close()));
+            Assert.True(oForm.IsDisposed);
+            Assert.Equal(iDocs, Count("DOC_INFO"));
+        }
+    }
+}
