@@ -160,6 +160,56 @@ namespace Desktop.Tests
             Assert.Equal(iDocs, Count("DOC_INFO"));
         }
 
+        /// <summary>Types into the recipient box at its end, a key at a time, as the user does.</summary>
+        protected static void Type(Control oBox, string sText)
+        {
+            foreach (char c in sText)
+            {
+                oBox.Text += c;
+                ((RichTextBox)oBox).SelectionStart = oBox.Text.Length;
+                Invoke(oBox, "OnKeyUp", new KeyEventArgs(Keys.A));
+            }
+        }
+
+        protected static void Press(Control oBox, Keys eKey)
+        {
+            Invoke(oBox, "OnKeyDown", new KeyEventArgs(eKey));
+            Invoke(oBox, "OnKeyUp", new KeyEventArgs(eKey));
+        }
+
+        [Fact]
+        public void To_and_Cc_take_logins_groups_and_addresses_typed_or_picked_and_refuse_an_unknown_login()
+        {
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Control txtTo = Find<Control>(oForm, "txtTo"), txtcC = Find<Control>(oForm, "txtcC");
+                Invoke(txtTo, "OnEnter", EventArgs.Empty);
+                Assert.Equal("", txtTo.Text);
+                Type(txtTo, "tcmp_t");
+                ListBox oList = (ListBox)oForm.Controls.Find("lstSuggestion", true)[0];
+                Assert.Equal(new[] { "tcmp_to(Tom To)" }, oList.Items.Cast<string>());
+                Press(txtTo, Keys.Return);
+                Type(txtTo, "+sit");
+                Assert.Equal(new[] { "+SITE", "tcmp_cc(Cora Copy)", "tcmp_to(Tom To)" }, oList.Items.Cast<string>().OrderBy(s => s));
+                Press(txtTo, Keys.OemSemicolon);
+                Type(txtTo, "ext@example.org;");
+                Assert.Equal("tcmp_to(Tom To);+SITE;ext@example.org;", txtTo.Text);
+                Invoke(txtTo, "OnValidating", new System.ComponentModel.CancelEventArgs());
+                Assert.Equal("Yes", Property(oForm, "REPLY_REQUIRED")["DEFAULT_VALUE"]);   // the first To entry is asked to reply
+
+                // the To button lists the users, the typed ones checked; the groups and addresses stay
+                Assert.Equal(new[] { "Select Users" }, Dialogs.While(() => Find<Button>(oForm, "btnTo").PerformClick(), Pick("tcmp_to", "tcmp_send")));
+                Assert.Equal("tcmp_to(Tom To);tcmp_send(Sam Sender);ext@example.org;+SITE", txtTo.Text);
+                Assert.Equal(new[] { "Select Users" }, Dialogs.While(() => Find<Button>(oForm, "btnCc").PerformClick(), Pick("tcmp_cc")));
+                Assert.Equal("tcmp_cc(Cora Copy)", txtcC.Text);
+
+                txtcC.Text = "tcmp_cc(Cora Copy);nobody";
+                Find<Control>(oForm, "txtSubject").Text = "Site visit";
+                Assert.Equal(new[] { "These users or e-mail addresses are not valid: nobody" },
+                             Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
+            }
+        }
+
         /// <summary>Answers the genealogy tree by choosing the node.</summary>
         protected static Action<Form> Genealogy(string sGenealogy)
         {
