@@ -274,6 +274,7 @@ namespace Desktop.Tests
                 Edit(oForm, "DOC_DESCRIPTION");   // leaves the last editor
                 Assert.Equal("Yes", Property(oForm, "REPLY_REQUIRED")["DEFAULT_VALUE"]);
                 Assert.Equal("High", Property(oForm, "AGEING_DAYS_PRIORITY")["DEFAULT_VALUE"]);
+                Assert.Equal(DateTime.Today.AddDays(2).ToString("dd-MM-yyyy") + " 18:00", Property(oForm, "EXPECTED_REPLY_RECEIPT_DATE")["DEFAULT_VALUE"]);   // high: 2 days
                 Assert.Equal("02-03-2026 10:30", Property(oForm, "LETTER_DATE")["DEFAULT_VALUE"]);
                 Assert.Equal("Electrical", Property(oForm, "CHAR_91")["DEFAULT_VALUE"]);
             }

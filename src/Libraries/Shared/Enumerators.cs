@@ -3,9 +3,27 @@ namespace Shared
     /// <summary>The enumerations of the correspondence module's own forms (reached through "using Shared;").</summary>
     public class Enumerators
     {
-        /// <summary>Reply priority of a correspondence: the P0..P3 settings (0-3) and the names the
-        /// property grid offers.</summary>
-        public enum eAgeingDaysPriority { P0, P1, P2, P3, Normal, Medium, High }
+        /// <summary>Reply priority of a correspondence, by its text in the property grid (the AGEING_DAYS_PRIORITY value that
+        /// the compose form reads back as setting 1 High, 2 Medium, 3 Low): the settings P0..P3 (0 = none, Normal) and the
+        /// names the grid offers.</summary>
+        public sealed class eAgeingDaysPriority
+        {
+            readonly string sText;
+
+            eAgeingDaysPriority(string sText)
+            {
+                this.sText = sText;
+            }
+
+            public static readonly eAgeingDaysPriority P0 = new eAgeingDaysPriority("Normal"), P1 = new eAgeingDaysPriority("High"),
+                                                       P2 = new eAgeingDaysPriority("Medium"), P3 = new eAgeingDaysPriority("Low"),
+                                                       Normal = P0, Medium = P2, High = P1;
+
+            public override string ToString()
+            {
+                return sText;
+            }
+        }
 
         /// <summary>What a dropped or chosen attachment is.</summary>
         public enum AddFileType { File, Folder }

@@ -52,8 +52,12 @@ namespace Shared
 
         public class Document
         {
-            /// <summary>AGEING_DAYS_PRIORITY settings 1, 2, 3.</summary>
-            public enum AgeingDaysPriority { P = 1, Q = 2, R = 3 }
+            /// <summary>AGEING_DAYS_PRIORITY settings 1, 2, 3 as the property grid shows them (High, Medium, Low).</summary>
+            public sealed class AgeingDaysPriority
+            {
+                public static readonly Enumerators.eAgeingDaysPriority P = Enumerators.eAgeingDaysPriority.P1, Q = Enumerators.eAgeingDaysPriority.P2,
+                                                                       R = Enumerators.eAgeingDaysPriority.P3;
+            }
             public enum DocumentProperties { All, Relationship_Structure, NotForm_DocumentReferences, CorrRecepients, ID, ASSO_ATTACHMENT, DOC_REFERENCES }
             public enum ObjectType { DOCUMENT = 0, DOCUMENT_PROPERTIES_VALUES = 10 }
             public enum Operations { AddDocument, COPY_DOCUMENT, COPYOUT, CopyNative, Copy, Delete, RELEASE_DOC, RemoveAll }
