@@ -19,6 +19,7 @@ namespace Desktop.Tests
     public class ComposeTests : IDisposable
     {
         const string sCleanup =
+            "DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
             "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
@@ -286,6 +287,23 @@ namespace Desktop.Tests
             using (Form oForm = Open("tcmp_send", "new", "99091"))
             {
                 Assert.Equal(new[] { "Please fill in all mandatory properties." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+            }
+        }
+
+        [Fact]
+        public void A_body_template_replaces_the_body_and_keeps_the_signature()
+        {
+            Db.Exec("INSERT INTO CORR_TEMPLATE_MSTR (TEMPLATE_ID,TEMPLATE_NAME,EXT_FILE_ID,GENO_KEY) VALUES (99091,'Site letter'," +
+                    Store("tcmp_template.html", "<p>Dear colleagues,</p><p>the site opens on Monday.</p>") + ",99091)");
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                ComboBox oTemplates = Find<ComboBox>(oForm, "cmbTemplates");
+                Assert.Equal(new[] { "", "Site letter" }, oTemplates.Items.Cast<DataRowView>().Select(r => r["TEMPLATE_NAME"].ToString()));
+                Find<HtmlEditor>(oForm, "htmlMessage").Html = "<p>typed before</p>";
+                oTemplates.SelectedIndex = 1;
+                string sHtml = Find<HtmlEditor>(oForm, "htmlMessage").Html;
+                Assert.DoesNotContain("typed before", sHtml);
+                Assert.Matches("<p>the site opens on Monday.</p>.*<p>Kind regards, Sam</p>", sHtml);
             }
         }
 
