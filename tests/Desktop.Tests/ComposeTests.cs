@@ -21,6 +21,7 @@ namespace Desktop.Tests
         const string sCleanup =
             "DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
+            "DELETE FROM DOC_INFO WHERE IDOC_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
             "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
             "DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
@@ -39,14 +40,15 @@ namespace Desktop.Tests
             if (Directory.Exists(sTemp))
                 Directory.Delete(sTemp, true);
             Directory.CreateDirectory(sTemp);
-            Db.Exec(sCleanup,
-                "INSERT INTO USER_MSTR (LOGIN_NAME,LOGIN_ID,USER_NAME,EXT_MAIL_ID) VALUES ('tcmp_send',99091,'Sam Sender','sam@example.com')," +
+            Db.Exec(sCleanup);
+            Db.Exec(                "INSERT INTO USER_MSTR (LOGIN_NAME,LOGIN_ID,USER_NAME,EXT_MAIL_ID) VALUES ('tcmp_send',99091,'Sam Sender','sam@example.com')," +
                     "('tcmp_to',99092,'Tom To','tom@example.com'),('tcmp_cc',99093,'Cora Copy','cora@example.com')",
                 "INSERT INTO USER_GROUP_MSTR VALUES (99091,'SITE')",
                 "INSERT INTO USERS_IN_GROUP VALUES ('tcmp_to',99091),('tcmp_cc',99091)",
                 "INSERT INTO GENEALOGY (GENO_KEY,GENEALOGY_STRING) VALUES (99091,'Correspondence/Letters')",
                 "INSERT INTO DP_LEVEL_DOC (GENO_KEY,GENO_CORRES,CORR_SOURCE,CORRESPONDENCE_TYPE,CAN_CHANGE_NUM_LOGIC) VALUES (99091,1,1,1,1)",
                 "INSERT INTO ORDER_MASTER (ORDER_ID,ORDER_NO,MAIL_ID) VALUES (99091,'TCMP-PRJ','site@example.com')",
+                "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,FILE_ID) VALUES (99091,'TCMP-DOC-1','Drawing list'," + Store("tcmp_drawings.txt", "Drawing list rev B") + ")",
                 "INSERT INTO CUSTOM_CLASS_MSTR VALUES (99091)",
                 "INSERT INTO CUSTOM_CHAR_MSTR (CHAR_ID,CHAR_NAME,CLASS_ID,DATA_TYPE,LOV_TYPE) VALUES (99091,'Discipline',99091,1,1)",
                 "INSERT INTO CUSTOM_OBJECT_TYPE_CHAR_LINK (CHAR_ID,OBJECT_TYPE,FIELD_NAME) VALUES (99091,0,'CHAR_91')",
@@ -304,6 +306,47 @@ namespace Desktop.Tests
                 string sHtml = Find<HtmlEditor>(oForm, "htmlMessage").Html;
                 Assert.DoesNotContain("typed before", sHtml);
                 Assert.Matches("<p>the site opens on Monday.</p>.*<p>Kind regards, Sam</p>", sHtml);
+            }
+        }
+
+        /// <summary>Answers the file dialog with the path (typed into its file name box, above the file type box).</summary>
+        protected static Action<Form> OpenFile(string sPath)
+        {
+            return f =>
+            {
+                f.Controls.OfType<ComboBox>().Where(c => c.GetType() == typeof(ComboBox)).OrderBy(c => c.Top).First().Text = sPath;
+                Dialogs.Click(f, "Open");
+            };
+        }
+
+        protected static ToolStripItem Attach(Form oForm, string sName)
+        {
+            return ((ToolStripSplitButton)Button(oForm, "tsmsbNewItems")).DropDownItems[sName];
+        }
+
+        protected static string[] Attachments(Form oForm)
+        {
+            return Find<ListView>(oForm, "lsvAttachment").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray();
+        }
+
+        [Fact]
+        public void Attach_takes_files_from_disk_and_stored_documents_and_refuses_restricted_types_and_large_files()
+        {
+            string sReport = Path.Combine(sTemp, "tcmp_report.txt"), sTool = Path.Combine(sTemp, "tcmp_tool.exe"), sLarge = Path.Combine(sTemp, "tcmp_large.pdf");
+            File.WriteAllText(sReport, "Site report, week 11");
+            File.WriteAllText(sTool, "MZ");
+            using (FileStream oLarge = File.Create(sLarge))
+                oLarge.SetLength(26L * 1024 * 1024);   // more than the 25 MB of the seed
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Assert.Equal(new[] { "Select File" }, Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), OpenFile(sReport)));
+                Assert.Equal(new[] { "Select File", "Files of this type may not be attached." },
+                             Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), f => { if (f.Text == "Select File") OpenFile(sTool)(f); else Dialogs.Click(f, "OK"); }));
+                Assert.Equal(new[] { "Select File", "The file is larger than the 25 MB that may be attached." },
+                             Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), f => { if (f.Text == "Select File") OpenFile(sLarge)(f); else Dialogs.Click(f, "OK"); }));
+                Assert.Equal(new[] { "Select Documents" }, Dialogs.While(() => Attach(oForm, "tsmsbWrenchDocument").PerformClick(), Pick("TCMP-DOC-1")));
+                Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1" }, Attachments(oForm));
+                Assert.Equal(new[] { "Please save the correspondence" }, Dialogs.While(() => Attach(oForm, "tsmbNewDocument").PerformClick(), f => Dialogs.Click(f, "OK")));
             }
         }
 
