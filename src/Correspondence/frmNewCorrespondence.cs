@@ -40,7 +40,7 @@ namespace Correspondence
         private Utilities.MailTools oMailTools;
         private int iRet;
         private int iNumTemplate;
-        private string sErr;
+        private string sErr = string.Empty;
         private string sToLoginNames;
         private string sCcLoginNames;
         private string sTempDocNo;

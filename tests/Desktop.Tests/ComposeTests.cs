@@ -19,6 +19,11 @@ namespace Desktop.Tests
     public class ComposeTests : IDisposable
     {
         const string sCleanup =
+            "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID IN (SELECT CORR_ID FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%');" +
+            "DELETE FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID IN (SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%');" +
+            "DELETE FROM DOC_REF_DOC WHERE IDOC_ID IN (SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%');" +
+            "DELETE FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%';" +
+            "DELETE FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%';" +
             "DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
             "DELETE FROM DOC_INFO WHERE IDOC_ID BETWEEN 99091 AND 99099;" +
@@ -348,6 +353,49 @@ namespace Desktop.Tests
                 Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1" }, Attachments(oForm));
                 Assert.Equal(new[] { "Please save the correspondence" }, Dialogs.While(() => Attach(oForm, "tsmbNewDocument").PerformClick(), f => Dialogs.Click(f, "OK")));
             }
+        }
+
+        /// <summary>The compose form's temp folder (below the program's folder, with "\" paths).</summary>
+        protected static string TempFolder(string sLoginName)
+        {
+            return Path.Combine(Application.StartupPath, "WRENCH TEMP", sLoginName + "_Correspondence");
+        }
+
+        /// <summary>Selects the attachment and presses the key on the list, as the user does.</summary>
+        protected static List<string> Key(Form oForm, string sAttachment, Keys eKey, Action<Form> oAnswer)
+        {
+            ListView oList = Find<ListView>(oForm, "lsvAttachment");
+            foreach (ListViewItem oItem in oList.Items)
+                oItem.Selected = oItem.Text == sAttachment;
+            return Dialogs.While(() => Invoke(oList, "OnKeyDown", new KeyEventArgs(eKey)), oAnswer);
+        }
+
+        [Fact]
+        public void A_saved_attachment_opens_and_removing_one_deletes_or_detaches_it()
+        {
+            int iBody = Store("tcmp_CORR-5.html", "<p>Please see the attached report.</p>"), iReport = Store("tcmp_report.txt", "Site report, week 11");
+            Db.Exec("INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY) VALUES (99095,'TCMP-CORR-5','Site visit',99091," + iBody + ",'tcmp_send')",
+                    "INSERT INTO DOC_CORRESPONDENCE (CORR_ID,IDOC_ID,MAIL_FROM,MAIL_TO,MAIL_SUBJECT,CORR_MODE) VALUES (99095,99095,'tcmp_send','tcmp_to;','Site visit',1)",
+                    "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99095,0,'tcmp_to')",
+                    "INSERT INTO DOC_INFO_ASSO (DOC_ID_ASSO,FILE_ID,LINK_OBJECT_ID,ASSOCIATION_TYPE) VALUES (99095," + iReport + ",99095,1)",
+                    "INSERT INTO DOC_REF_DOC (IDOC_ID,REF_IDOC_ID,REF_INT_REV_NO,REF_VERSION_NO) VALUES (99095,99091,0,0)");
+            string sNote = Path.Combine(sTemp, "tcmp_note.txt");
+            File.WriteAllText(sNote, "not to be kept");
+            using (Form oForm = Open("tcmp_send", "open", "99095"))
+            {
+                Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1" }, Attachments(oForm));
+                Assert.Equal(new[] { "Site report, week 11" }, PreviewTests.Opened(() => Assert.Empty(Key(oForm, "tcmp_report.txt", Keys.Enter, f => f.Close()))));
+                Assert.Equal("Site report, week 11", File.ReadAllText(Path.Combine(TempFolder("tcmp_send"), "Attachments", "tcmp_report.txt")));
+
+                Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), OpenFile(sNote));
+                Assert.Empty(Key(oForm, "tcmp_note.txt", Keys.Delete, f => f.Close()));   // not saved: gone without a question
+                Assert.Equal(new[] { "Do you want to delete this attachment?" }, Key(oForm, "tcmp_report.txt", Keys.Delete, f => Dialogs.Click(f, "Yes")));
+                Assert.Equal(new[] { "Correspondence" }, Key(oForm, "TCMP-DOC-1", Keys.Delete, f => Dialogs.Click(f, "Detach")));
+                Assert.Empty(Attachments(oForm));
+            }
+            Assert.Equal(0, Count("DOC_INFO_ASSO WHERE LINK_OBJECT_ID = 99095"));
+            Assert.Equal(0, Count("DOC_REF_DOC WHERE IDOC_ID = 99095"));
+            Assert.Equal(1, Count("DOC_INFO WHERE IDOC_ID = 99091"));   // detached, not deleted
         }
 
         [Fact]

@@ -56,7 +56,7 @@ namespace Desktop.Tests
         /// Runs oAction with the desktop's opener (xdg-open) set, for text files, to a program that lists the files it
         /// is given; returns the contents of the files opened.
         /// </summary>
-        static List<string> Opened(Action oAction)
+        internal static List<string> Opened(Action oAction)
         {
             string sXdg = Path.Combine(sTemp, "xdg"), sList = Path.Combine(sTemp, "opened");
             Directory.CreateDirectory(Path.Combine(sXdg, "applications"));

@@ -33,7 +33,9 @@ namespace Shared
 
         public enum BusinessLogics { UPDATE_OBJECT = 2 }
 
-        public enum DocAssociation { Attachment = 1, Wrench = 2 }
+        /// <summary>How a file belongs to a document: attached (DOC_INFO_ASSO.ASSOCIATION_TYPE), or a stored document it refers
+        /// to (13, as the compose form marks its references).</summary>
+        public enum DocAssociation { Attachment = 1, Wrench = 13 }
 
         public enum GroupType { To = 1 }
 
