@@ -182,7 +182,7 @@ namespace Correspondence
                             }
                         }
                         if (sFieldName == "CORRESPONDENCE_REF_NO")
-                            sCORRESPONDENCEREFNUMBER = sDOCNUMBER;
+                            sCORRESPONDENCEREFNUMBER = drPropertyItem["DEFAULT_VALUE"].ToString();
                     }
                 }
                 else
@@ -268,7 +268,7 @@ namespace Correspondence
 
                         }
                         if (sFieldName == "CORRESPONDENCE_REF_NO")
-                            sCORRESPONDENCEREFNUMBER = sDOCNUMBER;
+                            sCORRESPONDENCEREFNUMBER = drPropertyItem["DEFAULT_VALUE"].ToString();
                       
                     }
                 }

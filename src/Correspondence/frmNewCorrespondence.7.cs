@@ -339,6 +339,7 @@ namespace Correspondence
                         }
                     }
                 }                           
+                oDsDocumentSchema = oDsNucleus_DocumentSchema;
                 if (oDsNucleus_DocumentSchema != null && oDsNucleus_DocumentSchema.Tables.Contains("ADDITIONAL_VALUES"))
                 {
                     int iOutCorrId = 0;

@@ -18,15 +18,23 @@ namespace Desktop.Tests
     /// </summary>
     public class ComposeTests : IDisposable
     {
-        const string sCleanup =
-            "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID IN (SELECT CORR_ID FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%');" +
-            "DELETE FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID IN (SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%');" +
-            "DELETE FROM DOC_REF_DOC WHERE IDOC_ID IN (SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%');" +
-            "DELETE FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%';" +
-            "DELETE FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%';" +
-            "DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
+        // the rows of tcmp_send's correspondence and documents, and of the mails they sent
+        const string sDocs = "SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%'";
+        const string sCorrs = "SELECT CORR_ID FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%'";
+        const string sMails = "SELECT MAIL_ID FROM MAIL_QUEUE WHERE MAIL_FROM LIKE 'tcmp_%'";
+        static readonly string sCleanup =
+            "DELETE FROM CORRESPONDENCE_LINK WHERE PARENT_CORR_ID IN (" + sCorrs + ") OR REPLY_CORR_ID IN (" + sCorrs + ");" +
+            "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID IN (" + sCorrs + "); DELETE FROM DOC_CORRESPONDENCE WHERE MAIL_FROM LIKE 'tcmp_%';" +
+            "DELETE FROM MAIL_QUEUE_RECIPIENTS WHERE MAIL_ID IN (" + sMails + "); DELETE FROM MAIL_QUEUE_ATTACHMENTS WHERE MAIL_ID IN (" + sMails + ");" +
+            "DELETE FROM MAIL_QUEUE WHERE MAIL_FROM LIKE 'tcmp_%';" +
+            "DELETE FROM FILE_INDEX WHERE FILE_ID IN (SELECT FILE_ID FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID IN (" + sDocs + "));" +
+            "DELETE FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID IN (" + sDocs + "); DELETE FROM DOC_REF_DOC WHERE IDOC_ID IN (" + sDocs + ");" +
+            "DELETE FROM CUSTOM_OBJECT_CHAR_DETAILS WHERE OBJECT_ID IN (" + sDocs + "); DELETE FROM REPLICATION_REQUEST WHERE IDOC_ID IN (" + sDocs + ");" +
+            "DELETE FROM DOC_INFO_VER WHERE IDOC_ID IN (" + sDocs + "); DELETE FROM DOC_INFO_REV WHERE IDOC_ID IN (" + sDocs + ");" +
+            "DELETE FROM FILE_INDEX WHERE FILE_ID IN (SELECT FILE_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%'); DELETE FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%';" +
+            "DELETE FROM DOC_INFO WHERE IDOC_ID BETWEEN 99091 AND 99099; DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
+            "DELETE FROM USER_CACHE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_PERSONAL_SETTINGS WHERE LOGIN_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
-            "DELETE FROM DOC_INFO WHERE IDOC_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
             "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
             "DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
@@ -288,12 +296,92 @@ namespace Desktop.Tests
             }
         }
 
+        /// <summary>Composes a correspondence of tcmp_send to tcmp_to and the group SITE, Cc tcmp_cc and an address, with a body,
+        /// a high priority, a custom value, a file from disk and a stored document (TCMP-DOC-1).</summary>
+        protected static void Compose(Form oForm, string sSubject)
+        {
+            Control txtTo = Find<Control>(oForm, "txtTo"), txtcC = Find<Control>(oForm, "txtcC");
+            Invoke(txtTo, "OnEnter", EventArgs.Empty);
+            txtTo.Text = "tcmp_to(Tom To);+SITE";
+            Invoke(txtTo, "OnValidating", new System.ComponentModel.CancelEventArgs());
+            Invoke(txtcC, "OnEnter", EventArgs.Empty);
+            txtcC.Text = "tcmp_cc(Cora Copy);partner@example.org";
+            Invoke(txtcC, "OnValidating", new System.ComponentModel.CancelEventArgs());
+            Find<Control>(oForm, "txtSubject").Text = sSubject;
+            Find<HtmlEditor>(oForm, "htmlMessage").Html = "<p>The site opens on Monday.</p>";
+            Edit(oForm, "AGEING_DAYS_PRIORITY").Controls.OfType<ComboBox>().Single().SelectedItem = "High";
+            Press(Edit(oForm, "CHAR_91"), "x", Pick("Electrical"));
+            string sReport = Path.Combine(sTemp, "tcmp_report.txt");
+            File.WriteAllText(sReport, "Site report, week 11");
+            Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), OpenFile(sReport));
+            Dialogs.While(() => Attach(oForm, "tsmsbWrenchDocument").PerformClick(), Pick("TCMP-DOC-1"));
+        }
+
+        /// <summary>The correspondence tcmp_send saved last: DOC_INFO and DOC_CORRESPONDENCE.</summary>
+        protected static DataRow Saved()
+        {
+            return Db.Get("*,SELECT DI.*, DC.*, FI.ORIGINAL_F_NAME FROM DOC_INFO DI INNER JOIN DOC_CORRESPONDENCE DC ON DC.IDOC_ID = DI.IDOC_ID " +
+                          "LEFT JOIN FILE_INDEX FI ON FI.FILE_ID = DI.FILE_ID WHERE DC.MAIL_FROM = 'tcmp_send' ORDER BY DI.IDOC_ID DESC").Tables[0].Rows[0];
+        }
+
+        protected static string[] Column(string sSql)
+        {
+            return Db.Get("*," + sSql).Tables[0].Rows.Cast<DataRow>().Select(r => string.Join("/", r.ItemArray)).ToArray();
+        }
+
+        protected static string Stored(int iFileId)
+        {
+            return File.ReadAllText(Path.Combine(Db.NewTools().FileStorePath, iFileId.ToString()));
+        }
+
         [Fact]
         public void Save_stores_the_draft_and_open_shows_it_as_saved()
         {
+            string sNumber, sNewDoc = Path.Combine(sTemp, "tcmp_method.txt");
+            File.WriteAllText(sNewDoc, "Method statement");
+            int iDocId;
             using (Form oForm = Open("tcmp_send", "new", "99091"))
             {
+                Compose(oForm, "");
                 Assert.Equal(new[] { "Please fill in all mandatory properties." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+                Assert.Equal(0, Count("DOC_INFO WHERE CREATED_BY = 'tcmp_send'"));
+                Find<Control>(oForm, "txtSubject").Text = "Site visit";
+                sNumber = Property(oForm, "DOC_NO")["DEFAULT_VALUE"].ToString();
+                Assert.Equal(new[] { "Correspondence successfully added." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+                Assert.Equal(sNumber + "-Site visit", oForm.Text);
+
+                DataRow oSaved = Saved();
+                iDocId = (int)oSaved["IDOC_ID"];
+                Assert.Equal(new object[] { sNumber, "Site visit", 99091, 0, 1 }, new[] { oSaved["DOC_NO"], oSaved["MAIL_SUBJECT"], oSaved["GENO_KEY"], oSaved["IS_RELEASED"], oSaved["AGEING_DAYS_PRIORITY"] });
+                Assert.Equal(sNumber + ".html", oSaved["ORIGINAL_F_NAME"]);
+                Assert.Contains("<p>The site opens on Monday.</p>", Stored((int)oSaved["FILE_ID"]));
+                Assert.Equal(new[] { "0/tcmp_cc", "0/tcmp_to", "1/partner@example.org", "1/tcmp_cc" },
+                             Column("SELECT RECIPIENTS_TYPE, RECIPIENTS FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID = " + oSaved["CORR_ID"] + " ORDER BY 1, 2"));
+                Assert.Equal(new[] { "CHAR_91/Electrical" }, Column("SELECT CHAR_FIELD, CHAR_VALUE FROM CUSTOM_OBJECT_CHAR_DETAILS WHERE OBJECT_ID = " + iDocId));
+                DataRow oReport = Db.Get("*,SELECT A.FILE_ID, F.ORIGINAL_F_NAME FROM DOC_INFO_ASSO A INNER JOIN FILE_INDEX F ON F.FILE_ID = A.FILE_ID WHERE A.LINK_OBJECT_ID = " + iDocId).Tables[0].Rows[0];
+                Assert.Equal("tcmp_report.txt", oReport["ORIGINAL_F_NAME"]);
+                Assert.Equal("Site report, week 11", Stored((int)oReport["FILE_ID"]));
+                Assert.Equal(new[] { "99091" }, Column("SELECT REF_IDOC_ID FROM DOC_REF_DOC WHERE IDOC_ID = " + iDocId));
+
+                // a new document, made of a file, is referred to once the draft is saved
+                Assert.Equal(new[] { "New Document" }, Dialogs.While(() => Attach(oForm, "tsmbNewDocument").PerformClick(), OpenFile(sNewDoc)));
+                Find<Control>(oForm, "txtSubject").Text = "Site visit on Monday";
+                Assert.Equal(new[] { "Correspondence successfully updated." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+                Assert.Equal("Site visit on Monday", Saved()["MAIL_SUBJECT"]);
+                Assert.Equal(new[] { "TCMP-DOC-1", "tcmp_method" }, Column("SELECT D.DOC_NO FROM DOC_REF_DOC R INNER JOIN DOC_INFO D ON D.IDOC_ID = R.REF_IDOC_ID WHERE R.IDOC_ID = " + iDocId + " ORDER BY 1"));
+            }
+
+            using (Form oForm = Open("tcmp_send", "open", iDocId.ToString()))
+            {
+                Assert.Equal(sNumber + "-Site visit on Monday", oForm.Text);
+                Assert.Equal("Site visit on Monday", Find<Control>(oForm, "txtSubject").Text);
+                Assert.Equal("tcmp_to(Tom To);+SITE;", Find<Control>(oForm, "txtTo").Text);
+                Assert.Equal("tcmp_cc(Cora Copy);partner@example.org;", Find<Control>(oForm, "txtcC").Text);
+                Assert.Contains("<p>The site opens on Monday.</p>", Find<HtmlEditor>(oForm, "htmlMessage").Html);
+                Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1", "tcmp_method" }, Attachments(oForm));
+                Assert.Equal(sNumber, Property(oForm, "DOC_NO")["DEFAULT_VALUE"]);
+                Assert.Equal("High", Property(oForm, "AGEING_DAYS_PRIORITY")["DEFAULT_VALUE"]);
+                Assert.Equal("Electrical", Property(oForm, "CHAR_91")["DEFAULT_VALUE"]);
             }
         }
 
