@@ -33,7 +33,7 @@ namespace Desktop.Tests
             "DELETE FROM DOC_INFO_VER WHERE IDOC_ID IN (" + sDocs + "); DELETE FROM DOC_INFO_REV WHERE IDOC_ID IN (" + sDocs + ");" +
             "DELETE FROM FILE_INDEX WHERE FILE_ID IN (SELECT FILE_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%'); DELETE FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%';" +
             "DELETE FROM DOC_INFO WHERE IDOC_ID BETWEEN 99091 AND 99099; DELETE FROM CORR_TEMPLATE_MSTR WHERE TEMPLATE_ID BETWEEN 99091 AND 99099;" +
-            "DELETE FROM USER_CACHE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_PERSONAL_SETTINGS WHERE LOGIN_NAME LIKE 'tcmp_%';" +
+            "DELETE FROM MAIL_SETTINGS_USR WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_CACHE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_PERSONAL_SETTINGS WHERE LOGIN_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
             "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
@@ -43,7 +43,7 @@ namespace Desktop.Tests
             "DELETE FROM USERS_IN_GROUP WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_GROUP_MSTR WHERE GROUP_CODE BETWEEN 99091 AND 99099;" +
             "DELETE FROM USER_MSTR WHERE LOGIN_NAME LIKE 'tcmp_%'";
 
-        protected static readonly string sTemp = Path.Combine(Path.GetTempPath(), "tcmp");
+        protected static readonly string sTemp = Path.Combine(Path.GetTempPath(), "tcmp"), sPickup = Path.Combine(sTemp, "pickup");
         readonly System.Globalization.CultureInfo oCulture = System.Threading.Thread.CurrentThread.CurrentCulture;
 
         public ComposeTests()
@@ -95,6 +95,7 @@ namespace Desktop.Tests
         protected static Form Open(string sLoginName, params string[] args)
         {
             Tools oTools = Db.NewTools(sLoginName);
+            oTools.MailPickupDirectory = sPickup;   // App.config's MailPickupDirectory
             Form oForm = Program.OpenForm(ref oTools, args);
             oForm.Show();
             Application.DoEvents();
@@ -484,6 +485,38 @@ namespace Desktop.Tests
             Assert.Equal(0, Count("DOC_INFO_ASSO WHERE LINK_OBJECT_ID = 99095"));
             Assert.Equal(0, Count("DOC_REF_DOC WHERE IDOC_ID = 99095"));
             Assert.Equal(1, Count("DOC_INFO WHERE IDOC_ID = 99091"));   // detached, not deleted
+        }
+
+        [Fact]
+        public void Send_releases_it_to_the_recipients_inboxes_unread_tracked_and_mails_the_external_addresses()
+        {
+            Db.Exec("INSERT INTO MAIL_SETTINGS_USR (LOGIN_NAME,OPERATION_ID,ENABLE_EXT_MAIL) VALUES ('tcmp_send',25,1)");
+            Form oForm = Open("tcmp_send", "new", "99091");
+            Assert.Equal(new[] { "Please specify users in To users list." }, Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
+            Compose(oForm, "Site visit");
+            Edit(oForm, "TRACK_MAIL").Controls.OfType<CheckBox>().Single().Checked = true;
+            Assert.Equal(new[] { "Correspondence sent successfully." }, Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
+            Assert.True(oForm.IsDisposed);
+
+            DataRow oSent = Saved();
+            Assert.Equal(new object[] { 1, 1 }, new[] { oSent["IS_RELEASED"], oSent["TRACK_MAIL"] });
+            Assert.NotEqual(DBNull.Value, oSent["MAIL_RECEIPT_DATE"]);
+            Assert.Equal(new[] { "0/tcmp_cc/0", "0/tcmp_to/0", "1/partner@example.org/0", "1/tcmp_cc/0" },
+                         Column("SELECT RECIPIENTS_TYPE, RECIPIENTS, READ_STATUS FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID = " + oSent["CORR_ID"] + " ORDER BY 1, 2"));
+            string[] sMails = Directory.GetFiles(sPickup).Select(File.ReadAllText).ToArray();
+            Assert.Contains(sMails, m => m.Contains("Cc: partner@example.org") && m.Contains("Subject: Site visit") && m.Contains("filename=tcmp_report.txt"));
+            Assert.Contains(sMails, m => m.Contains("partner@example.org") && m.Contains("Subject: Correspondence Notification Mail"));
+
+            // tcmp_to reads it; its read tracking lists the recipients and who has read it
+            Open("tcmp_to", "preview", oSent["IDOC_ID"].ToString()).Dispose();
+            using (Form oTracking = Open("tcmp_send", "tracking", oSent["CORR_ID"].ToString()))
+            {
+                Assert.EndsWith("Read by 1 recipients", Find<Label>(oTracking, "lblInfo").Text);
+                object oRows = Find<DevExpress.XtraGrid.GridControl>(oTracking, "grdCorrTracking").DataSource;
+                Assert.Equal(new[] { "partner@example.org:UNREAD", "tcmp_cc:UNREAD", "tcmp_cc:UNREAD", "tcmp_to:read" },
+                             (oRows as DataTable ?? ((DataView)oRows).Table).Rows.Cast<DataRow>()
+                             .Select(r => r["RECIPIENTS"] + ":" + (r["READ_ON_STRING"].ToString() == "UNREAD" ? "UNREAD" : "read")).OrderBy(x => x));
+            }
         }
 
         [Fact]
