@@ -128,7 +128,7 @@ namespace Correspondence
                             sCc = string.Empty;
                             sCc = oDocDetails.Tables[0].Rows[0]["MAIL_CC"].ToString().Trim();
                         }
-                        string sLogin_UserName = ((oTools.LoginName + "(" + oTools.UserName + ")"));
+                        string sLogin_UserName = oTools.LoginName;
 
                         if(sTo != null && sTo.Length > 0)
                         {

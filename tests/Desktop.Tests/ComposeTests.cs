@@ -519,6 +519,44 @@ namespace Desktop.Tests
             }
         }
 
+        /// <summary>tcmp_to opens correspondence 99096 of tcmp_send in the preview and clicks the button there; oCompose gets the
+        /// compose form it opens. Returns the dialogs' texts.</summary>
+        protected static List<string> FromPreview(string sButton, Action<Form> oCompose)
+        {
+            using (Form oPreview = Open("tcmp_to", "preview", "99096"))
+                return Dialogs.While(() => ((ToolStrip)oPreview.Controls.Find("toolStrip1", true)[0]).Items[sButton].PerformClick(),
+                                     f => { if (f is frmNewCorrespondence) oCompose(f); else Dialogs.Click(f, "OK"); });
+        }
+
+        [Fact]
+        public void Reply_reply_all_and_forward_address_quote_and_link_to_the_parent()
+        {
+            Db.Exec("UPDATE DP_LEVEL_DOC SET CORRES_REPLY_GENO = 99091 WHERE GENO_KEY = 99091",   // replies go to the same genealogy
+                    "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY,IS_RELEASED) VALUES (99096,'TCMP-CORR-6','Site visit',99091," +
+                        Store("tcmp_CORR-6.html", "<p>Please find the site report attached.</p>") + ",'tcmp_send',1)",
+                    "INSERT INTO DOC_CORRESPONDENCE (CORR_ID,IDOC_ID,MAIL_FROM,MAIL_TO,MAIL_CC,MAIL_SUBJECT,MAIL_RECEIPT_DATE,CORR_MODE) " +
+                        "VALUES (99096,99096,'tcmp_send','tcmp_to;+SITE','tcmp_cc','Site visit','2026-03-02 09:30',1)",
+                    "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99096,0,'tcmp_to'),(99096,0,'tcmp_cc'),(99096,1,'tcmp_cc')");
+            List<string> lstSeen = new List<string>();
+            Action<Form> oSave = f =>
+            {
+                lstSeen.Add(Find<Control>(f, "txtSubject").Text + " | " + Find<Control>(f, "txtTo").Text + " | " + Find<Control>(f, "txtcC").Text);
+                Assert.Matches("(?s)<b>From:</b><span lang='EN-US'> tcmp_send.*<p>Please find the site report attached.</p>", Find<HtmlEditor>(f, "htmlMessage").Html);
+                if (Property(f, "DOC_NO") == null)   // a forward's genealogy is chosen
+                    Press(Edit(f, "GENO_KEY"), "x", Genealogy("Correspondence/Letters"));
+                Assert.Contains("Correspondence successfully added.", Dialogs.While(() => Button(f, "tsbSave").PerformClick(), g => { if (g != f) Dialogs.Click(g, "OK"); }));
+                f.Close();
+            };
+            foreach (string sButton in new[] { "tsbReply", "tsbReplyAll", "tsbForward" })
+                Assert.Equal(new[] { "New Correspondence" }, FromPreview(sButton, oSave));
+            Assert.Equal(new[] { "Re: Site visit | tcmp_send(Sam Sender) | Type User(s) for Information here.",
+                                 "Re: Site visit | tcmp_send(Sam Sender);+SITE | tcmp_cc",   // all but the one who replies
+                                 "FW: Site visit | Type User(s) for Action here. | Type User(s) for Information here." }, lstSeen);
+            Assert.Equal(new[] { "FW: Site visit/3/99096", "Re: Site visit/2/99096", "Re: Site visit/2/99096" },
+                         Column("SELECT DC.MAIL_SUBJECT, DC.CORR_MODE, L.PARENT_CORR_ID FROM DOC_CORRESPONDENCE DC INNER JOIN CORRESPONDENCE_LINK L ON L.REPLY_CORR_ID = DC.CORR_ID " +
+                                "WHERE DC.MAIL_FROM = 'tcmp_to' ORDER BY 1"));
+        }
+
         [Fact]
         public void Email_signature_opens_the_signatures_and_appends_the_one_saved_there()
         {
