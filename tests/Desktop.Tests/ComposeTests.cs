@@ -459,8 +459,8 @@ namespace Desktop.Tests
             return Dialogs.While(() => Invoke(oList, "OnKeyDown", new KeyEventArgs(eKey)), oAnswer);
         }
 
-        [Fact]
-        public void A_saved_attachment_opens_and_removing_one_deletes_or_detaches_it()
+        /// <summary>A draft of tcmp_send saved before (99095, TCMP-CORR-5) with a file attached from disk and a stored document.</summary>
+        protected static void SavedDraft()
         {
             int iBody = Store("tcmp_CORR-5.html", "<p>Please see the attached report.</p>"), iReport = Store("tcmp_report.txt", "Site report, week 11");
             Db.Exec("INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY) VALUES (99095,'TCMP-CORR-5','Site visit',99091," + iBody + ",'tcmp_send')",
@@ -468,6 +468,32 @@ namespace Desktop.Tests
                     "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99095,0,'tcmp_to')",
                     "INSERT INTO DOC_INFO_ASSO (DOC_ID_ASSO,FILE_ID,LINK_OBJECT_ID,ASSOCIATION_TYPE) VALUES (99095," + iReport + ",99095,1)",
                     "INSERT INTO DOC_REF_DOC (IDOC_ID,REF_IDOC_ID,REF_INT_REV_NO,REF_VERSION_NO) VALUES (99095,99091,0,0)");
+        }
+
+        [Fact]
+        public void Document_details_show_the_saved_properties()
+        {
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+                Assert.False(Button(oForm, "tsbShowDetails").Available);   // nothing saved yet
+            SavedDraft();
+            using (Form oForm = Open("tcmp_send", "open", "99095"))
+            {
+                List<string> lstDetails = null;
+                Assert.Equal(new[] { "Document Details - TCMP-CORR-5" }, Dialogs.While(() => Button(oForm, "tsbShowDetails").PerformClick(), f =>
+                {
+                    lstDetails = Find<ListView>(f, "lsvDetails").Items.Cast<ListViewItem>().Select(i => i.Text + ": " + i.SubItems[1].Text).ToList();
+                    f.Close();
+                }));
+                Assert.Contains("Document Number: TCMP-CORR-5", lstDetails);
+                Assert.Contains("Subject: Site visit", lstDetails);
+                Assert.Contains("Correspondence Genealogy: Correspondence/Letters", lstDetails);
+            }
+        }
+
+        [Fact]
+        public void A_saved_attachment_opens_and_removing_one_deletes_or_detaches_it()
+        {
+            SavedDraft();
             string sNote = Path.Combine(sTemp, "tcmp_note.txt");
             File.WriteAllText(sNote, "not to be kept");
             using (Form oForm = Open("tcmp_send", "open", "99095"))
