@@ -56,7 +56,7 @@ namespace Desktop.Tests
             Db.Exec(sCleanup);
             Db.Exec(                "INSERT INTO USER_MSTR (LOGIN_NAME,LOGIN_ID,USER_NAME,EXT_MAIL_ID) VALUES ('tcmp_send',99091,'Sam Sender','sam@example.com')," +
                     "('tcmp_to',99092,'Tom To','tom@example.com'),('tcmp_cc',99093,'Cora Copy','cora@example.com')",
-                "INSERT INTO USER_GROUP_MSTR VALUES (99091,'SITE')",
+                "INSERT INTO USER_GROUP_MSTR VALUES (99091,'TCMP_SITE')",
                 "INSERT INTO USERS_IN_GROUP VALUES ('tcmp_to',99091),('tcmp_cc',99091)",
                 "INSERT INTO GENEALOGY (GENO_KEY,GENEALOGY_STRING) VALUES (99091,'Correspondence/Letters')",
                 "INSERT INTO DP_LEVEL_DOC (GENO_KEY,GENO_CORRES,CORR_SOURCE,CORRESPONDENCE_TYPE,CAN_CHANGE_NUM_LOGIC) VALUES (99091,1,1,1,1)",
@@ -206,17 +206,17 @@ namespace Desktop.Tests
                 ListBox oList = (ListBox)oForm.Controls.Find("lstSuggestion", true)[0];
                 Assert.Equal(new[] { "tcmp_to(Tom To)" }, oList.Items.Cast<string>());
                 Press(txtTo, Keys.Return);
-                Type(txtTo, "+sit");
-                Assert.Equal(new[] { "+SITE", "tcmp_cc(Cora Copy)", "tcmp_to(Tom To)" }, oList.Items.Cast<string>().OrderBy(s => s));
+                Type(txtTo, "+tcmp_si");
+                Assert.Equal(new[] { "+TCMP_SITE", "tcmp_cc(Cora Copy)", "tcmp_to(Tom To)" }, oList.Items.Cast<string>().OrderBy(s => s));
                 Press(txtTo, Keys.OemSemicolon);
                 Type(txtTo, "ext@example.org;");
-                Assert.Equal("tcmp_to(Tom To);+SITE;ext@example.org;", txtTo.Text);
+                Assert.Equal("tcmp_to(Tom To);+TCMP_SITE;ext@example.org;", txtTo.Text);
                 Invoke(txtTo, "OnValidating", new System.ComponentModel.CancelEventArgs());
                 Assert.Equal("Yes", Property(oForm, "REPLY_REQUIRED")["DEFAULT_VALUE"]);   // the first To entry is asked to reply
 
                 // the To button lists the users, the typed ones checked; the groups and addresses stay
                 Assert.Equal(new[] { "Select Users" }, Dialogs.While(() => Find<Button>(oForm, "btnTo").PerformClick(), Pick("tcmp_to", "tcmp_send")));
-                Assert.Equal("tcmp_to(Tom To);tcmp_send(Sam Sender);ext@example.org;+SITE", txtTo.Text);
+                Assert.Equal("tcmp_to(Tom To);tcmp_send(Sam Sender);ext@example.org;+TCMP_SITE", txtTo.Text);
                 Assert.Equal(new[] { "Select Users" }, Dialogs.While(() => Find<Button>(oForm, "btnCc").PerformClick(), Pick("tcmp_cc")));
                 Assert.Equal("tcmp_cc(Cora Copy)", txtcC.Text);
 
@@ -297,13 +297,13 @@ namespace Desktop.Tests
             }
         }
 
-        /// <summary>Composes a correspondence of tcmp_send to tcmp_to and the group SITE, Cc tcmp_cc and an address, with a body,
+        /// <summary>Composes a correspondence of tcmp_send to tcmp_to and the group TCMP_SITE, Cc tcmp_cc and an address, with a body,
         /// a high priority, a custom value, a file from disk and a stored document (TCMP-DOC-1).</summary>
         protected static void Compose(Form oForm, string sSubject)
         {
             Control txtTo = Find<Control>(oForm, "txtTo"), txtcC = Find<Control>(oForm, "txtcC");
             Invoke(txtTo, "OnEnter", EventArgs.Empty);
-            txtTo.Text = "tcmp_to(Tom To);+SITE";
+            txtTo.Text = "tcmp_to(Tom To);+TCMP_SITE";
             Invoke(txtTo, "OnValidating", new System.ComponentModel.CancelEventArgs());
             Invoke(txtcC, "OnEnter", EventArgs.Empty);
             txtcC.Text = "tcmp_cc(Cora Copy);partner@example.org";
@@ -376,7 +376,7 @@ namespace Desktop.Tests
             {
                 Assert.Equal(sNumber + "-Site visit on Monday", oForm.Text);
                 Assert.Equal("Site visit on Monday", Find<Control>(oForm, "txtSubject").Text);
-                Assert.Equal("tcmp_to(Tom To);+SITE;", Find<Control>(oForm, "txtTo").Text);
+                Assert.Equal("tcmp_to(Tom To);+TCMP_SITE;", Find<Control>(oForm, "txtTo").Text);
                 Assert.Equal("tcmp_cc(Cora Copy);partner@example.org;", Find<Control>(oForm, "txtcC").Text);
                 Assert.Contains("<p>The site opens on Monday.</p>", Find<HtmlEditor>(oForm, "htmlMessage").Html);
                 Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1", "tcmp_method" }, Attachments(oForm));
@@ -561,7 +561,7 @@ namespace Desktop.Tests
                     "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY,IS_RELEASED) VALUES (99096,'TCMP-CORR-6','Site visit',99091," +
                         Store("tcmp_CORR-6.html", "<p>Please find the site report attached.</p>") + ",'tcmp_send',1)",
                     "INSERT INTO DOC_CORRESPONDENCE (CORR_ID,IDOC_ID,MAIL_FROM,MAIL_TO,MAIL_CC,MAIL_SUBJECT,MAIL_RECEIPT_DATE,CORR_MODE) " +
-                        "VALUES (99096,99096,'tcmp_send','tcmp_to;+SITE','tcmp_cc','Site visit','2026-03-02 09:30',1)",
+                        "VALUES (99096,99096,'tcmp_send','tcmp_to;+TCMP_SITE','tcmp_cc','Site visit','2026-03-02 09:30',1)",
                     "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99096,0,'tcmp_to'),(99096,0,'tcmp_cc'),(99096,1,'tcmp_cc')");
             List<string> lstSeen = new List<string>();
             Action<Form> oSave = f =>
@@ -576,7 +576,7 @@ namespace Desktop.Tests
             foreach (string sButton in new[] { "tsbReply", "tsbReplyAll", "tsbForward" })
                 Assert.Equal(new[] { "New Correspondence" }, FromPreview(sButton, oSave));
             Assert.Equal(new[] { "Re: Site visit | tcmp_send(Sam Sender) | Type User(s) for Information here.",
-                                 "Re: Site visit | tcmp_send(Sam Sender);+SITE | tcmp_cc",   // all but the one who replies
+                                 "Re: Site visit | tcmp_send(Sam Sender);+TCMP_SITE | tcmp_cc",   // all but the one who replies
                                  "FW: Site visit | Type User(s) for Action here. | Type User(s) for Information here." }, lstSeen);
             Assert.Equal(new[] { "FW: Site visit/3/99096", "Re: Site visit/2/99096", "Re: Site visit/2/99096" },
                          Column("SELECT DC.MAIL_SUBJECT, DC.CORR_MODE, L.PARENT_CORR_ID FROM DOC_CORRESPONDENCE DC INNER JOIN CORRESPONDENCE_LINK L ON L.REPLY_CORR_ID = DC.CORR_ID " +
