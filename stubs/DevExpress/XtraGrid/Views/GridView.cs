@@ -155,7 +155,15 @@ namespace DevExpress.XtraGrid.Views.Grid
             Group g = GroupOf(focused);
             object focusedGroup = g != null ? g.Key : null;
             object src = GridControl.DataSource;
-            dataView = src is DataTable ? ((DataTable)src).DefaultView : src as DataView;
+            DataView view = src is DataTable ? ((DataTable)src).DefaultView : src as DataView;
+            if (view != dataView)
+            {
+                if (dataView != null)
+                    dataView.Table.RowChanged -= Table_RowChanged;
+                if (view != null)
+                    view.Table.RowChanged += Table_RowChanged;
+            }
+            dataView = view;
             BuildRows();
             if (editor != null && !rows.Contains(editRow))
                 CloseEditor();
@@ -321,6 +329,13 @@ namespace DevExpress.XtraGrid.Views.Grid
                 return;
             for (int c = 0; c < visible.Count; c++)
                 GridControl.Grid.Rows[index].Cells[c].Value = DisplayText(h, visible[c]);
+        }
+
+        /// <summary>A value changed in the data source shows in its row, as the bound grid shows it.</summary>
+        void Table_RowChanged(object sender, DataRowChangeEventArgs e)
+        {
+            if (e.Action == DataRowAction.Change && !filling)
+                ShowRow(e.Row);
         }
 
         void Hook(DataGridView grid)
