@@ -180,6 +180,8 @@ namespace Correspondence
                                 else
                                     sISSUERECEDATE = string.Empty;
                             }
+                            else if (bClickedOnSend && oTools.GetDate(ref sDate, ref sErr) == 1)
+                                sISSUERECEDATE = Convert.ToDateTime(sDate).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.CreateSpecificCulture("en-US"));
                         }
                         if (sFieldName == "CORRESPONDENCE_REF_NO")
                             sCORRESPONDENCEREFNUMBER = drPropertyItem["DEFAULT_VALUE"].ToString();

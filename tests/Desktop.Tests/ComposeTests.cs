@@ -521,6 +521,7 @@ namespace Desktop.Tests
             Assert.Equal(new[] { "Please specify users in To users list." }, Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
             Compose(oForm, "Site visit");
             Edit(oForm, "TRACK_MAIL").Controls.OfType<CheckBox>().Single().Checked = true;
+            Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK"));   // a draft first
             Assert.Equal(new[] { "Correspondence sent successfully." }, Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
             Assert.True(oForm.IsDisposed);
 
@@ -537,7 +538,7 @@ namespace Desktop.Tests
             Open("tcmp_to", "preview", oSent["IDOC_ID"].ToString()).Dispose();
             using (Form oTracking = Open("tcmp_send", "tracking", oSent["CORR_ID"].ToString()))
             {
-                Assert.EndsWith("Read by 1 recipients", Find<Label>(oTracking, "lblInfo").Text);
+                Assert.Equal("This Message was sent on " + DateTime.Today.ToString("dd-MMMM-yyyy") + "\nStatus Totals : Read by 1 recipients", Find<Label>(oTracking, "lblInfo").Text);
                 object oRows = Find<DevExpress.XtraGrid.GridControl>(oTracking, "grdCorrTracking").DataSource;
                 Assert.Equal(new[] { "partner@example.org:UNREAD", "tcmp_cc:UNREAD", "tcmp_cc:UNREAD", "tcmp_to:read" },
                              (oRows as DataTable ?? ((DataView)oRows).Table).Rows.Cast<DataRow>()
