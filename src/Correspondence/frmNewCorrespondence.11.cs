@@ -71,7 +71,7 @@ namespace Correspondence
                         oDr["FILE_NAME"] = odrAttach[count]["ORIGINAL_F_NAME"].ToString();
                         oDr["FILE_TYPE"] = Path.GetExtension(odrAttach[count]["ORIGINAL_F_NAME"].ToString());
                         oDr["ASSO_ID"] = odrAttach[count]["DOC_ID_ASSO"].ToString();
-                        oDr["IDOC_ID"] = odrAttach[count]["LINK_OBJECT_ID"].ToString();
+                        oDr["IDOC_ID"] = odrAttach[count]["IDOC_ID"].ToString();
                         oDr["ATTACH_TYPE"] = "WRENCH";
                         oDr["ROW_STATUS"] = Shared.NucleusEnumerators.DataStatusType.O.ToString();
                         if (sErr != null)

@@ -285,6 +285,7 @@ namespace Correspondence
 			else if (oRow["ATTACH_TYPE"].ToString() == "WRENCH")
 			{
 				sTargetPath = string.Concat(sCorrespondenceAttachmentPath, str, str1);
+				if (oRow["ROW_STATUS"].ToString() == "O") int.TryParse(oRow["IDOC_ID"].ToString(), out num);
 				DataSet dataSet1 = new DataSet();
 				NucleusEnumerators.ReturnCode_Nucleus success = NucleusEnumerators.ReturnCode_Nucleus.Success;
 				Nucleus_GateWay.cDocument nucleusGateWay = new Nucleus_GateWay.cDocument(ref oTools);

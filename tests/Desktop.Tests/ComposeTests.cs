@@ -501,6 +501,7 @@ namespace Desktop.Tests
                 Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1" }, Attachments(oForm));
                 Assert.Equal(new[] { "Site report, week 11" }, PreviewTests.Opened(() => Assert.Empty(Key(oForm, "tcmp_report.txt", Keys.Enter, f => f.Close()))));
                 Assert.Equal("Site report, week 11", File.ReadAllText(Path.Combine(TempFolder("tcmp_send"), "Attachments", "tcmp_report.txt")));
+                Assert.Equal(new[] { "Drawing list rev B" }, PreviewTests.Opened(() => Assert.Empty(Key(oForm, "TCMP-DOC-1", Keys.Enter, f => f.Close()))));
 
                 Dialogs.While(() => Attach(oForm, "tsmbFileFromDisk").PerformClick(), OpenFile(sNote));
                 Assert.Empty(Key(oForm, "tcmp_note.txt", Keys.Delete, f => f.Close()));   // not saved: gone without a question
