@@ -23,8 +23,7 @@ Namespace WELNONO
                 If dsScreen.Tables(0).Rows.Count = 0 Then Return Nothing
 
                 Dim drScreen As DataRow = dsScreen.Tables(0).Rows(0)
-                Dim StrUrl As String = drScreen("link") & "?ACR=" & HttpUtility.UrlEncode(drScreen("AccessRights")) & "&MID=" & HttpUtility.UrlEncode(drScreen("MId")) & _
-                    "&SCR=" & HttpUtility.UrlEncode(drScreen("ScrId")) & "&MPT=" & HttpUtility.UrlEncode(drScreen("MenuPath")) & "&ReportId=" & HttpUtility.UrlEncode(drScreen("ReportId"))
+                Dim StrUrl As String = FnScreenUrl(drScreen)
                 Dim colGetIt As New Collection
                 colGetIt.Add(-1, "HasValues")
                 colGetIt.Add(drScreen("MId"), "MnuId")
@@ -45,6 +44,12 @@ Namespace WELNONO
             Catch
                 Throw
             End Try
+        End Function
+
+        ''' <summary>The link that opens a screen row of clsWELNONO.FnGetScreens, with the menu's query string.</summary>
+        Public Function FnScreenUrl(ByVal drScreen As DataRow) As String
+            Return drScreen("link") & "?ACR=" & HttpUtility.UrlEncode(drScreen("AccessRights")) & "&MID=" & HttpUtility.UrlEncode(drScreen("MId")) & _
+                "&SCR=" & HttpUtility.UrlEncode(drScreen("ScrId")) & "&MPT=" & HttpUtility.UrlEncode(drScreen("MenuPath")) & "&ReportId=" & HttpUtility.UrlEncode(drScreen("ReportId"))
         End Function
     End Class
 End Namespace

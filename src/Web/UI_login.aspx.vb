@@ -1,6 +1,5 @@
 ' Stand-in for the suite's sign-in (not rebuilt): checks a user id and password against the users
 ' table, sets the session values the screens read, and shows the user's menu of report screens.
-Imports System.Web
 Imports System.Web.UI.HtmlControls
 Imports WELNONO.DAL_WELNONO
 
@@ -12,6 +11,7 @@ Public Class UI_login
     Protected pUsr As HtmlGenericControl
     Protected ulMenu As HtmlGenericControl
     Dim ObjWELNONO As New clsWELNONO
+    Dim objUIFunctions As New WELNONO.clsUIFunctions
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
@@ -49,8 +49,7 @@ Public Class UI_login
         pUsr.InnerText = Session("UsrName") & " (" & Session("evUsrId") & ", " & Session("evJobRole") & "), " & Session("evBrName") & ", business date " & Session("evBusnsDt")
         For Each drScreen As DataRow In ObjWELNONO.FnGetScreens(Session("evJobRole")).Tables(0).Rows
             Dim aScreen As New HtmlAnchor
-            aScreen.HRef = drScreen("link") & "?ACR=" & HttpUtility.UrlEncode(drScreen("AccessRights")) & "&MID=" & HttpUtility.UrlEncode(drScreen("MId")) & _
-                "&SCR=" & HttpUtility.UrlEncode(drScreen("ScrId")) & "&MPT=" & HttpUtility.UrlEncode(drScreen("MenuPath")) & "&ReportId=" & HttpUtility.UrlEncode(drScreen("ReportId"))
+            aScreen.HRef = objUIFunctions.FnScreenUrl(drScreen)
             aScreen.InnerText = drScreen("MnuName")
             Dim liScreen As New HtmlGenericControl("li")
             liScreen.Controls.Add(aScreen)
