@@ -83,7 +83,7 @@ Namespace WELNONO.OM_Correspondence
                         StrMsgs = ObjWELNONO.FnGetMsg("V102", StrLang, FnCaption("AcctID"), StrAcctID, StrBrID, StrPrdID)
                     End If
                 End If
-                If dsFlds.Tables("TBLCONTROL").Columns.Contains("AdvID") Then StrMsgs &= FnCheckId("AdvID", StrLang)
+                StrMsgs &= FnCheckId("AdvID", StrLang)
                 If Not StrMsgs = "" Then Return FnReply("0", "<ERRMSG>" & StrMsgs & "</ERRMSG>")
 
                 Dim StrReportId As String = objGen.FnRtnEntColValue(ColnEntVar, "evRptCode")
@@ -158,7 +158,7 @@ Namespace WELNONO.OM_Correspondence
         End Sub
 
         ''' <summary>The message for an id that is empty (V100) or unknown (V101); "" when it is known.
-        ''' An empty advocate id is no fault.</summary>
+        ''' An empty advocate id, or none on the screen, is no fault.</summary>
         Private Function FnCheckId(ByVal StrColumn As String, ByVal StrLang As String) As String
             Dim StrValue As String = FnCtlValue(StrColumn)
             If StrValue = "" Then
