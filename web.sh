@@ -30,8 +30,8 @@ http {
   server {
     listen 127.0.0.1:$port;
     root $top/src/Web;
+    location = / { return 302 /UI_login.aspx; }
     location / {
-      index UI_login.aspx;
       fastcgi_pass 127.0.0.1:$fcgi;
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";
