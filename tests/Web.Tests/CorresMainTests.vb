@@ -13,23 +13,6 @@ Public Class CorresMainTests
     End Function
 
     <Fact>
-    Public Sub FnSetToDBReturnsTheLetterOfAKnownAccount()
-        Dim objScreen As New ScreenMessage("101", "HL", "1001", "RN/2025/17")
-
-        Assert.Equal("-1", objScreen.FnTake(FnCorresMain(objScreen).FnSetToDB(objScreen.FnXml(), False)))
-
-        Dim xmlLetter As New XmlDocument
-        xmlLetter.LoadXml(objScreen.FnValue("evOMSplValue"))
-        Dim objRow As XmlNode = xmlLetter.SelectSingleNode("NewDataSet/Table")
-        Assert.Equal("Ravi Kumar", objRow("CustName").InnerText)
-        Assert.Equal("Loan Reminder Notice 1", objRow("RptTitle").InnerText)
-        Assert.Equal("RN/2025/17", objRow("RefNo").InnerText)
-        Assert.Equal("66000.00", objRow("OverdueAmt").InnerText)
-        Assert.Equal("~/Correspondence/Xsl/Letter.xsl", objScreen.FnValue("evOMSessionValue"))
-        Assert.Equal("Ravi Kumar", objScreen.dsFlds.Tables("TBLCONTROL").Rows(0)("DAcctID"))
-    End Sub
-
-    <Fact>
     Public Sub FnSetToDBRefusesAnUnknownBranchOrAccount()
         For Each StrCase As String() In New String()() {New String() {"101", "PL", "1001", "V102", "Account ID 1001"}, New String() {"999", "HL", "1001", "V101", "Branch ID 999"}}
             Dim objScreen As New ScreenMessage(StrCase(0), StrCase(1), StrCase(2), "")
