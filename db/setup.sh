@@ -16,7 +16,7 @@ psql_pg "-c \"DO \\\$\\\$BEGIN IF NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolna
 for dir in "$here"/*/; do
   name=$(basename "$dir")
   ls "$dir"*.sql >/dev/null 2>&1 || continue
-  exists=$(psql_pg "-c \"SELECT 1 FROM pg_database WHERE datname='$name'\"")
+  exists=$(psql_pg "-l" | cut -d'|' -f1 | grep -Fx "$name" || true)
   if [ "$fresh" = 1 ] && [ -n "$exists" ] && { [ "$only" = "  " ] || [[ "$only" == *" $name "* ]]; }; then
     psql_pg "-c 'DROP DATABASE $name WITH (FORCE)'" >/dev/null; exists=""
   fi
