@@ -70,6 +70,24 @@ Public Class ReportPageTests
     End Sub
 
     <Fact>
+    Public Sub GetItOpensAScreenByItsAcronymOrRunsItWithKeyValuesInANewWindowAndCloseGoesToTheMenu()
+        Dim objScreen As New WebScreen("manager")
+        objScreen.FnGet(objScreen.FnMenuLink("UL_IndBndIss_Rpt"))
+        Assert.Contains("<title>Loan Reminder Notice 1</title>", objScreen.FnPost("btnGetIt", "txtGetIt=rn1"))
+
+        objScreen.FnGet(objScreen.FnMenuLink("UL_IndBndIss_Rpt"))
+        objScreen.FnPost("btnGetIt", "txtGetIt=RN1^101^HL^1001^RN1/18^30/03/2025")
+        Assert.Contains("window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=S1012'", objScreen.FnOpenedWindow())
+        Dim StrLetter As String = objScreen.FnGet("/Correspondence/UL_CorrespondenceView.aspx?ScrId=S1012")
+        For Each StrText As String In {"Ravi Kumar", "RN1/18", "30/03/2025"}
+            Assert.Contains(StrText, StrLetter)
+        Next
+
+        objScreen.FnGet(objScreen.FnMenuLink("UL_IndBndIss_Rpt"))
+        Assert.Contains("FnLinkUp('/UI_login.aspx')", objScreen.FnPost("BtnClose"))
+    End Sub
+
+    <Fact>
     Public Sub SignedOutGoesToTheSignInAndARoleWithoutRightsIsRefusedThenSentUp()
         Dim StrLink As String = New WebScreen("manager").FnMenuLink("UL_LonCorrEP_Rpt")
         Assert.Contains("FnLinkUp('/UI_login.aspx')", New WebScreen().FnGet(StrLink))
