@@ -15,6 +15,8 @@ Namespace WELNONO.OM_Correspondence
         Dim ObjWELNONO As New clsWELNONO
         Dim objGen As New clsWELNONOGEN
         Dim objEncoder As New Encoder
+        ' The fields the screens encode (their multi-line boxes); the others reach the letter as typed.
+        Dim StrEncodedCols() As String = {"Document", "Recommdtn", "StatClim"}
         Dim ColnEntVar() As Collection
         Dim dsFlds As DataSet
         Dim StrErrMsg As String
@@ -101,7 +103,9 @@ Namespace WELNONO.OM_Correspondence
                     Next
                 End If
                 For Each dcCtl As DataColumn In dsFlds.Tables("TBLCONTROL").Columns
-                    ProcAddLetterValue(dtLetter, dcCtl.ColumnName, objEncoder.Decode(FnCtlValue(dcCtl.ColumnName)))
+                    Dim StrValue As String = FnCtlValue(dcCtl.ColumnName)
+                    If Array.IndexOf(StrEncodedCols, dcCtl.ColumnName) >= 0 Then StrValue = objEncoder.Decode(StrValue)
+                    ProcAddLetterValue(dtLetter, dcCtl.ColumnName, StrValue)
                 Next
 
                 Dim StrXslPath As String = dtReport.Rows(0)("XslPath")
