@@ -15,9 +15,9 @@ Namespace WELNONOFRW.FRW.TTErrorHandler
     End Class
 
     Public Class ExceptionManager
-        ''' <summary>Writes the exception to the application's error log (the host's standard error).</summary>
+        ''' <summary>Writes the exception to the application's error log, ErrorLog.txt in the application's folder.</summary>
         Public Shared Sub Publish(ByVal ex As Exception)
-            Console.Error.WriteLine(Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & ex.ToString())
+            IO.File.AppendAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ErrorLog.txt"), Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & ex.ToString() & Environment.NewLine)
         End Sub
     End Class
 
