@@ -42,13 +42,13 @@ namespace FileManager
                 if (oTools.GetNextID("NEXT_FILE_ID", "SYS_COUNTERS", ref iId, ref sErr) != 1)
                     return -1;
                 Directory.CreateDirectory(oTools.FileStorePath);
-                File.Copy(sFilePath, StoredFile(iId), true);
+                File.Copy(sFilePath, StoredFile(oTools, iId), true);
 
                 DataSet oDs = null;
                 if (oTools.Query("INSERT INTO FILE_INDEX (FILE_ID, ORIGINAL_F_NAME, FILE_TYPE, FILE_COMPOSITION) VALUES (@p0, @p1, @p2, 0)",
                                  new object[] { iId, Path.GetFileName(sFilePath), Path.GetExtension(sFilePath) }, ref oDs, ref sErr) != 1)
                 {
-                    File.Delete(StoredFile(iId));
+                    File.Delete(StoredFile(oTools, iId));
                     return -1;
                 }
                 iFileId = iId;
@@ -66,12 +66,12 @@ namespace FileManager
         {
             try
             {
-                if (!File.Exists(StoredFile(iFileId)))
+                if (!File.Exists(StoredFile(oTools, iFileId)))
                 {
                     sErr = "File " + iFileId + " is not in the file store.";
                     return -1;
                 }
-                File.Copy(StoredFile(iFileId), sTargetPath, true);
+                File.Copy(StoredFile(oTools, iFileId), sTargetPath, true);
                 return 1;
             }
             catch (Exception ex)
@@ -100,12 +100,12 @@ namespace FileManager
         {
             try
             {
-                if (!File.Exists(StoredFile(iFileId)))
+                if (!File.Exists(StoredFile(oTools, iFileId)))
                 {
                     sErr = "File " + iFileId + " is not in the file store.";
                     return -1;
                 }
-                File.Copy(sFilePath, StoredFile(iFileId), true);
+                File.Copy(sFilePath, StoredFile(oTools, iFileId), true);
                 return 1;
             }
             catch (Exception ex)
@@ -121,7 +121,8 @@ namespace FileManager
             return Overwrite(iFileId, sFilePath, ref sErr);
         }
 
-        string StoredFile(int iFileId)
+        /// <summary>Where the store keeps file iFileId: in the folder Tools.FileStorePath, named by its FILE_ID.</summary>
+        internal static string StoredFile(Tools oTools, int iFileId)
         {
             return Path.Combine(oTools.FileStorePath, iFileId.ToString());
         }

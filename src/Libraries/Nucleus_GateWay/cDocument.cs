@@ -115,7 +115,7 @@ namespace Nucleus_GateWay
                                      ") D ON D.FILE_ID = FI.FILE_ID WHERE FI.FILE_ID = @p0", new object[] { iFileId }, ref oFile, ref sErr) != 1)
                         return NucleusEnumerators.ReturnCode_Nucleus.Failure;
 
-                    string sStored = Path.Combine(oTools.FileStorePath, iFileId.ToString());
+                    string sStored = FileManager.FileManager.StoredFile(oTools, iFileId);
                     string sError = null;
                     oRow["_PROCESS_STATUS_"] = 0;
                     oRow["CAN_COPY"] = 0;
@@ -452,7 +452,7 @@ namespace Nucleus_GateWay
                         return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                     foreach (DataRow oFile in oFiles.Tables[0].Rows)
                         if (oFile["FILE_ID"] != DBNull.Value)
-                            File.Delete(Path.Combine(oTools.FileStorePath, oFile["FILE_ID"].ToString()));
+                            File.Delete(FileManager.FileManager.StoredFile(oTools, Convert.ToInt32(oFile["FILE_ID"])));
                 }
                 return NucleusEnumerators.ReturnCode_Nucleus.Success;
             }
@@ -478,7 +478,7 @@ namespace Nucleus_GateWay
                 List<object[]> lstValues = new List<object[]>();
                 if (iFileId > 0 && iFileId != iUploadedId)
                 {
-                    File.Copy(Path.Combine(oTools.FileStorePath, iUploadedId.ToString()), Path.Combine(oTools.FileStorePath, iFileId.ToString()), true);
+                    File.Copy(FileManager.FileManager.StoredFile(oTools, iUploadedId), FileManager.FileManager.StoredFile(oTools, iFileId), true);
                     lstSql.Add("DELETE FROM FILE_INDEX WHERE FILE_ID = @p0");
                     lstValues.Add(new object[] { iUploadedId });
                 }
@@ -489,7 +489,7 @@ namespace Nucleus_GateWay
                 if (oTools.Execute(lstSql.ToArray(), lstValues.ToArray(), ref sErr) != 1)
                     return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                 if (iFileId != iUploadedId)
-                    File.Delete(Path.Combine(oTools.FileStorePath, iUploadedId.ToString()));
+                    File.Delete(FileManager.FileManager.StoredFile(oTools, iUploadedId));
                 return NucleusEnumerators.ReturnCode_Nucleus.Success;
             }
             catch (Exception ex)

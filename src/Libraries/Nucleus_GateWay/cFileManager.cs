@@ -50,7 +50,7 @@ namespace Nucleus_GateWay
             FileManager.FileManager oFileManager = new FileManager.FileManager(ref oTools);
             if (oFileManager.Add(ref iFileId, sSourcePath, ref sErr) != 1)
                 return -1;
-            sFileUrl = new Uri(Path.GetFullPath(Path.Combine(oTools.FileStorePath, iFileId.ToString()))).AbsoluteUri;
+            sFileUrl = new Uri(Path.GetFullPath(FileManager.FileManager.StoredFile(oTools, iFileId))).AbsoluteUri;
             iVersionNo = 0;
             return 1;
         }

@@ -100,7 +100,7 @@ namespace Utilities
                 DataSet oUndo = null;
                 string sUndo = string.Empty;
                 oTools.Query("DELETE FROM FILE_INDEX WHERE FILE_ID = @p0", new object[] { iFileId }, ref oUndo, ref sUndo);
-                File.Delete(Path.Combine(oTools.FileStorePath, iFileId.ToString()));
+                File.Delete(FileManager.FileManager.StoredFile(oTools, iFileId));
                 return -1;
             }
             foreach (DataRow oRow in lstNew)
@@ -120,7 +120,7 @@ namespace Utilities
                                new[] { new object[] { iDocIdAsso }, new object[] { oDs.Tables[0].Rows.Count > 0 ? oDs.Tables[0].Rows[0][0] : DBNull.Value } }, ref sErr) != 1)
                 return -1;
             if (oDs.Tables[0].Rows.Count > 0 && oDs.Tables[0].Rows[0][0] != DBNull.Value)
-                File.Delete(Path.Combine(oTools.FileStorePath, oDs.Tables[0].Rows[0][0].ToString()));
+                File.Delete(FileManager.FileManager.StoredFile(oTools, Convert.ToInt32(oDs.Tables[0].Rows[0][0])));
             return 1;
         }
 
