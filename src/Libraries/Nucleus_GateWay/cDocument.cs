@@ -618,7 +618,7 @@ namespace Nucleus_GateWay
         }
 
         /// <summary>An INSERT of oValues (and of sKey = oKey, when given) into sTable.</summary>
-        static void Insert(List<string> lstSql, List<object[]> lstValues, string sTable, Dictionary<string, object> oValues, string sKey = null, object oKey = null)
+        internal static void Insert(List<string> lstSql, List<object[]> lstValues, string sTable, Dictionary<string, object> oValues, string sKey = null, object oKey = null)
         {
             if (sKey != null)
                 oValues[sKey] = oKey;

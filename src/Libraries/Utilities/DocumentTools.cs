@@ -81,16 +81,8 @@ namespace Utilities
                     return -1;
                 oRow["DOC_ID_ASSO"] = iAssoId;
                 oRow["FILE_ID"] = iFileId;
-                List<string> lstColumns = new List<string>();
-                List<object> lstRow = new List<object>();
-                foreach (DataColumn oColumn in oAsso.Columns)
-                    if (oColumn.ColumnName != "ORIGINAL_F_NAME" && oColumn.ColumnName != "FILE_TYPE")
-                    {
-                        lstColumns.Add(oColumn.ColumnName);
-                        lstRow.Add(oRow[oColumn]);
-                    }
-                lstSql.Add("INSERT INTO DOC_INFO_ASSO (" + string.Join(", ", lstColumns) + ") VALUES (" + string.Join(", ", lstColumns.Select((o, i) => "@p" + i)) + ")");
-                lstValues.Add(lstRow.ToArray());
+                Nucleus_GateWay.cDocument.Insert(lstSql, lstValues, "DOC_INFO_ASSO", oAsso.Columns.Cast<DataColumn>()
+                    .Where(o => o.ColumnName != "ORIGINAL_F_NAME" && o.ColumnName != "FILE_TYPE").ToDictionary(o => o.ColumnName, o => oRow[o]));
                 lstNew.Add(oRow);
             }
             if (oTools.Execute(lstSql.ToArray(), lstValues.ToArray(), ref sErr) != 1)
