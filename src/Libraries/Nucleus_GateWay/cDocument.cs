@@ -82,6 +82,11 @@ namespace Nucleus_GateWay
             return GetSchema_Document((NucleusEnumerators.Document.Operations)oOperation, ref oDs, ref sErr);
         }
 
+        /// <summary>The files of the documents, IDOC_ID and FILE_ID: their own, their revisions', their versions' and
+        /// the files associated with them.</summary>
+        const string sDocumentFiles = "SELECT IDOC_ID, FILE_ID FROM DOC_INFO UNION SELECT IDOC_ID, FILE_ID FROM DOC_INFO_REV UNION " +
+                                      "SELECT IDOC_ID, FILE_ID FROM DOC_INFO_VER UNION SELECT LINK_OBJECT_ID, FILE_ID FROM DOC_INFO_ASSO";
+
         /// <summary>
         /// Fetches the files of the INPUT_MAIN rows (schema of a copy operation) from the file store. Each row gets
         /// _PROCESS_STATUS_ (1: the file is stored), FILE_URL (where it is stored) and CAN_COPY (1: the user may read
@@ -109,10 +114,8 @@ namespace Nucleus_GateWay
                 {
                     int iFileId = Convert.ToInt32(oRow["FILE_ID"]);
                     DataSet oFile = null;
-                    if (oTools.Query("SELECT FI.ORIGINAL_F_NAME, D.IDOC_ID FROM FILE_INDEX FI LEFT JOIN (" +
-                                     "SELECT IDOC_ID, FILE_ID FROM DOC_INFO UNION SELECT IDOC_ID, FILE_ID FROM DOC_INFO_REV UNION " +
-                                     "SELECT IDOC_ID, FILE_ID FROM DOC_INFO_VER UNION SELECT LINK_OBJECT_ID, FILE_ID FROM DOC_INFO_ASSO" +
-                                     ") D ON D.FILE_ID = FI.FILE_ID WHERE FI.FILE_ID = @p0", new object[] { iFileId }, ref oFile, ref sErr) != 1)
+                    if (oTools.Query("SELECT FI.ORIGINAL_F_NAME, D.IDOC_ID FROM FILE_INDEX FI LEFT JOIN (" + sDocumentFiles + ") D ON D.FILE_ID = FI.FILE_ID WHERE FI.FILE_ID = @p0",
+                                     new object[] { iFileId }, ref oFile, ref sErr) != 1)
                         return NucleusEnumerators.ReturnCode_Nucleus.Failure;
 
                     string sStored = FileManager.FileManager.StoredFile(oTools, iFileId);
@@ -422,8 +425,7 @@ namespace Nucleus_GateWay
         /// </summary>
         public NucleusEnumerators.ReturnCode_Nucleus DeleteDocument(ref DataSet oDs, ref string sErr)
         {
-            const string sFiles = "SELECT FILE_ID FROM DOC_INFO WHERE IDOC_ID = @p0 UNION SELECT FILE_ID FROM DOC_INFO_REV WHERE IDOC_ID = @p0 " +
-                                  "UNION SELECT FILE_ID FROM DOC_INFO_VER WHERE IDOC_ID = @p0 UNION SELECT FILE_ID FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID = @p0";
+            const string sFiles = "SELECT FILE_ID FROM (" + sDocumentFiles + ") D WHERE IDOC_ID = @p0";
             const string sCorr = "SELECT CORR_ID FROM DOC_CORRESPONDENCE WHERE IDOC_ID = @p0";
             string[] sDelete = {
                 "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID IN (" + sCorr + ")",
