@@ -745,14 +745,13 @@ namespace Nucleus_GateWay
             oDs = new DataSet();
             foreach (string sTable in lstAsked.Concat(sDetailTables).Distinct())
             {
+                // a table not asked for comes with its columns only
                 DataSet oDetail = null;
-                if (oTools.Query(sDetailQueries[Array.IndexOf(sDetailTables, sTable)], new object[] { iDocId }, ref oDetail, ref sErr) != 1)
+                if (oTools.Query(sDetailQueries[Array.IndexOf(sDetailTables, sTable)] + (lstAsked.Contains(sTable) ? "" : " LIMIT 0"), new object[] { iDocId }, ref oDetail, ref sErr) != 1)
                     return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                 DataTable oTable = oDetail.Tables[0];
                 oDetail.Tables.Remove(oTable);
                 oTable.TableName = sTable;
-                if (!lstAsked.Contains(sTable))
-                    oTable.Rows.Clear();
                 oDs.Tables.Add(oTable);
             }
             return NucleusEnumerators.ReturnCode_Nucleus.Success;
