@@ -48,10 +48,12 @@ namespace Utilities
             List<string> lstInvalid = new List<string>();
             oDs = new DataSet();
             DataTable oRecipients = NewRecipientTable(oDs);
+            DataSet oUsers = null;
+            if (oTools.Query(sUsers, new object[0], ref oUsers, ref sErr) != 1)
+                return -1;
             string[] sLists = { sTo, sCc, sBcc };
             for (int iCC = 0; iCC < sLists.Length; iCC++)
-                if (AddRecipients(oRecipients, sLists[iCC], iCC, bExpandGroups, bIncludeDisabled, bCheckMailIds, lstInvalid, ref sErr) != 1)
-                    return -1;
+                AddRecipients(oRecipients, oUsers, sLists[iCC], iCC, bExpandGroups, bIncludeDisabled, bCheckMailIds, lstInvalid);
             if (lstInvalid.Count == 0)
                 return 1;
             sErr = WMsg.MsgManager.GetMessage("M_1613") + string.Join("; ", lstInvalid);
@@ -68,8 +70,10 @@ namespace Utilities
             List<string> lstInvalid = new List<string>();
             oDs = new DataSet();
             DataTable oRecipients = NewRecipientTable(oDs);
-            if (AddRecipients(oRecipients, sList, iCC, bExpandGroups, false, true, lstInvalid, ref sErr) != 1)
+            DataSet oUsers = null;
+            if (oTools.Query(sUsers, new object[0], ref oUsers, ref sErr) != 1)
                 return -1;
+            AddRecipients(oRecipients, oUsers, sList, iCC, bExpandGroups, false, true, lstInvalid);
             if (lstInvalid.Count > 0)
             {
                 sErr = WMsg.MsgManager.GetMessage(sListName == "To" ? "M_1614" : "M_1608") + string.Join("; ", lstInvalid);
@@ -93,13 +97,15 @@ namespace Utilities
             return oRecipients;
         }
 
-        int AddRecipients(DataTable oRecipients, string sList, int iCC, bool bExpandGroups, bool bIncludeDisabled, bool bCheckMailIds, List<string> lstInvalid, ref string sErr)
+        /// <summary>What the lists are checked against: the users with their groups, and the groups.</summary>
+        const string sUsers = "SELECT U.LOGIN_NAME, U.USER_NAME, U.USERDISABLED, G.GROUP_DESC FROM USER_MSTR U " +
+                              "LEFT JOIN USERS_IN_GROUP UIG ON UIG.LOGIN_NAME = U.LOGIN_NAME LEFT JOIN USER_GROUP_MSTR G ON G.GROUP_CODE = UIG.GROUP_CODE; " +
+                              "SELECT GROUP_DESC FROM USER_GROUP_MSTR";
+
+        /// <summary>The entries of list sList as rows of oRecipients (CC iCC), checked against oDs (sUsers); the invalid ones
+        /// go to lstInvalid.</summary>
+        static void AddRecipients(DataTable oRecipients, DataSet oDs, string sList, int iCC, bool bExpandGroups, bool bIncludeDisabled, bool bCheckMailIds, List<string> lstInvalid)
         {
-            DataSet oDs = null;
-            if (oTools.Query("SELECT U.LOGIN_NAME, U.USER_NAME, U.USERDISABLED, G.GROUP_DESC FROM USER_MSTR U " +
-                             "LEFT JOIN USERS_IN_GROUP UIG ON UIG.LOGIN_NAME = U.LOGIN_NAME LEFT JOIN USER_GROUP_MSTR G ON G.GROUP_CODE = UIG.GROUP_CODE; " +
-                             "SELECT GROUP_DESC FROM USER_GROUP_MSTR", new object[0], ref oDs, ref sErr) != 1)
-                return -1;
             string[] sPlaceholders = { WMsg.MsgManager.GetCaptions("M_8509"), WMsg.MsgManager.GetCaptions("M_8510") };
             foreach (string sItem in (sList ?? string.Empty).Split(';'))
             {
@@ -134,7 +140,6 @@ namespace Utilities
                         AddRecipient(oRecipients, oUser["LOGIN_NAME"].ToString(), oUser["USER_NAME"].ToString(), iCC, 0);
                 }
             }
-            return 1;
         }
 
         static void AddRecipient(DataTable oRecipients, string sLogin, string sName, int iCC, int iMailId)
