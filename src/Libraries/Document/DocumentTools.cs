@@ -139,14 +139,14 @@ namespace Document
             try
             {
                 string sText = File.ReadAllText(sPath);
-                string sFilled = sText;
+                string[] sFilled = { sText };
                 int iFileId = 0;
-                if (FillDocumentFields(iDocId, ref sFilled, ref iFileId, ref sErr) != 1)
+                if (FillDocumentFields(iDocId, sFilled, ref iFileId, ref sErr) != 1)
                     return -1;
-                bUpdated = sFilled != sText;
+                bUpdated = sFilled[0] != sText;
                 if (!bUpdated)
                     return 1;
-                File.WriteAllText(sPath, sFilled);
+                File.WriteAllText(sPath, sFilled[0]);
                 return new FileManager.FileManager(ref oTools).Overwrite(iFileId, sPath, ref sErr);
             }
             catch (Exception ex)
@@ -156,9 +156,9 @@ namespace Document
             }
         }
 
-        /// <summary>sText with each {FIELD} that names a property of document iDocId replaced by its value (dates in the
-        /// user's format, the values of a list joined by ", "); iFileId gets the document's FILE_ID. 1, or -1.</summary>
-        internal int FillDocumentFields(int iDocId, ref string sText, ref int iFileId, ref string sErr)
+        /// <summary>Each of sTexts with each {FIELD} that names a property of document iDocId replaced by its value (dates in
+        /// the user's format, the values of a list joined by ", "); iFileId gets the document's FILE_ID. 1, or -1.</summary>
+        internal int FillDocumentFields(int iDocId, string[] sTexts, ref int iFileId, ref string sErr)
         {
             DataSet oDoc = null;
             DataSet oCustom = null;
@@ -177,7 +177,8 @@ namespace Document
                 oValues[oColumn.ColumnName] = oRow[oColumn] is DateTime ? ((DateTime)oRow[oColumn]).ToString(oTools.sLocalDateTimeFormat) : oRow[oColumn].ToString();
             foreach (DataRow oValue in oCustom.Tables[0].Rows)
                 oValues[oValue["CHAR_FIELD"].ToString()] = oValue["CHAR_VALUE"].ToString();
-            sText = Regex.Replace(sText, @"\{(\w+)\}", o => oValues.ContainsKey(o.Groups[1].Value) ? oValues[o.Groups[1].Value] : o.Value);
+            for (int i = 0; i < sTexts.Length; i++)
+                sTexts[i] = Regex.Replace(sTexts[i], @"\{(\w+)\}", o => oValues.ContainsKey(o.Groups[1].Value) ? oValues[o.Groups[1].Value] : o.Value);
             int.TryParse(oRow["FILE_ID"].ToString(), out iFileId);
             return 1;
         }

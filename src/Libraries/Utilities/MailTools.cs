@@ -220,14 +220,13 @@ namespace Utilities
             }
             string sFiles = oDsAttachments == null || oDsAttachments.Tables.Count == 0 ? string.Empty
                             : string.Join(", ", oDsAttachments.Tables[0].Rows.Cast<DataRow>().Select(o => o["ORIGINAL_F_NAME"].ToString()));
-            string sNewSubject = oDs.Tables[0].Rows[0]["SUBJECT"].ToString().Replace("{ATTACHMENTS}", sFiles);
-            string sNewMessage = oDs.Tables[0].Rows[0]["MESSAGE"].ToString().Replace("{ATTACHMENTS}", sFiles);
+            string[] sTexts = { oDs.Tables[0].Rows[0]["SUBJECT"].ToString().Replace("{ATTACHMENTS}", sFiles),
+                                oDs.Tables[0].Rows[0]["MESSAGE"].ToString().Replace("{ATTACHMENTS}", sFiles) };
             int iFileId = 0;
-            Document.DocumentTools oDocTools = new Document.DocumentTools(ref oTools);
-            if (oDocTools.FillDocumentFields(iDocId, ref sNewSubject, ref iFileId, ref sErr) != 1 || oDocTools.FillDocumentFields(iDocId, ref sNewMessage, ref iFileId, ref sErr) != 1)
+            if (new Document.DocumentTools(ref oTools).FillDocumentFields(iDocId, sTexts, ref iFileId, ref sErr) != 1)
                 return -1;
-            sSubject = sNewSubject;
-            sMessage = sNewMessage;
+            sSubject = sTexts[0];
+            sMessage = sTexts[1];
             return 1;
         }
 
