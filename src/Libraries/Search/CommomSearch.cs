@@ -17,6 +17,8 @@ namespace Search
 
         Tools oTools;
         const string sExternal = "External resource";
+        /// <summary>The group filter of the user lists: GROUP_DESC and KEY, a member's login.</summary>
+        const string sGroupMembers = "SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC";
 
         #endregion
 
@@ -62,8 +64,7 @@ namespace Search
             {
                 if (oTools.Query("SELECT LOGIN_NAME AS KEY, USER_NAME AS NAME, 'User' AS KIND FROM USER_MSTR WHERE USERDISABLED = 0 ORDER BY LOGIN_NAME",
                                  new object[0], ref oDsUsers, ref sErr) != 1
-                    || oTools.Query("SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC",
-                                    new object[0], ref oDsGroups, ref sErr) != 1)
+                    || oTools.Query(sGroupMembers, new object[0], ref oDsGroups, ref sErr) != 1)
                     return -1;
                 DataTable oRows = oDsUsers.Tables[0];
                 DataTable oGroups = oDsGroups.Tables[0];
@@ -190,8 +191,7 @@ namespace Search
             try
             {
                 if (oTools.Query("SELECT LOGIN_NAME, USER_NAME FROM USER_MSTR WHERE USERDISABLED = 0 ORDER BY LOGIN_NAME", new object[0], ref oDsUsers, ref sErr) != 1
-                    || oTools.Query("SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC",
-                                    new object[0], ref oDsGroups, ref sErr) != 1)
+                    || oTools.Query(sGroupMembers, new object[0], ref oDsGroups, ref sErr) != 1)
                     return -1;
                 oDs = new DataSet();
                 DataTable oChosen = oDs.Tables.Add();
