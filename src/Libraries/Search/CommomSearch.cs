@@ -71,8 +71,9 @@ namespace Search
                 if (bFromCorr && iCorrOrderId > 0)
                 {
                     DataSet oDsExt = null;
-                    if (oTools.Query("SELECT EMAIL_ADDRESS, RESOURCE_NAME FROM ORDER_RESOURCES_EXT WHERE ORDER_ID = @p0 ORDER BY EMAIL_ADDRESS",
-                                     new object[] { iCorrOrderId }, ref oDsExt, ref sErr) != 1)
+                    if (new Nucleus_GateWay.cProject(ref oTools).GetProjectDetails(iCorrOrderId, oTools.LoginName, ref oDsExt,
+                            new List<NucleusEnumerators.Project.ProjectProperties> { NucleusEnumerators.Project.ProjectProperties.ExtResources }, ref sErr)
+                        != NucleusEnumerators.ReturnCode_Nucleus.Success)
                         return -1;
                     foreach (DataRow oExt in oDsExt.Tables[0].Rows)
                     {
