@@ -35,6 +35,9 @@ namespace Correspondence
             Thread.CurrentThread.CurrentCulture = new CultureInfo(oSettings["Culture"]);
             oTools.LogOnServerID = Convert.ToInt32(oSettings["LogOnServerID"]);
             oTools.FileStorePath = Path.Combine(Application.StartupPath, oSettings["FileStorePath"]);
+            if (!string.IsNullOrEmpty(oSettings["MailPickupDirectory"]))
+                oTools.MailPickupDirectory = Path.Combine(Application.StartupPath, oSettings["MailPickupDirectory"]);
+            oTools.ShowUploadManager = oTools.ConvertToInt(oSettings["ShowUploadManager"]);
 
             Application.EnableVisualStyles();
             Form oForm = OpenForm(ref oTools, args);

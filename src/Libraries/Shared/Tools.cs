@@ -1,7 +1,6 @@
 #region |Using directives|
 
 using System;
-using System.Configuration;
 using System.Data;
 using System.IO;
 using Npgsql;
@@ -32,11 +31,6 @@ namespace Shared
             ApplicationName = sApplicationName;
             ApplicationPath = sApplicationPath;
             WMsg.MsgManager.Native = sNative;
-            // the settings of the program's App.config that the libraries take themselves
-            string sPickup = ConfigurationManager.AppSettings["MailPickupDirectory"];
-            if (!string.IsNullOrEmpty(sPickup))
-                MailPickupDirectory = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sPickup);
-            ShowUploadManager = ConvertToInt(ConfigurationManager.AppSettings["ShowUploadManager"]);
         }
 
         #endregion
