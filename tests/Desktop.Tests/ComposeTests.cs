@@ -16,7 +16,7 @@ namespace Desktop.Tests
     /// tcmp_send writes to tcmp_to and tcmp_cc in the genealogy Correspondence/Letters (99091). tcmp_send has a signature
     /// for new mails.
     /// </summary>
-    public class ComposeTests : IDisposable
+    public class ComposeTests : FormTests, IDisposable
     {
         // the rows of tcmp_send's correspondence and documents, and of the mails they sent
         const string sDocs = "SELECT IDOC_ID FROM DOC_INFO WHERE CREATED_BY LIKE 'tcmp_%'";
@@ -61,7 +61,7 @@ namespace Desktop.Tests
                 "INSERT INTO GENEALOGY (GENO_KEY,GENEALOGY_STRING) VALUES (99091,'Correspondence/Letters')",
                 "INSERT INTO DP_LEVEL_DOC (GENO_KEY,GENO_CORRES,CORR_SOURCE,CORRESPONDENCE_TYPE,CAN_CHANGE_NUM_LOGIC) VALUES (99091,1,1,1,1)",
                 "INSERT INTO ORDER_MASTER (ORDER_ID,ORDER_NO,MAIL_ID) VALUES (99091,'TCMP-PRJ','site@example.com')",
-                "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,FILE_ID) VALUES (99091,'TCMP-DOC-1','Drawing list'," + Store("tcmp_drawings.txt", "Drawing list rev B") + ")",
+                "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,FILE_ID) VALUES (99091,'TCMP-DOC-1','Drawing list'," + Store(Path.Combine(sTemp, "tcmp_drawings.txt"), "Drawing list rev B") + ")",
                 "INSERT INTO CUSTOM_CLASS_MSTR VALUES (99091)",
                 "INSERT INTO CUSTOM_CHAR_MSTR (CHAR_ID,CHAR_NAME,CLASS_ID,DATA_TYPE,LOV_TYPE) VALUES (99091,'Discipline',99091,1,1)",
                 "INSERT INTO CUSTOM_OBJECT_TYPE_CHAR_LINK (CHAR_ID,OBJECT_TYPE,FIELD_NAME) VALUES (99091,0,'CHAR_91')",
@@ -72,24 +72,13 @@ namespace Desktop.Tests
                     "SELECT 99091,3,FIELD_NAME,GROUP_ID,IS_MANDATORY,'','',IS_CORRESPONDENCE,1,IS_CUSTOM,SL_NO FROM OBJECT_GENO_FIELDS WHERE GENO_KEY=1 AND VIEW_ID=3 " +
                     "UNION ALL SELECT 99091,3,'CHAR_91',1,0,'','',0,1,1,99",
                 "INSERT INTO CORRESPONDENCE_SIGNATURE (SIGN_ID,LOGIN_NAME,FILE_ID,CORR_MODE) VALUES (99091,'tcmp_send'," +
-                    Store("tcmp_sign.html", "<p>Kind regards, Sam</p>") + ",1)");
+                    Store(Path.Combine(sTemp, "tcmp_sign.html"), "<p>Kind regards, Sam</p>") + ",1)");
         }
 
         public virtual void Dispose()
         {
             System.Threading.Thread.CurrentThread.CurrentCulture = oCulture;
             Db.Exec(sCleanup);
-        }
-
-        protected static int Store(string sName, string sText)
-        {
-            string sPath = Path.Combine(sTemp, sName);
-            File.WriteAllText(sPath, sText);
-            Tools oTools = Db.NewTools();
-            int iFileId = 0;
-            string sErr = string.Empty;
-            Assert.True(new FileManager.FileManager(ref oTools).Add(ref iFileId, sPath, ref sErr) == 1, sErr);
-            return iFileId;
         }
 
         protected static Form Open(string sLoginName, params string[] args)
@@ -100,16 +89,6 @@ namespace Desktop.Tests
             oForm.Show();
             Application.DoEvents();
             return oForm;
-        }
-
-        protected static T Find<T>(Form oForm, string sName) where T : Control
-        {
-            return (T)oForm.Controls.Find(sName, true)[0];
-        }
-
-        protected static ToolStripItem Button(Form oForm, string sName)
-        {
-            return Find<ToolStrip>(oForm, "toolStrip1").Items[sName];
         }
 
         /// <summary>The property grid's row of the field.</summary>
@@ -330,11 +309,6 @@ namespace Desktop.Tests
             return Db.Get("*," + sSql).Tables[0].Rows.Cast<DataRow>().Select(r => string.Join("/", r.ItemArray)).ToArray();
         }
 
-        protected static string Stored(int iFileId)
-        {
-            return File.ReadAllText(Path.Combine(Db.NewTools().FileStorePath, iFileId.ToString()));
-        }
-
         [Fact]
         public void Save_stores_the_draft_and_open_shows_it_as_saved()
         {
@@ -390,7 +364,7 @@ namespace Desktop.Tests
         public void A_body_template_replaces_the_body_and_keeps_the_signature()
         {
             Db.Exec("INSERT INTO CORR_TEMPLATE_MSTR (TEMPLATE_ID,TEMPLATE_NAME,EXT_FILE_ID,GENO_KEY) VALUES (99091,'Site letter'," +
-                    Store("tcmp_template.html", "<p>Dear colleagues,</p><p>the site opens on Monday.</p>") + ",99091)");
+                    Store(Path.Combine(sTemp, "tcmp_template.html"), "<p>Dear colleagues,</p><p>the site opens on Monday.</p>") + ",99091)");
             using (Form oForm = Open("tcmp_send", "new", "99091"))
             {
                 ComboBox oTemplates = Find<ComboBox>(oForm, "cmbTemplates");
@@ -444,12 +418,6 @@ namespace Desktop.Tests
             }
         }
 
-        /// <summary>The compose form's temp folder (below the program's folder, with "\" paths).</summary>
-        protected static string TempFolder(string sLoginName)
-        {
-            return Path.Combine(Application.StartupPath, "WRENCH TEMP", sLoginName + "_Correspondence");
-        }
-
         /// <summary>Selects the attachment and presses the key on the list, as the user does.</summary>
         protected static List<string> Key(Form oForm, string sAttachment, Keys eKey, Action<Form> oAnswer)
         {
@@ -462,7 +430,7 @@ namespace Desktop.Tests
         /// <summary>A draft of tcmp_send saved before (99095, TCMP-CORR-5) with a file attached from disk and a stored document.</summary>
         protected static void SavedDraft()
         {
-            int iBody = Store("tcmp_CORR-5.html", "<p>Please see the attached report.</p>"), iReport = Store("tcmp_report.txt", "Site report, week 11");
+            int iBody = Store(Path.Combine(sTemp, "tcmp_CORR-5.html"), "<p>Please see the attached report.</p>"), iReport = Store(Path.Combine(sTemp, "tcmp_report.txt"), "Site report, week 11");
             Db.Exec("INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY) VALUES (99095,'TCMP-CORR-5','Site visit',99091," + iBody + ",'tcmp_send')",
                     "INSERT INTO DOC_CORRESPONDENCE (CORR_ID,IDOC_ID,MAIL_FROM,MAIL_TO,MAIL_SUBJECT,CORR_MODE) VALUES (99095,99095,'tcmp_send','tcmp_to;','Site visit',1)",
                     "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99095,0,'tcmp_to')",
@@ -561,7 +529,7 @@ namespace Desktop.Tests
         {
             Db.Exec("UPDATE DP_LEVEL_DOC SET CORRES_REPLY_GENO = 99091 WHERE GENO_KEY = 99091",   // replies go to the same genealogy
                     "INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY,IS_RELEASED) VALUES (99096,'TCMP-CORR-6','Site visit',99091," +
-                        Store("tcmp_CORR-6.html", "<p>Please find the site report attached.</p>") + ",'tcmp_send',1)",
+                        Store(Path.Combine(sTemp, "tcmp_CORR-6.html"), "<p>Please find the site report attached.</p>") + ",'tcmp_send',1)",
                     "INSERT INTO DOC_CORRESPONDENCE (CORR_ID,IDOC_ID,MAIL_FROM,MAIL_TO,MAIL_CC,MAIL_SUBJECT,MAIL_RECEIPT_DATE,CORR_MODE) " +
                         "VALUES (99096,99096,'tcmp_send','tcmp_to;+TCMP_SITE','tcmp_cc','Site visit','2026-03-02 09:30',1)",
                     "INSERT INTO CORRESPONDENCE_RECIPIENTS (CORR_ID,RECIPIENTS_TYPE,RECIPIENTS) VALUES (99096,0,'tcmp_to'),(99096,0,'tcmp_cc'),(99096,1,'tcmp_cc')");

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.IO;
 using System.Linq;
-using System.Windows.Forms;
 using Nucleus_GateWay;
 using Shared;
 using Xunit;
@@ -13,7 +12,7 @@ namespace Desktop.Tests
     /// The rows and stored files of the preview's jobs: a correspondence of tprev_send to tprev_rcpt (cc tprev_cc) with a
     /// body, an attached file and a stored document, and a forward of it by tprev_rcpt.
     /// </summary>
-    public abstract class PreviewData : IDisposable
+    public abstract class PreviewData : FormTests, IDisposable
     {
         const string sCleanup =
             "DELETE FROM DOC_WORKFLOW WHERE IDOC_ID BETWEEN 99061 AND 99069; DELETE FROM CORRESPONDENCE_LINK WHERE REPLY_CORR_ID BETWEEN 99061 AND 99069;" +
@@ -43,10 +42,10 @@ namespace Desktop.Tests
                 "INSERT INTO WF_TEAM_MST VALUES (99061,'Reviewers')",
                 "INSERT INTO DP_LEVEL_DOC (GENO_KEY,WORK_FLOW_TEAM_ID,COMMON_COPY_OUT_PATH) VALUES (99061,99061,'" + sCopyOutPath + "')");
 
-            int iBodyId = Store("tprev_CORR-1.html", "<html><body><p>Please find the site report attached.</p></body></html>");
-            int iForwardId = Store("tprev_FWD-1.html", "<html><body><p>FYI, see the original below.</p></body></html>");
-            iReportFileId = Store("tprev_report.txt", "Site report, week 11: foundations poured.");
-            iDrawingsFileId = Store("tprev_drawings.txt", "Drawing list rev B: A-101, A-102.");
+            int iBodyId = Store(Path.Combine(sTemp, "tprev_CORR-1.html"), "<html><body><p>Please find the site report attached.</p></body></html>");
+            int iForwardId = Store(Path.Combine(sTemp, "tprev_FWD-1.html"), "<html><body><p>FYI, see the original below.</p></body></html>");
+            iReportFileId = Store(Path.Combine(sTemp, "tprev_report.txt"), "Site report, week 11: foundations poured.");
+            iDrawingsFileId = Store(Path.Combine(sTemp, "tprev_drawings.txt"), "Drawing list rev B: A-101, A-102.");
             Db.Exec("INSERT INTO DOC_INFO (IDOC_ID,DOC_NO,DOC_DESCRIPTION,GENO_KEY,FILE_ID,CREATED_BY) VALUES " +
                     "(99061,'TPREV-CORR-1','Site report',99061," + iBodyId + ",'tprev_send'),(99062,'TPREV-DOC-1','Drawing list',NULL," + iDrawingsFileId + ",'tprev_send')," +
                     "(99063,'TPREV-FWD-1','FW: Site report',99061," + iForwardId + ",'tprev_rcpt')",
@@ -65,23 +64,6 @@ namespace Desktop.Tests
             foreach (string sLogin in new[] { "tprev_send", "tprev_rcpt", "tprev_cc" })
                 if (Directory.Exists(TempFolder(sLogin)))
                     Directory.Delete(TempFolder(sLogin), true);
-        }
-
-        protected static int Store(string sName, string sText)
-        {
-            string sPath = Path.Combine(sTemp, sName);
-            File.WriteAllText(sPath, sText);
-            Tools oTools = Db.NewTools();
-            int iFileId = 0;
-            string sErr = string.Empty;
-            Assert.True(new FileManager.FileManager(ref oTools).Add(ref iFileId, sPath, ref sErr) == 1, sErr);
-            return iFileId;
-        }
-
-        /// <summary>The preview's temp folder (the form writes it below the program's folder with "\" paths).</summary>
-        protected static string TempFolder(string sLoginName)
-        {
-            return Path.Combine(Application.StartupPath, "WRENCH TEMP", sLoginName + "_Correspondence");
         }
 
     }

@@ -23,16 +23,6 @@ namespace Desktop.Tests
             return oForm;
         }
 
-        static T Find<T>(Form oForm, string sName) where T : Control
-        {
-            return (T)oForm.Controls.Find(sName, true)[0];
-        }
-
-        static ToolStripItem Button(Form oForm, string sName)
-        {
-            return Find<ToolStrip>(oForm, "toolStrip1").Items[sName];
-        }
-
         /// <summary>Selects the attachment and clicks its context menu item (View or Copy Out).</summary>
         static List<string> Attachment(Form oForm, string sName, string sMenuItem, Action<Form> oAnswer)
         {
@@ -129,7 +119,7 @@ namespace Desktop.Tests
         [Fact]
         public void A_stored_document_referenced_at_an_older_revision_opens_that_revision_with_a_warning()
         {
-            int iOldFileId = Store("tprev_drawings_rev0.txt", "Drawing list rev A: A-101.");
+            int iOldFileId = Store(Path.Combine(sTemp, "tprev_drawings_rev0.txt"), "Drawing list rev A: A-101.");
             Db.Exec("UPDATE DOC_INFO SET INT_REV_NO=1 WHERE IDOC_ID=99062",
                     "INSERT INTO DOC_INFO_REV (IDOC_ID,INT_REV_NO,VERSION_NO,FILE_ID) VALUES (99062,0,0," + iOldFileId + ")");
 

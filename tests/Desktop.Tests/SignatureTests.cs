@@ -13,7 +13,7 @@ using Xunit;
 namespace Desktop.Tests
 {
     /// <summary>Signatures through frmSignatures, opened as the program's start opens it, and the rules under it.</summary>
-    public class SignatureTests : IDisposable
+    public class SignatureTests : FormTests, IDisposable
     {
         // tsig_admin is an administrator; both users are in the group Signature testers (99051), tsig_user also in 99052
         const string sCleanup =
@@ -44,25 +44,10 @@ namespace Desktop.Tests
             return oForm;
         }
 
-        static T Find<T>(Form oForm, string sName) where T : Control
-        {
-            return (T)oForm.Controls.Find(sName, true)[0];
-        }
-
-        static ToolStripItem Button(Form oForm, string sName)
-        {
-            return Find<ToolStrip>(oForm, "toolStrip1").Items[sName];
-        }
-
         /// <summary>Stores a signature file through the file store and gives it a CORRESPONDENCE_SIGNATURE row.</summary>
         static int Store(string sLoginName, int iMode, string sHtml)
         {
-            string sPath = Path.Combine(Path.GetTempPath(), "tsig_" + iMode + ".html");
-            File.WriteAllText(sPath, sHtml);
-            Tools oTools = Db.NewTools(sLoginName);
-            int iFileId = 0;
-            string sErr = string.Empty;
-            Assert.True(new FileManager.FileManager(ref oTools).Add(ref iFileId, sPath, ref sErr) == 1, sErr);
+            int iFileId = Store(Path.Combine(Path.GetTempPath(), "tsig_" + iMode + ".html"), sHtml);
             Db.Exec("INSERT INTO CORRESPONDENCE_SIGNATURE (SIGN_ID,LOGIN_NAME,FILE_ID,CORR_MODE) VALUES (" + (99050 + iMode) + ",'" + sLoginName + "'," + iFileId + "," + iMode + ")");
             return iFileId;
         }
@@ -71,11 +56,6 @@ namespace Desktop.Tests
         {
             return Db.Get("*,SELECT S.SIGN_ID,S.CORR_MODE,S.FILE_ID,F.ORIGINAL_F_NAME,F.FILE_TYPE FROM CORRESPONDENCE_SIGNATURE S " +
                           "LEFT JOIN FILE_INDEX F ON F.FILE_ID=S.FILE_ID WHERE S.LOGIN_NAME='" + sLoginName + "' ORDER BY S.CORR_MODE").Tables[0];
-        }
-
-        static string Stored(int iFileId)
-        {
-            return File.ReadAllText(Path.Combine(Db.NewTools().FileStorePath, iFileId.ToString()));
         }
 
         [Fact]
