@@ -82,6 +82,11 @@ namespace Nucleus_GateWay
             return GetSchema_Document((NucleusEnumerators.Document.Operations)oOperation, ref oDs, ref sErr);
         }
 
+        /// <summary>The files of the documents, IDOC_ID and FILE_ID: their own, their revisions', their versions' and
+        /// the files associated with them.</summary>
+        const string sDocumentFiles = "SELECT IDOC_ID, FILE_ID FROM DOC_INFO UNION SELECT IDOC_ID, FILE_ID FROM DOC_INFO_REV UNION " +
+                                      "SELECT IDOC_ID, FILE_ID FROM DOC_INFO_VER UNION SELECT LINK_OBJECT_ID, FILE_ID FROM DOC_INFO_ASSO";
+
         /// <summary>
         /// Fetches the files of the INPUT_MAIN rows (schema of a copy operation) from the file store. Each row gets
         /// _PROCESS_STATUS_ (1: the file is stored), FILE_URL (where it is stored) and CAN_COPY (1: the user may read
@@ -109,13 +114,11 @@ namespace Nucleus_GateWay
                 {
                     int iFileId = Convert.ToInt32(oRow["FILE_ID"]);
                     DataSet oFile = null;
-                    if (oTools.Query("SELECT FI.ORIGINAL_F_NAME, D.IDOC_ID FROM FILE_INDEX FI LEFT JOIN (" +
-                                     "SELECT IDOC_ID, FILE_ID FROM DOC_INFO UNION SELECT IDOC_ID, FILE_ID FROM DOC_INFO_REV UNION " +
-                                     "SELECT IDOC_ID, FILE_ID FROM DOC_INFO_VER UNION SELECT LINK_OBJECT_ID, FILE_ID FROM DOC_INFO_ASSO" +
-                                     ") D ON D.FILE_ID = FI.FILE_ID WHERE FI.FILE_ID = @p0", new object[] { iFileId }, ref oFile, ref sErr) != 1)
+                    if (oTools.Query("SELECT FI.ORIGINAL_F_NAME, D.IDOC_ID FROM FILE_INDEX FI LEFT JOIN (" + sDocumentFiles + ") D ON D.FILE_ID = FI.FILE_ID WHERE FI.FILE_ID = @p0",
+                                     new object[] { iFileId }, ref oFile, ref sErr) != 1)
                         return NucleusEnumerators.ReturnCode_Nucleus.Failure;
 
-                    string sStored = Path.Combine(oTools.FileStorePath, iFileId.ToString());
+                    string sStored = FileManager.FileManager.StoredFile(oTools, iFileId);
                     string sError = null;
                     oRow["_PROCESS_STATUS_"] = 0;
                     oRow["CAN_COPY"] = 0;
@@ -422,8 +425,7 @@ namespace Nucleus_GateWay
         /// </summary>
         public NucleusEnumerators.ReturnCode_Nucleus DeleteDocument(ref DataSet oDs, ref string sErr)
         {
-            const string sFiles = "SELECT FILE_ID FROM DOC_INFO WHERE IDOC_ID = @p0 UNION SELECT FILE_ID FROM DOC_INFO_REV WHERE IDOC_ID = @p0 " +
-                                  "UNION SELECT FILE_ID FROM DOC_INFO_VER WHERE IDOC_ID = @p0 UNION SELECT FILE_ID FROM DOC_INFO_ASSO WHERE LINK_OBJECT_ID = @p0";
+            const string sFiles = "SELECT FILE_ID FROM (" + sDocumentFiles + ") D WHERE IDOC_ID = @p0";
             const string sCorr = "SELECT CORR_ID FROM DOC_CORRESPONDENCE WHERE IDOC_ID = @p0";
             string[] sDelete = {
                 "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID IN (" + sCorr + ")",
@@ -452,7 +454,7 @@ namespace Nucleus_GateWay
                         return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                     foreach (DataRow oFile in oFiles.Tables[0].Rows)
                         if (oFile["FILE_ID"] != DBNull.Value)
-                            File.Delete(Path.Combine(oTools.FileStorePath, oFile["FILE_ID"].ToString()));
+                            File.Delete(FileManager.FileManager.StoredFile(oTools, Convert.ToInt32(oFile["FILE_ID"])));
                 }
                 return NucleusEnumerators.ReturnCode_Nucleus.Success;
             }
@@ -478,7 +480,7 @@ namespace Nucleus_GateWay
                 List<object[]> lstValues = new List<object[]>();
                 if (iFileId > 0 && iFileId != iUploadedId)
                 {
-                    File.Copy(Path.Combine(oTools.FileStorePath, iUploadedId.ToString()), Path.Combine(oTools.FileStorePath, iFileId.ToString()), true);
+                    File.Copy(FileManager.FileManager.StoredFile(oTools, iUploadedId), FileManager.FileManager.StoredFile(oTools, iFileId), true);
                     lstSql.Add("DELETE FROM FILE_INDEX WHERE FILE_ID = @p0");
                     lstValues.Add(new object[] { iUploadedId });
                 }
@@ -489,7 +491,7 @@ namespace Nucleus_GateWay
                 if (oTools.Execute(lstSql.ToArray(), lstValues.ToArray(), ref sErr) != 1)
                     return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                 if (iFileId != iUploadedId)
-                    File.Delete(Path.Combine(oTools.FileStorePath, iUploadedId.ToString()));
+                    File.Delete(FileManager.FileManager.StoredFile(oTools, iUploadedId));
                 return NucleusEnumerators.ReturnCode_Nucleus.Success;
             }
             catch (Exception ex)
@@ -618,7 +620,7 @@ namespace Nucleus_GateWay
         }
 
         /// <summary>An INSERT of oValues (and of sKey = oKey, when given) into sTable.</summary>
-        static void Insert(List<string> lstSql, List<object[]> lstValues, string sTable, Dictionary<string, object> oValues, string sKey = null, object oKey = null)
+        internal static void Insert(List<string> lstSql, List<object[]> lstValues, string sTable, Dictionary<string, object> oValues, string sKey = null, object oKey = null)
         {
             if (sKey != null)
                 oValues[sKey] = oKey;
@@ -743,14 +745,13 @@ namespace Nucleus_GateWay
             oDs = new DataSet();
             foreach (string sTable in lstAsked.Concat(sDetailTables).Distinct())
             {
+                // a table not asked for comes with its columns only
                 DataSet oDetail = null;
-                if (oTools.Query(sDetailQueries[Array.IndexOf(sDetailTables, sTable)], new object[] { iDocId }, ref oDetail, ref sErr) != 1)
+                if (oTools.Query(sDetailQueries[Array.IndexOf(sDetailTables, sTable)] + (lstAsked.Contains(sTable) ? "" : " LIMIT 0"), new object[] { iDocId }, ref oDetail, ref sErr) != 1)
                     return NucleusEnumerators.ReturnCode_Nucleus.Failure;
                 DataTable oTable = oDetail.Tables[0];
                 oDetail.Tables.Remove(oTable);
                 oTable.TableName = sTable;
-                if (!lstAsked.Contains(sTable))
-                    oTable.Rows.Clear();
                 oDs.Tables.Add(oTable);
             }
             return NucleusEnumerators.ReturnCode_Nucleus.Success;

@@ -17,6 +17,8 @@ namespace Search
 
         Tools oTools;
         const string sExternal = "External resource";
+        /// <summary>The group filter of the user lists: GROUP_DESC and KEY, a member's login.</summary>
+        const string sGroupMembers = "SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC";
 
         #endregion
 
@@ -62,16 +64,16 @@ namespace Search
             {
                 if (oTools.Query("SELECT LOGIN_NAME AS KEY, USER_NAME AS NAME, 'User' AS KIND FROM USER_MSTR WHERE USERDISABLED = 0 ORDER BY LOGIN_NAME",
                                  new object[0], ref oDsUsers, ref sErr) != 1
-                    || oTools.Query("SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC",
-                                    new object[0], ref oDsGroups, ref sErr) != 1)
+                    || oTools.Query(sGroupMembers, new object[0], ref oDsGroups, ref sErr) != 1)
                     return -1;
                 DataTable oRows = oDsUsers.Tables[0];
                 DataTable oGroups = oDsGroups.Tables[0];
                 if (bFromCorr && iCorrOrderId > 0)
                 {
                     DataSet oDsExt = null;
-                    if (oTools.Query("SELECT EMAIL_ADDRESS, RESOURCE_NAME FROM ORDER_RESOURCES_EXT WHERE ORDER_ID = @p0 ORDER BY EMAIL_ADDRESS",
-                                     new object[] { iCorrOrderId }, ref oDsExt, ref sErr) != 1)
+                    if (new Nucleus_GateWay.cProject(ref oTools).GetProjectDetails(iCorrOrderId, oTools.LoginName, ref oDsExt,
+                            new List<NucleusEnumerators.Project.ProjectProperties> { NucleusEnumerators.Project.ProjectProperties.ExtResources }, ref sErr)
+                        != NucleusEnumerators.ReturnCode_Nucleus.Success)
                         return -1;
                     foreach (DataRow oExt in oDsExt.Tables[0].Rows)
                     {
@@ -190,8 +192,7 @@ namespace Search
             try
             {
                 if (oTools.Query("SELECT LOGIN_NAME, USER_NAME FROM USER_MSTR WHERE USERDISABLED = 0 ORDER BY LOGIN_NAME", new object[0], ref oDsUsers, ref sErr) != 1
-                    || oTools.Query("SELECT G.GROUP_DESC, UIG.LOGIN_NAME AS KEY FROM USER_GROUP_MSTR G INNER JOIN USERS_IN_GROUP UIG ON UIG.GROUP_CODE = G.GROUP_CODE ORDER BY G.GROUP_DESC",
-                                    new object[0], ref oDsGroups, ref sErr) != 1)
+                    || oTools.Query(sGroupMembers, new object[0], ref oDsGroups, ref sErr) != 1)
                     return -1;
                 oDs = new DataSet();
                 DataTable oChosen = oDs.Tables.Add();

@@ -81,16 +81,8 @@ namespace Utilities
                     return -1;
                 oRow["DOC_ID_ASSO"] = iAssoId;
                 oRow["FILE_ID"] = iFileId;
-                List<string> lstColumns = new List<string>();
-                List<object> lstRow = new List<object>();
-                foreach (DataColumn oColumn in oAsso.Columns)
-                    if (oColumn.ColumnName != "ORIGINAL_F_NAME" && oColumn.ColumnName != "FILE_TYPE")
-                    {
-                        lstColumns.Add(oColumn.ColumnName);
-                        lstRow.Add(oRow[oColumn]);
-                    }
-                lstSql.Add("INSERT INTO DOC_INFO_ASSO (" + string.Join(", ", lstColumns) + ") VALUES (" + string.Join(", ", lstColumns.Select((o, i) => "@p" + i)) + ")");
-                lstValues.Add(lstRow.ToArray());
+                Nucleus_GateWay.cDocument.Insert(lstSql, lstValues, "DOC_INFO_ASSO", oAsso.Columns.Cast<DataColumn>()
+                    .Where(o => o.ColumnName != "ORIGINAL_F_NAME" && o.ColumnName != "FILE_TYPE").ToDictionary(o => o.ColumnName, o => oRow[o]));
                 lstNew.Add(oRow);
             }
             if (oTools.Execute(lstSql.ToArray(), lstValues.ToArray(), ref sErr) != 1)
@@ -100,7 +92,7 @@ namespace Utilities
                 DataSet oUndo = null;
                 string sUndo = string.Empty;
                 oTools.Query("DELETE FROM FILE_INDEX WHERE FILE_ID = @p0", new object[] { iFileId }, ref oUndo, ref sUndo);
-                File.Delete(Path.Combine(oTools.FileStorePath, iFileId.ToString()));
+                File.Delete(FileManager.FileManager.StoredFile(oTools, iFileId));
                 return -1;
             }
             foreach (DataRow oRow in lstNew)
@@ -120,7 +112,7 @@ namespace Utilities
                                new[] { new object[] { iDocIdAsso }, new object[] { oDs.Tables[0].Rows.Count > 0 ? oDs.Tables[0].Rows[0][0] : DBNull.Value } }, ref sErr) != 1)
                 return -1;
             if (oDs.Tables[0].Rows.Count > 0 && oDs.Tables[0].Rows[0][0] != DBNull.Value)
-                File.Delete(Path.Combine(oTools.FileStorePath, oDs.Tables[0].Rows[0][0].ToString()));
+                File.Delete(FileManager.FileManager.StoredFile(oTools, Convert.ToInt32(oDs.Tables[0].Rows[0][0])));
             return 1;
         }
 
