@@ -414,6 +414,7 @@ namespace Correspondence
                         oMailTools = new Utilities.MailTools(ref oTools);
                     if (oMailTools.ValidateLoginAndMailIdInList(txtTo.Text.ToString(), ref oDsTo, ref sMail, 0, "To", false, ref sErr) == -1)
                         throw new Exception(sErr);
+                    sMail = string.Join(";", sMail.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Where(x => x.Contains("@")));
                     try
                     {
                         var getExtResources = txtTo.Text.Split(new char[] { ';' }).Where(x => x.IndexOf("+") == 0);
@@ -602,6 +603,7 @@ namespace Correspondence
                         oMailTools = new Utilities.MailTools(ref oTools);
                     if (oMailTools.ValidateLoginAndMailIdInList(txtcC.Text.ToString(), ref oDsCC, ref sMail1, 1, "CC", false, ref sErr) == -1)
                         throw new Exception(sErr);
+                    sMail1 = string.Join(";", sMail1.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Where(x => x.Contains("@")));
                     try
                     {
                         var getExtResources = txtcC.Text.Split(new char[] { ';' }).Where(x => x.IndexOf("+") == 0);

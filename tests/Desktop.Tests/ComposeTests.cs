@@ -37,7 +37,7 @@ namespace Desktop.Tests
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
             "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
-            "DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
+            "DELETE FROM ORDER_RESOURCES_EXT WHERE ORDER_ID BETWEEN 99091 AND 99099; DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM OBJECT_GENO_FIELDS WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM OBJECT_GENO_VIEW_LINK WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
             "DELETE FROM DP_LEVEL_DOC WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM GENEALOGY WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
             "DELETE FROM USERS_IN_GROUP WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_GROUP_MSTR WHERE GROUP_CODE BETWEEN 99091 AND 99099;" +
@@ -273,6 +273,32 @@ namespace Desktop.Tests
                 Assert.Equal(DateTime.Today.AddDays(2).ToString("dd-MM-yyyy") + " 18:00", Property(oForm, "EXPECTED_REPLY_RECEIPT_DATE")["DEFAULT_VALUE"]);   // high: 2 days
                 Assert.Equal("02-03-2026 10:30", Property(oForm, "LETTER_DATE")["DEFAULT_VALUE"]);
                 Assert.Equal("Electrical", Property(oForm, "CHAR_91")["DEFAULT_VALUE"]);
+            }
+        }
+
+        [Fact]
+        public void Picking_projects_keeps_what_To_and_Cc_hold_and_adds_each_projects_external_addresses()
+        {
+            Db.Exec("INSERT INTO ORDER_MASTER (ORDER_ID,ORDER_NO) VALUES (99092,'TCMP-PRJ2'),(99093,'TCMP-PRJ3')",
+                    "INSERT INTO ORDER_RESOURCES_EXT VALUES (99092,'Ann Architect','ann@example.org'),(99093,'Ben Builder','ben@example.org')");
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Control txtTo = Find<Control>(oForm, "txtTo"), txtcC = Find<Control>(oForm, "txtcC");
+                foreach (var oBox in new[] { Tuple.Create(txtTo, "tcmp_to(Tom To);+TCMP_SITE;ext@example.org"), Tuple.Create(txtcC, "tcmp_cc(Cora Copy);") })
+                {
+                    Invoke(oBox.Item1, "OnEnter", EventArgs.Empty);
+                    oBox.Item1.Text = oBox.Item2;
+                    Invoke(oBox.Item1, "OnValidating", new System.ComponentModel.CancelEventArgs());
+                }
+                Press(Edit(oForm, "ORDER_ID"), "x", Pick("TCMP-PRJ2"));
+                Press(Edit(oForm, "ORDER_ID"), "x", Pick("TCMP-PRJ3"));
+                Assert.Equal("tcmp_to(Tom To);+TCMP_SITE;ext@example.org;ann@example.org; ben@example.org; ", txtTo.Text);
+                Assert.Equal("tcmp_cc(Cora Copy);ann@example.org; ben@example.org; ", txtcC.Text);
+
+                Find<Control>(oForm, "txtSubject").Text = "Site visit";
+                Assert.Equal(new[] { "Correspondence sent successfully." }, Dialogs.While(() => Button(oForm, "tsbSend").PerformClick(), f => Dialogs.Click(f, "OK")));
+                Assert.Equal(new[] { "0/ann@example.org", "0/ben@example.org", "0/ext@example.org", "0/tcmp_cc", "0/tcmp_to", "1/ann@example.org", "1/ben@example.org", "1/tcmp_cc" },
+                             Column("SELECT RECIPIENTS_TYPE, RECIPIENTS FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID = " + Saved()["CORR_ID"] + " ORDER BY 1, 2"));
             }
         }
 

@@ -172,11 +172,11 @@ namespace Desktop.Tests
             Assert.Equal(new[] { "tsave_a/Ann A/0/0", "tsave_b/Bob B/0/0", "site@example.org/site@example.org/0/1", "tsave_c/Cid C/1/0" },
                          oDs.Tables[0].Rows.Cast<DataRow>().Select(o => o["LOGIN_NAME"] + "/" + o["USER_NAME"] + "/" + o["CC"] + "/" + o["EXT_MAIL_ID"]));
 
-            // the To button's form: the users for the picker, the addresses apart, the groups left to the caller
+            // the list's form: the users for the picker, and the list as the box shows it
             string sMailIds = string.Empty;
             Assert.Equal(1, oMailTools.ValidateLoginAndMailIdInList("tsave_a(Ann A);+Save testers;site@example.org", ref oDs, ref sMailIds, 0, "To", false, ref sErr));
             Assert.Equal(new[] { "tsave_a" }, oDs.Tables[0].Rows.Cast<DataRow>().Select(o => o["LOGIN_NAME"].ToString()));
-            Assert.Equal("site@example.org", sMailIds);
+            Assert.Equal("tsave_a(Ann A);+Save testers;site@example.org;", sMailIds);
         }
 
         [Fact]

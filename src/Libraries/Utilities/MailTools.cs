@@ -62,25 +62,26 @@ namespace Utilities
 
         /// <summary>
         /// The users of list sList (one of a mail's lists, sListName "To" or "CC"; each gets CC iCC) in oDs.Tables[0] as
-        /// ValidateLoginAndMailId gives them, its e-mail addresses in sMailIds (parted by ";"); a +GROUP is expanded when
-        /// bExpandGroups, else left out. -1 with sErr naming the entries that are not valid (M_1614 for To, M_1608 for Cc).
+        /// ValidateLoginAndMailId gives them; a +GROUP is expanded when bExpandGroups, else left out. sMailIds: the list as
+        /// the box shows it, each entry ("login(User Name)", "+GROUP", address) followed by ";". -1 with sErr naming the
+        /// entries that are not valid (M_1614 for To, M_1608 for Cc).
         /// </summary>
         public int ValidateLoginAndMailIdInList(string sList, ref DataSet oDs, ref string sMailIds, int iCC, string sListName, bool bExpandGroups, ref string sErr)
         {
-            List<string> lstInvalid = new List<string>();
+            List<string> lstInvalid = new List<string>(), lstEntries = new List<string>();
             oDs = new DataSet();
             DataTable oRecipients = NewRecipientTable(oDs);
             DataSet oUsers = null;
             if (oTools.Query(sUsers, new object[0], ref oUsers, ref sErr) != 1)
                 return -1;
-            AddRecipients(oRecipients, oUsers, sList, iCC, bExpandGroups, false, true, lstInvalid);
+            AddRecipients(oRecipients, oUsers, sList, iCC, bExpandGroups, false, true, lstInvalid, lstEntries);
             if (lstInvalid.Count > 0)
             {
                 sErr = WMsg.MsgManager.GetMessage(sListName == "To" ? "M_1614" : "M_1608") + string.Join("; ", lstInvalid);
                 return -1;
             }
+            sMailIds = string.Concat(lstEntries.Select(o => o + ";"));
             DataRow[] oMailIds = oRecipients.Select("EXT_MAIL_ID = 1");
-            sMailIds = string.Join(";", oMailIds.Select(o => o["LOGIN_NAME"].ToString()));
             foreach (DataRow oRow in oMailIds)
                 oRecipients.Rows.Remove(oRow);
             oRecipients.AcceptChanges();
@@ -103,8 +104,9 @@ namespace Utilities
                               "SELECT GROUP_DESC FROM USER_GROUP_MSTR";
 
         /// <summary>The entries of list sList as rows of oRecipients (CC iCC), checked against oDs (sUsers); the invalid ones
-        /// go to lstInvalid.</summary>
-        static void AddRecipients(DataTable oRecipients, DataSet oDs, string sList, int iCC, bool bExpandGroups, bool bIncludeDisabled, bool bCheckMailIds, List<string> lstInvalid)
+        /// go to lstInvalid, the valid ones as the lists show them to lstEntries.</summary>
+        static void AddRecipients(DataTable oRecipients, DataSet oDs, string sList, int iCC, bool bExpandGroups, bool bIncludeDisabled, bool bCheckMailIds, List<string> lstInvalid,
+                                  List<string> lstEntries = null)
         {
             string[] sPlaceholders = { WMsg.MsgManager.GetCaptions("M_8509"), WMsg.MsgManager.GetCaptions("M_8510") };
             foreach (string sItem in (sList ?? string.Empty).Split(';'))
@@ -112,6 +114,7 @@ namespace Utilities
                 string sEntry = sItem.Trim();
                 if (sEntry.Length == 0 || sPlaceholders.Contains(sEntry))
                     continue;
+                int iInvalid = lstInvalid.Count;
                 if (sEntry.StartsWith("+"))
                 {
                     string sGroup = sEntry.Substring(1).Trim();
@@ -137,8 +140,13 @@ namespace Utilities
                     if (oUser == null)
                         lstInvalid.Add(sLogin);
                     else
+                    {
                         AddRecipient(oRecipients, oUser["LOGIN_NAME"].ToString(), oUser["USER_NAME"].ToString(), iCC, 0);
+                        sEntry = oUser["LOGIN_NAME"] + "(" + oUser["USER_NAME"] + ")";
+                    }
                 }
+                if (lstEntries != null && lstInvalid.Count == iInvalid)
+                    lstEntries.Add(sEntry);
             }
         }
 
