@@ -222,6 +222,7 @@ namespace Correspondence
                     FileManager.FileManager oFileManager = new FileManager.FileManager(ref oTools);
                     int.TryParse(oDocDetails.Tables[0].Rows[0]["FILE_ID"].ToString(), out iFileID);
                     int.TryParse(oDocDetails.Tables[0].Rows[0]["GENO_KEY"].ToString(), out iGenoKey);
+                    int.TryParse(oDocDetails.Tables[0].Rows[0]["ORDER_ID"].ToString(), out iOrderId);
 
                     string sCorrespondencePath = sMainCorrespondencePath + oDocDetails.Tables[0].Rows[0]["ORIGINAL_F_NAME"].ToString();
                     FileID = iFileID;

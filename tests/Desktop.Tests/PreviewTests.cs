@@ -165,6 +165,23 @@ namespace Desktop.Tests
         }
 
         [Fact]
+        public void Copy_out_of_a_projects_correspondence_is_below_the_projects_folder()
+        {
+            string sProjectPath = Path.Combine(sTemp, "project");
+            Directory.CreateDirectory(sProjectPath);
+            Db.Exec("UPDATE DP_LEVEL_DOC SET COMMON_COPY_OUT_PATH=NULL WHERE GENO_KEY=99061",
+                    "INSERT INTO ORDER_MASTER (ORDER_ID,ORDER_NO,COMMON_COPY_OUT_PATH) VALUES (99061,'TPREV-PRJ','" + sProjectPath + "')",
+                    "UPDATE DOC_INFO SET ORDER_ID=99061 WHERE IDOC_ID=99061");
+            using (Form oForm = Open("tprev_rcpt", 99061))
+            {
+                Attachment(oForm, "tprev_report.txt", "saveToolStripMenuItem", SaveAs(Path.Combine(sCopyOutPath, "tprev_report.txt")));
+                Assert.False(File.Exists(Path.Combine(sCopyOutPath, "tprev_report.txt")));
+                Attachment(oForm, "tprev_report.txt", "saveToolStripMenuItem", SaveAs(Path.Combine(sProjectPath, "tprev_report.txt")));
+                Assert.True(File.Exists(Path.Combine(sProjectPath, "tprev_report.txt")));
+            }
+        }
+
+        [Fact]
         public void Copy_out_of_a_document_the_user_may_not_read_lists_it_in_the_status_window_and_writes_nothing()
         {
             Db.Exec("INSERT INTO OBJECT_RIGHTS VALUES (1,99062,99062,1)");   // only Archivists may read TPREV-DOC-1
