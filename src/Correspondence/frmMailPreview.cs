@@ -243,8 +243,9 @@ namespace Correspondence
                 }
                 LinkedFilesDownload();
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(ex.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
             }
         }
 
@@ -977,6 +978,7 @@ namespace Correspondence
                             if (!dlgSave.FileName.StartsWith(sCopyOutPath1))
                             {
                                 sErr = "Copy Out path should begin with " + sCopyOutPath1;
+                                MessageBox.Show(sErr, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                                 return;
                             }
                         }
@@ -1055,7 +1057,7 @@ namespace Correspondence
             }
             catch (Exception ex)
             {
-
+                MessageBox.Show(ex.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
             }
         }
 

@@ -147,8 +147,9 @@ namespace Desktop.Tests
                 Attachment(oForm, "TPREV-DOC-1", "saveToolStripMenuItem", SaveAs(Path.Combine(sCopyOutPath, "tprev_drawings.txt")));
                 Assert.Equal("Drawing list rev B: A-101, A-102.", File.ReadAllText(Path.Combine(sCopyOutPath, "tprev_drawings.txt")));
 
-                // the genealogy's copy-out folder is the rule: a path outside it gets nothing
-                Attachment(oForm, "tprev_report.txt", "saveToolStripMenuItem", SaveAs(Path.Combine(sElsewhere, "tprev_report.txt")));
+                // the genealogy's copy-out folder is the rule: a path outside it gets nothing, and the user is told
+                Assert.Equal(new[] { "Save As", "Copy Out path should begin with " + sCopyOutPath },
+                             Attachment(oForm, "tprev_report.txt", "saveToolStripMenuItem", f => { if (f.Text == "Save As") SaveAs(Path.Combine(sElsewhere, "tprev_report.txt"))(f); else Dialogs.Click(f, "OK"); }));
                 Assert.False(File.Exists(Path.Combine(sElsewhere, "tprev_report.txt")));
 
                 ToolStripItem oCopyOut = Button(oForm, "tsbCopyCorres");
