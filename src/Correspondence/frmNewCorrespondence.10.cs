@@ -465,8 +465,9 @@ namespace Correspondence
 
                 DownloadMainFile(oDsAttachments);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                rsErr = ex.Message;
             }
             finally
             {
