@@ -266,7 +266,7 @@ namespace Correspondence
             }
             catch (Exception exp)
             {
-              
+                MessageBox.Show(exp.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
             }
         }
         private void CreateDirectory()
@@ -433,9 +433,9 @@ namespace Correspondence
                             oDrCustom = oDsCorrespondenceProperties.Tables[0].NewRow();
                             oDrCustom["GROUP_DESCRIPTION"] = "Custom Details";
                             if (oDsCustom.Tables[0].Rows[i]["IS_MANDATORY"].ToString().Length > 0 && oDsCustom.Tables[0].Rows[i]["IS_MANDATORY"].ToString() == "1")
-                                oDrCustom["PROPERTY"] = oDsCustom.Tables[0].Rows[i]["CHAR_NAME"].ToString() + "*";
+                                oDrCustom["FIELD_DESCRIPTION"] = oDsCustom.Tables[0].Rows[i]["CHAR_NAME"].ToString() + "*";
                             else
-                                oDrCustom["PROPERTY"] = oDsCustom.Tables[0].Rows[i]["CHAR_NAME"].ToString();
+                                oDrCustom["FIELD_DESCRIPTION"] = oDsCustom.Tables[0].Rows[i]["CHAR_NAME"].ToString();
                             oDrCustom["FIELD_NAME"] = oDsCustom.Tables[0].Rows[i]["FIELD_NAME"].ToString();
                             oDrCustom["DEFAULT_VALUE"] = oDsCustom.Tables[0].Rows[i]["DEFAULT_VALUE"].ToString();
                             oDrCustom["IS_MANDATORY"] = oDsCustom.Tables[0].Rows[i]["IS_MANDATORY"];
