@@ -233,6 +233,7 @@ namespace Correspondence
                 {
                     if (iIsCustom == 1)
                     {
+                        this.grdviewDoc.Columns["DEFAULT_VALUE"].OptionsColumn.ReadOnly = false;
                         if (sPropertyFieldName.Length > 0)
                         {
                             CustomPropertyColumnCreation();
@@ -512,7 +513,7 @@ namespace Correspondence
                         {
                             oDsCustomLov.Tables[0].DefaultView.RowFilter = "CHAR_ID=" + iCharId;
                             sLOVValues = sLOVValues.Replace(",", "','");
-                            oDsCustomLov.Tables[0].DefaultView.RowFilter = string.Format("LOV_VALUE in ('{0}')", oTools.CompileSQL(sLOVValues));
+                            oDsCustomLov.Tables[0].DefaultView.RowFilter = string.Format("CHAR_ID={0} AND LOV_VALUE in ('{1}')", iCharId, oTools.CompileSQL(sLOVValues));
                             dtLOv = oDsCustomLov.Tables[0].DefaultView.ToTable();
                         }
 
