@@ -511,6 +511,7 @@ namespace Correspondence
 							if(!sfd.FileName.StartsWith(sCopyPath))
 							{
 								sErrorMessage				=	"Copy Out path should begin with " + sCopyPath;
+								MessageBox.Show(sErrorMessage,oTools.ApplicationName,MessageBoxButtons.OK,MessageBoxIcon.Warning);
 								return;
 							}
 						}
@@ -591,8 +592,9 @@ namespace Correspondence
 					}
 				}
             }
-			catch(Exception)
+			catch(Exception ex)
 			{
+				MessageBox.Show(ex.Message,oTools.ApplicationName,MessageBoxButtons.OK,MessageBoxIcon.Warning);
 			}
 		}
 	}
