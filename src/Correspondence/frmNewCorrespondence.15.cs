@@ -434,7 +434,7 @@ namespace Correspondence
                             sValues = dsCharString.Tables[0].Rows[i]["CHAR_VALUE"].ToString().Split(new char[] { ',' },StringSplitOptions.RemoveEmptyEntries);
                             for (int j = 0; j < sValues.Length; j++)
                             {
-                                DataRow[] foundRow1 = oDsAddLovID.Tables[0].Select("FIELD_NAME='" + sFieldName + "' AND LOV_DISPLAY='" + sValues[j].ToString() + "' AND OBJECT_ID='" +
+                                DataRow[] foundRow1 = oDsAddLovID.Tables[0].Select("FIELD_NAME='" + sFieldName + "' AND LOV_DISPLAY='" + oTools.CompileSQL(sValues[j].ToString()) + "' AND OBJECT_ID='" +
                                 iDocID + "'");
                                 if (foundRow1 != null && foundRow1.Length > 0)
                                 {
