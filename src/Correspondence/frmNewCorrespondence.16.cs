@@ -116,7 +116,7 @@ namespace Correspondence
 
                     if (iOrderID != -2)
                     {
-                        saTemp[0] = "*,ZDOC_REV_SERIES_ID  FROM ORDER_MASTER WHERE ORDER_ID =" + iOrderID;
+                        saTemp[0] = "*,SELECT DOC_REV_SERIES_ID  FROM ORDER_MASTER WHERE ORDER_ID =" + iOrderID;
                         iRValue = this.oTools.GetData(this.oTools.Native, saTemp, ref oDs, ref sErrorMsg);
 
                         if (iRValue == 1 && oDs != null && oDs.Tables.Count > 0 && oDs.Tables[0].Rows.Count > 0)

@@ -36,7 +36,7 @@ namespace Desktop.Tests
             "DELETE FROM MAIL_SETTINGS_USR WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_CACHE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM USER_PERSONAL_SETTINGS WHERE LOGIN_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CORRESPONDENCE_SIGNATURE WHERE LOGIN_NAME LIKE 'tcmp_%'; DELETE FROM FILE_INDEX WHERE ORIGINAL_F_NAME LIKE 'tcmp_%';" +
             "DELETE FROM CUSTOM_LOV_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_OBJECT_TYPE_CHAR_LINK WHERE CHAR_ID = 99091;" +
-            "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
+            "DELETE FROM CUSTOM_CHAR_MSTR WHERE CHAR_ID = 99091; DELETE FROM REV_SERIES_DTL_MSTR WHERE REV_SERIES_ID = 99091; DELETE FROM PROJECT_VIEW WHERE ORDER_ID = 99091; DELETE FROM CUSTOM_CLASS_MSTR WHERE CLASS_ID = 99091;" +
             "DELETE FROM ORDER_RESOURCES_EXT WHERE ORDER_ID BETWEEN 99091 AND 99099; DELETE FROM ORDER_MASTER WHERE ORDER_ID BETWEEN 99091 AND 99099;" +
             "DELETE FROM OBJECT_GENO_FIELDS WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM OBJECT_GENO_VIEW_LINK WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
             "DELETE FROM DP_LEVEL_DOC WHERE GENO_KEY BETWEEN 99091 AND 99099; DELETE FROM GENEALOGY WHERE GENO_KEY BETWEEN 99091 AND 99099;" +
@@ -401,6 +401,20 @@ namespace Desktop.Tests
                 Assert.DoesNotContain("typed before", sHtml);
                 Assert.Matches("<p>the site opens on Monday.</p>.*<p>Kind regards, Sam</p>", sHtml);
             }
+        }
+
+        [Fact]
+        public void Correspondence_in_a_projects_view_is_saved_in_the_projects_revision_series()
+        {
+            Db.Exec("INSERT INTO PROJECT_VIEW VALUES (3,99091)", "UPDATE ORDER_MASTER SET DOC_REV_SERIES_ID = 99091 WHERE ORDER_ID = 99091",
+                    "INSERT INTO REV_SERIES_DTL_MSTR VALUES (99091,0,'P1')");
+            using (Form oForm = Open("tcmp_send", "new", "99091"))
+            {
+                Assert.Equal("TCMP-PRJ", Property(oForm, "ORDER_ID")["DEFAULT_VALUE"]);
+                Find<Control>(oForm, "txtSubject").Text = "Site visit";
+                Assert.Equal(new[] { "Correspondence successfully added." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+            }
+            Assert.Equal(99091, Saved()["REV_SERIES_ID"]);
         }
 
         /// <summary>Answers the file dialog with the path (typed into its file name box, above the file type box).</summary>
