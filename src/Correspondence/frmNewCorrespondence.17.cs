@@ -281,9 +281,9 @@ namespace Correspondence
             {
                 if (!(oDsCorrespondenceProperties != null && oDsCorrespondenceProperties.Tables.Count != 0)
                 || oDsCorrespondenceProperties.Tables[0].Rows.Count == 0) return;
-                RowArr = oDsCorrespondenceProperties.Tables[0].Select("FIELD_NAME ='END_OF_LIFE'"
+                RowArr = oDsCorrespondenceProperties.Tables[0].Select("(FIELD_NAME ='END_OF_LIFE'"
                 + " OR FIELD_NAME ='EXT_AGENCY_TRN_RCPT_DATE' OR FIELD_NAME ='EXPECTED_REPLY_RECEIPT_DATE' OR FIELD_NAME ='LETTER_DATE'" 
-                + " OR FIELD_NAME ='CORR_ISSUE_DATE' OR FIELD_NAME ='EXPECTED_REPLY_DATE' OR FIELD_NAME ='CORR_RECEIPT_DATE' AND VIEW_ID="
+                + " OR FIELD_NAME ='CORR_ISSUE_DATE' OR FIELD_NAME ='EXPECTED_REPLY_DATE' OR FIELD_NAME ='CORR_RECEIPT_DATE') AND VIEW_ID="
                 + iViewID + " AND VIEW_TYPE=" + iViewType);
                 if ((RowArr != null && RowArr.Length != 0))
                 {
@@ -531,6 +531,10 @@ namespace Correspondence
 
             try
             {
+                DataRow[] drOrder = oDsCorrespondenceProperties.Tables[0].Select("FIELD_NAME='ORDER_ID' AND DEFAULT_VALUE_INTERNAL <> ''"
+                + " AND VIEW_ID =" + iPropertyViewValue + " AND VIEW_TYPE=" + iViewType);
+                if (drOrder != null && drOrder.Length != 0)
+                    int.TryParse(drOrder[0]["DEFAULT_VALUE_INTERNAL"].ToString(), out iOrderID);
                 if (iOrderID <= 0) return iRetVal;
                 sSQLArr[0] = "*,select GENO_KEY from ORDER_MASTER where ORDER_ID=" + iOrderID;
                 iResult = oTools.GetData(oTools.Native, sSQLArr, ref oDsOrder, ref sSqlStr);
