@@ -220,7 +220,7 @@ namespace Correspondence
                 {
                     e.Value = Convert.ToDateTime(e.Value.ToString(), DateTimeFormatInfo.CurrentInfo);
                 }
-                if (odttime.Hour != 0 && odttime.Minute != 0) e.Value = odttime;
+                if (odttime.Hour != 0 || odttime.Minute != 0) e.Value = odttime;
             }
             catch 
             { 
