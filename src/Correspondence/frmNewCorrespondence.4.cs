@@ -410,7 +410,7 @@ namespace Correspondence
                 {
                     this.txtTo.Font = new System.Drawing.Font("Tahoma", 8F, System.Drawing.FontStyle.Regular);
                     this.txtTo.ForeColor = System.Drawing.Color.Black;
-                    if (txtTo.Tag != null && txtTo.Tag.ToString() == "Type User(s) for Information here.")
+                    if (txtTo.Tag != null && txtTo.Tag.ToString() == "Type User(s) for Action here.")
                     {                        
                         txtTo.Text = string.Empty;
                         txtTo.Tag = null;
@@ -443,20 +443,20 @@ namespace Correspondence
                 oDtCcUserDistinct = new DataView(oDtCcUser).ToTable(true, "LOGIN_NAME", "USER_NAME");                
                 if (oDtCcUserDistinct != null && oDtCcUserDistinct.Rows.Count > 0)
                 {
-                    if (txtTo.Tag != null && txtTo.Tag.ToString() == "Type User(s) for Information here.")
+                    if (txtcC.Tag != null && txtcC.Tag.ToString() == "Type User(s) for Information here.")
                     {                        
-                        txtTo.Text = string.Empty;
-                        txtTo.Tag = null;
+                        txtcC.Text = string.Empty;
+                        txtcC.Tag = null;
                     }
-                    this.txtTo.ForeColor = System.Drawing.Color.Black;
-                    this.txtTo.Font = new System.Drawing.Font("Tahoma", 8F, System.Drawing.FontStyle.Regular);
+                    this.txtcC.ForeColor = System.Drawing.Color.Black;
+                    this.txtcC.Font = new System.Drawing.Font("Tahoma", 8F, System.Drawing.FontStyle.Regular);
                     foreach (DataRow dr in oDtCcUserDistinct.Rows)
                     {
-                        txtTo.Text = txtTo.Text + ";" + (dr["LOGIN_NAME"].ToString()).Trim() + "(" + (dr["USER_NAME"].ToString()).Trim() + ")";
+                        txtcC.Text = txtcC.Text + ";" + (dr["LOGIN_NAME"].ToString()).Trim() + "(" + (dr["USER_NAME"].ToString()).Trim() + ")";
                     }
-                    if (this.txtTo.Text.IndexOf(";", 0, 1) != -1)
+                    if (this.txtcC.Text.IndexOf(";", 0, 1) != -1)
                     {
-                        this.txtTo.Text = this.txtTo.Text.Substring(1);
+                        this.txtcC.Text = this.txtcC.Text.Substring(1);
                     }
                 }
                 else
@@ -562,10 +562,13 @@ namespace Correspondence
                         }
                         if (dr.Length != 0)
                         {
+                            DataTable dtSelected = oDsTemplateInfo.Tables[0].Clone();
+                            foreach (DataRow drSelected in dr)
+                                dtSelected.ImportRow(drSelected);
                             oDsTemplateInfo.Tables[0].Rows.Clear();
                             for (int i = 0; i < dr.Length; i++)
                             {
-                                oDsTemplateInfo.Tables[0].ImportRow(dr[i]);
+                                oDsTemplateInfo.Tables[0].ImportRow(dtSelected.Rows[i]);
                             }
                             DataRow drTempInfo = oDsTemplateInfo.Tables[0].NewRow();
                             drTempInfo["TEMPLATE_NAME"] = string.Empty;
