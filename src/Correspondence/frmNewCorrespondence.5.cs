@@ -52,7 +52,7 @@ namespace Correspondence
                     {
                         if (sToWhom.Trim().Length > 0)
                             sToWhom += ",";
-                        sToWhom = sToWhom + "'" + oTools.CompileSQL(oDsTo.Tables[0].Rows[iCount]["LOGIN_NAME"].ToString()) + "'";
+                        sToWhom = sToWhom + "N'" + oTools.CompileSQL(oDsTo.Tables[0].Rows[iCount]["LOGIN_NAME"].ToString()) + "'";
                     }
                 }
 
