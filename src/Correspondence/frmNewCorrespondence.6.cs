@@ -316,7 +316,8 @@ namespace Correspondence
             {
 
                 DataSet oDsUploadDocuments = new DataSet();
-                ChooseMainDocToSave(ref oDsUploadDocuments);
+                if (ChooseMainDocToSave(ref oDsUploadDocuments) != (int)Enums.ReturnType.Success)
+                    throw new System.Exception("Unable to prepare the main document for saving.");
 
                 if (oDsUploadDocuments != null && oDsUploadDocuments.Tables.Count > 0 && oDsUploadDocuments.Tables[0].Rows.Count > 0)
                 {
