@@ -539,8 +539,7 @@ namespace Correspondence
                     mdoc.Save(sFilePath);
                     sCommentTargetPath = sFilePath;
 
-                    Byte[] b = File.ReadAllBytes(sFilePath);
-                    htmlMessage.Html = Encoding.Default.GetString(b);
+                    htmlMessage.Html = File.ReadAllText(sFilePath, Encoding.UTF8);
 
                 }
                 else sCommentTargetPath = string.Empty;
