@@ -65,6 +65,7 @@ namespace Correspondence
 						if (item["ROW_STATUS"].ToString() == "A")
 						{
 							oDsAttachments.Tables[0].Rows.Remove(item);
+							lsvAttachment.SelectedItems[0].Remove();
 						}
 						else if (item["ROW_STATUS"].ToString() == "O" && item["ATTACH_TYPE"].ToString() == "WRENCH")
 						{
@@ -555,7 +556,7 @@ namespace Correspondence
 						if (str.Length > 0)
 						{
 							DataRow dataRow = oDsAttachments.Tables[0].NewRow();
-							sFilePath = Path.GetFileName(str);
+							sFilePath = str;
 							string fileName = Path.GetFileName(sFilePath);
 							string str1 = Path.GetExtension(fileName);
 							dataRow["SOURCE_LOCATION"] = sFilePath;

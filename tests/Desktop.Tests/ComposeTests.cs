@@ -455,6 +455,14 @@ namespace Desktop.Tests
                 Assert.Equal(new[] { "Select Documents" }, Dialogs.While(() => Attach(oForm, "tsmsbWrenchDocument").PerformClick(), Pick("TCMP-DOC-1")));
                 Assert.Equal(new[] { "tcmp_report.txt", "TCMP-DOC-1" }, Attachments(oForm));
                 Assert.Equal(new[] { "Please save the correspondence" }, Dialogs.While(() => Attach(oForm, "tsmbNewDocument").PerformClick(), f => Dialogs.Click(f, "OK")));
+
+                // a file dropped on the list is kept with its folder, and saved with the others
+                string sDropped = Path.Combine(sTemp, "tcmp_dropped.txt");
+                File.WriteAllText(sDropped, "Dropped report");
+                Invoke(Find<ListView>(oForm, "lsvAttachment"), "OnDragDrop", new DragEventArgs(new DataObject(DataFormats.FileDrop, new[] { sDropped }), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy));
+                Find<Control>(oForm, "txtSubject").Text = "Site visit";
+                Assert.Equal(new[] { "Correspondence successfully added." }, Dialogs.While(() => Button(oForm, "tsbSave").PerformClick(), f => Dialogs.Click(f, "OK")));
+                Assert.Equal(new[] { "tcmp_dropped.txt", "tcmp_report.txt" }, Column("SELECT F.ORIGINAL_F_NAME FROM DOC_INFO_ASSO A INNER JOIN FILE_INDEX F ON F.FILE_ID = A.FILE_ID WHERE A.LINK_OBJECT_ID = " + Saved()["IDOC_ID"] + " ORDER BY 1"));
             }
         }
 
