@@ -586,8 +586,9 @@ namespace Correspondence
                 txtTo.ForeColor = System.Drawing.Color.Black;
                 txtTo.Font = new System.Drawing.Font("Tahoma", 8, System.Drawing.FontStyle.Regular);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                MessageBox.Show(oTools.GetMessage(WMsg.MsgManager.GetMessage("M_1025"), WMsg.ErrMsgEnum.ENS_0000004, true) + Environment.NewLine + ex.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
         }
         private void btnCc_Click(object sender, EventArgs e)
@@ -694,9 +695,14 @@ namespace Correspondence
                 txtcC.Text = "";
                 oDsCC.Tables[0].DefaultView.RowFilter = "ROW_STATUS<>'D'";
                 otable = oDsCC.Tables[0].DefaultView.ToTable();
+                DataTable oOtherTable = oDsCC.Tables.Count == 2 ? oDsCC.Tables[1].Copy() : null;
                 oDsCC.Tables.Remove(oDsCC.Tables[0]);
+                if (oOtherTable != null)
+                    oDsCC.Tables.Remove(oDsCC.Tables[0]);
                 oDsCC.AcceptChanges();
                 oDsCC.Tables.Add(otable);
+                if (oOtherTable != null)
+                    oDsCC.Tables.Add(oOtherTable);
                 oDsCC.AcceptChanges();
                 txtcC.Text = "";
                 for (int iRow = 0; iRow < oDsCC.Tables[0].Rows.Count; iRow++)
