@@ -242,7 +242,7 @@ namespace Correspondence
                         }
                         html.Save(FilePathSave);
                         Data = File.ReadAllBytes(FilePathSave);
-                        htmlEditor1.Html = Encoding.Default.GetString(Data);
+                        htmlEditor1.Html = Encoding.UTF8.GetString(Data);
                     }
 
                     MemoryStream oMs = new MemoryStream();
@@ -331,7 +331,7 @@ namespace Correspondence
                             FileManager.FileManager objFileM = new FileManager.FileManager(ref oTools);
                             if (objFileM.Copy(iFileId, sFile, ref sErr) != 1) throw new Exception(sErr);
                             Byte[] Data = File.ReadAllBytes(sFile);
-                            htmlEditor1.Html += Encoding.Default.GetString(Data);
+                            htmlEditor1.Html += Encoding.UTF8.GetString(Data);
                         }
                     }
                 }
@@ -376,7 +376,7 @@ namespace Correspondence
                                 if (objFileM.Copy(iFileId, sFile, ref sErr) != 1) throw new Exception(sErr);
 
                                 Byte[] Data = File.ReadAllBytes(sFile);
-                                htmlEditor1.Html += Encoding.Default.GetString(Data);
+                                htmlEditor1.Html += Encoding.UTF8.GetString(Data);
                             }
                         }
                     }
