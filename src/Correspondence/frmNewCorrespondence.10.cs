@@ -712,10 +712,10 @@ namespace Correspondence
                     byte[] mBytes = File.ReadAllBytes(sMainFile);
                     if (!bReply && !bReplyAll)
                     {
-                        htmlMessage.Html = Encoding.Default.GetString(mBytes);
+                        htmlMessage.Html = Encoding.UTF8.GetString(mBytes);
                     }
                     else
-                        sParentContent = Encoding.Default.GetString(mBytes);
+                        sParentContent = Encoding.UTF8.GetString(mBytes);
                 }
 
             }

@@ -607,7 +607,7 @@ namespace Correspondence
             string htmlMessageCaption = htmlMessage.Html;                   
             if (PresentHtmlBuffer.Length != 0 && PresentHtmlBuffer[0] != 0)
             {
-                htmlMessageCaption += System.Text.Encoding.Default.GetString(PresentHtmlBuffer);                
+                htmlMessageCaption += System.Text.Encoding.UTF8.GetString(PresentHtmlBuffer);                
             }           
             htmlMessage.Html = htmlMessageCaption;
         }

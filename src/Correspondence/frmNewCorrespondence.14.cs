@@ -324,7 +324,7 @@ namespace Correspondence
 				string sSignatureContent		= string.Empty;
 				if (data.Length > 0 && data[0] != 0)
 				{
-					sSignatureContent			= System.Text.Encoding.Default.GetString(data);
+					sSignatureContent			= System.Text.Encoding.UTF8.GetString(data);
 				}
 
 				if(bReply || bReplyAll)

@@ -245,7 +245,7 @@ namespace Correspondence
                 if (System.IO.File.Exists(sMainFile))
                 {
                     var MainFileBytes = File.ReadAllBytes(sMainFile);
-                    htmlMessage.Html = System.Text.Encoding.Default.GetString(MainFileBytes);
+                    htmlMessage.Html = System.Text.Encoding.UTF8.GetString(MainFileBytes);
                 }
 
                 if (oDsRef != null && oDsRef.Tables.Count > 0)
