@@ -13,164 +13,162 @@ namespace Correspondence
 	{
 		private void LoadActiveUser(ref DataSet roDsActUsers)
 		{
-			string[] strArray = new string[1];
-			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder();
-			var str = string.Empty;
+			string[] saSql = new string[1];
+			System.Text.StringBuilder sbSQL = new System.Text.StringBuilder();
+			var sErr = string.Empty;
 			try
 			{
-				stringBuilder.Append("*,SELECT ID, LOGIN_NAME,USER_NAME,DISPLAY_NAME from (SELECT DISTINCT USER_MSTR.LOGIN_ID ID  ,USER_MSTR.LOGIN_NAME,USER_MSTR.USER_NAME,USER_MSTR.LOGIN_NAME +'('+ USER_MSTR.USER_NAME +')' AS DISPLAY_NAME   FROM USER_MSTR INNER JOIN USERS_IN_GROUP ON");
-				stringBuilder.Append(" USERS_IN_GROUP.LOGIN_NAME = USER_MSTR.LOGIN_NAME  WHERE USER_MSTR.USERDISABLED =0 ");
-				stringBuilder.Append(" UNION");
-				stringBuilder.Append(" SELECT DISTINCT GM.GROUP_CODE ID ,GM.GROUP_DESC LOGIN_NAME,'1' as USER_NAME, '+' +GM.GROUP_DESC  AS DISPLAY_NAME   FROM USER_GROUP_MSTR GM ");
-				stringBuilder.Append("LEFT OUTER JOIN USERS_IN_GROUP  ON USERS_IN_GROUP.GROUP_CODE = GM.GROUP_CODE)TBL ");
-				stringBuilder.Append(" order by LOGIN_NAME\t");
-				strArray[0] = stringBuilder.ToString();
-				oTools.GetData(oTools.Native, strArray, ref roDsActUsers, ref str);
+				sbSQL.Append("*,SELECT ID, LOGIN_NAME,USER_NAME,DISPLAY_NAME from (SELECT DISTINCT USER_MSTR.LOGIN_ID ID  ,USER_MSTR.LOGIN_NAME,USER_MSTR.USER_NAME,USER_MSTR.LOGIN_NAME +'('+ USER_MSTR.USER_NAME +')' AS DISPLAY_NAME   FROM USER_MSTR INNER JOIN USERS_IN_GROUP ON");
+				sbSQL.Append(" USERS_IN_GROUP.LOGIN_NAME = USER_MSTR.LOGIN_NAME  WHERE USER_MSTR.USERDISABLED =0 ");
+				sbSQL.Append(" UNION");
+				sbSQL.Append(" SELECT DISTINCT GM.GROUP_CODE ID ,GM.GROUP_DESC LOGIN_NAME,'1' as USER_NAME, '+' +GM.GROUP_DESC  AS DISPLAY_NAME   FROM USER_GROUP_MSTR GM ");
+				sbSQL.Append("LEFT OUTER JOIN USERS_IN_GROUP  ON USERS_IN_GROUP.GROUP_CODE = GM.GROUP_CODE)TBL ");
+				sbSQL.Append(" order by LOGIN_NAME\t");
+				saSql[0] = sbSQL.ToString();
+				oTools.GetData(oTools.Native, saSql, ref roDsActUsers, ref sErr);
 			}
 			finally
 			{
-				strArray = null;
-				stringBuilder = null;
+				saSql = null;
+				sbSQL = null;
 			}
 		}
 
 		private void LoadActiveGroupUser(ref DataSet roDsGroupUser)
 		{
-			string[] strArray = new string[1];
-			string str = string.Empty;
+			string[] saSql = new string[1];
+			string sErr = string.Empty;
 			try
 			{
-				strArray[0] = "*, SELECT DISTINCT USER_MSTR.LOGIN_ID ID  ,USER_MSTR.LOGIN_NAME,USER_MSTR.USER_NAME,USER_MSTR.LOGIN_NAME +'('+ USER_MSTR.USER_NAME +')' AS\r\n                            DISPLAY_NAME,'+' +UGM.GROUP_DESC AS USER_GROUP_DESC   FROM USER_MSTR \r\n                            INNER JOIN USERS_IN_GROUP UIG ON UIG.LOGIN_NAME = USER_MSTR.LOGIN_NAME  \r\n                            INNER JOIN USER_GROUP_MSTR UGM ON UGM.GROUP_CODE= UIG.GROUP_CODE\r\n                            WHERE USER_MSTR.USERDISABLED =0 order by USER_GROUP_DESC ";
-				oTools.GetData(oTools.Native, strArray, ref roDsGroupUser, ref str);
+				saSql[0] = "*, SELECT DISTINCT USER_MSTR.LOGIN_ID ID  ,USER_MSTR.LOGIN_NAME,USER_MSTR.USER_NAME,USER_MSTR.LOGIN_NAME +'('+ USER_MSTR.USER_NAME +')' AS\r\n                            DISPLAY_NAME,'+' +UGM.GROUP_DESC AS USER_GROUP_DESC   FROM USER_MSTR \r\n                            INNER JOIN USERS_IN_GROUP UIG ON UIG.LOGIN_NAME = USER_MSTR.LOGIN_NAME  \r\n                            INNER JOIN USER_GROUP_MSTR UGM ON UGM.GROUP_CODE= UIG.GROUP_CODE\r\n                            WHERE USER_MSTR.USERDISABLED =0 order by USER_GROUP_DESC ";
+				oTools.GetData(oTools.Native, saSql, ref roDsGroupUser, ref sErr);
 			}
 			finally
 			{
-				strArray = null;
+				saSql = null;
 			}
 		}
 
 		private void DetachDocument()
 		{
-			string str = string.Empty;
-			int num = 0;
-			string str1 = string.Empty;
+			int iDocId = 0;
+			string sErr = string.Empty;
 			try
 			{
-				if ((int)lsvAttachment.SelectedItems.Count > 0)
+				if (lsvAttachment.SelectedItems.Count > 0)
 				{
-					DataRow[] dataRowArray = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
-					DataRow item = dataRowArray[0];
-					if (item != null)
+					DataRow[] drRows = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
+					DataRow drAttachment = drRows[0];
+					if (drAttachment != null)
 					{
-						if (item["ROW_STATUS"].ToString() == "A")
+						if (drAttachment["ROW_STATUS"].ToString() == "A")
 						{
-							oDsAttachments.Tables[0].Rows.Remove(item);
+							oDsAttachments.Tables[0].Rows.Remove(drAttachment);
 							lsvAttachment.SelectedItems[0].Remove();
 						}
-						else if (item["ROW_STATUS"].ToString() == "O" && item["ATTACH_TYPE"].ToString() == "WRENCH")
+						else if (drAttachment["ROW_STATUS"].ToString() == "O" && drAttachment["ATTACH_TYPE"].ToString() == "WRENCH")
 						{
 							if (MessageBox.Show("Do you want to detach this document?", oTools.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Yes)
 							{
 								int verNo = 0;
 								int revNo = 0;
-								int.TryParse(item["IDOC_ID"].ToString(), out num);
-								int.TryParse(item["VERSION_NO"].ToString(), out verNo);
-								int.TryParse(item["REVISION_NO"].ToString(), out revNo);
-								Document.DocumentTools documentTool = new Document.DocumentTools(ref oTools);
-								if (documentTool.DelinkDocument(DocumentID, num, 0, revNo, ref str1) < 1)
+								int.TryParse(drAttachment["IDOC_ID"].ToString(), out iDocId);
+								int.TryParse(drAttachment["VERSION_NO"].ToString(), out verNo);
+								int.TryParse(drAttachment["REVISION_NO"].ToString(), out revNo);
+								Document.DocumentTools oDocTools = new Document.DocumentTools(ref oTools);
+								if (oDocTools.DelinkDocument(DocumentID, iDocId, 0, revNo, ref sErr) < 1)
 								{
-									throw new Exception(str1);
+									throw new Exception(sErr);
 								}
-								oDsAttachments.Tables[0].Rows.Remove(item);
+								oDsAttachments.Tables[0].Rows.Remove(drAttachment);
 								lsvAttachment.SelectedItems[0].Remove();
 							}
 						}
 					}
 				}
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
-				MessageBox.Show(exception.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+				MessageBox.Show(ex.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 			}
 		}
 
 		private void RemoveAttachment()
 		{
-			string str = string.Empty;
-			int num = 0;
-			string str1 = string.Empty;
+			int iAssoId = 0;
+			string sErr = string.Empty;
 			int verNo = 0;
 			int revNo = 0;
 			try
 			{
-				if ((int)lsvAttachment.SelectedItems.Count > 0)
+				if (lsvAttachment.SelectedItems.Count > 0)
 				{
-					DataRow[] dataRowArray = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
-					if (dataRowArray.Length != 0)
+					DataRow[] drRows = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
+					if (drRows.Length != 0)
 					{
-						if (dataRowArray[0]["ROW_STATUS"].ToString() == "A")
+						if (drRows[0]["ROW_STATUS"].ToString() == "A")
 						{
-							oDsAttachments.Tables[0].Rows.Remove(dataRowArray[0]);
+							oDsAttachments.Tables[0].Rows.Remove(drRows[0]);
 							lsvAttachment.SelectedItems[0].Remove();
 						}
-						else if (dataRowArray[0]["ROW_STATUS"].ToString() == "O")
+						else if (drRows[0]["ROW_STATUS"].ToString() == "O")
 						{
-							if (dataRowArray[0]["ATTACH_TYPE"].ToString() == "DISK")
+							if (drRows[0]["ATTACH_TYPE"].ToString() == "DISK")
 							{
 								if (MessageBox.Show("Do you want to delete this attachment?", oTools.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Yes)
 								{
-									int.TryParse(dataRowArray[0]["ASSO_ID"].ToString(), out num);
-									Utilities.DocumentTools documentTool = new Utilities.DocumentTools(ref oTools);
-									if (documentTool.Remove_Associated(num, ref str1) < 1)
+									int.TryParse(drRows[0]["ASSO_ID"].ToString(), out iAssoId);
+									Utilities.DocumentTools oDocTools = new Utilities.DocumentTools(ref oTools);
+									if (oDocTools.Remove_Associated(iAssoId, ref sErr) < 1)
 									{
-										throw new Exception(str1);
+										throw new Exception(sErr);
 									}
-									oDsAttachments.Tables[0].Rows.Remove(dataRowArray[0]);
+									oDsAttachments.Tables[0].Rows.Remove(drRows[0]);
 									lsvAttachment.SelectedItems[0].Remove();
 								}
 							}
-							else if (dataRowArray[0]["ATTACH_TYPE"].ToString() == "WRENCH")
+							else if (drRows[0]["ATTACH_TYPE"].ToString() == "WRENCH")
 							{
-								int.TryParse(dataRowArray[0]["ASSO_ID"].ToString(), out num);
-								int.TryParse(dataRowArray[0]["REVISION_NO"].ToString(), out revNo);
-								string str2 = string.Empty;
-								oTools.oICorrObj.ShowCustomMsg(ref str2);
-								if (str2.Length > 0)
+								int.TryParse(drRows[0]["ASSO_ID"].ToString(), out iAssoId);
+								int.TryParse(drRows[0]["REVISION_NO"].ToString(), out revNo);
+								string sChoice = string.Empty;
+								oTools.oICorrObj.ShowCustomMsg(ref sChoice);
+								if (sChoice.Length > 0)
 								{
-									if (str2 == "Detach")
+									if (sChoice == "Detach")
 									{
-										DataSet dataSet = new DataSet();
-										Nucleus_GateWay.cDocument nucleusGateWay = new Nucleus_GateWay.cDocument(ref oTools);
-										if (nucleusGateWay.GetSchemaDelinkDocument(ref dataSet, ref str1) != NucleusEnumerators.ReturnCode_Nucleus.Success)
+										DataSet oDsDelink = new DataSet();
+										Nucleus_GateWay.cDocument oDocument = new Nucleus_GateWay.cDocument(ref oTools);
+										if (oDocument.GetSchemaDelinkDocument(ref oDsDelink, ref sErr) != NucleusEnumerators.ReturnCode_Nucleus.Success)
 										{
-											throw new Exception(str1);
+											throw new Exception(sErr);
 										}
-										DataRow newRow = dataSet.Tables["INPUT_MAIN"].NewRow();
+										DataRow newRow = oDsDelink.Tables["INPUT_MAIN"].NewRow();
 										newRow["PROCESS_ID"] = 1;
-										newRow["REF_IDOC_ID"] = num;
+										newRow["REF_IDOC_ID"] = iAssoId;
 										newRow["REF_INT_REV_NO"] = revNo;
 										newRow["IDOC_ID"] = iDocID;
 										newRow["INT_REV_NO"] = 0;
-										dataSet.Tables["INPUT_MAIN"].Rows.Add(newRow);
-										dataSet.AcceptChanges();
-										if (nucleusGateWay.DeLinkDocument(ref dataSet, ref str1) != NucleusEnumerators.ReturnCode_Nucleus.Success)
+										oDsDelink.Tables["INPUT_MAIN"].Rows.Add(newRow);
+										oDsDelink.AcceptChanges();
+										if (oDocument.DeLinkDocument(ref oDsDelink, ref sErr) != NucleusEnumerators.ReturnCode_Nucleus.Success)
 										{
-											throw new Exception(str1);
+											throw new Exception(sErr);
 										}
 									}
-									else if (str2 == "Delete")
+									else if (sChoice == "Delete")
 									{
-										decimal num2 = new decimal();
-										int.TryParse(dataRowArray[0]["ASSO_ID"].ToString(), out num);
-										int.TryParse(dataRowArray[0]["VERSION_NO"].ToString(), out verNo);
-										int.TryParse(dataRowArray[0]["REVISION_NO"].ToString(), out revNo);
-										Document.DocumentTools documentTool1 = new Document.DocumentTools(ref oTools);
-										if (documentTool1.Remove(num, true, false, ref num2, ref str1, "remove") < 0)
+										decimal dRemoved = new decimal();
+										int.TryParse(drRows[0]["ASSO_ID"].ToString(), out iAssoId);
+										int.TryParse(drRows[0]["VERSION_NO"].ToString(), out verNo);
+										int.TryParse(drRows[0]["REVISION_NO"].ToString(), out revNo);
+										Document.DocumentTools oDocumentTools = new Document.DocumentTools(ref oTools);
+										if (oDocumentTools.Remove(iAssoId, true, false, ref dRemoved, ref sErr, "remove") < 0)
 										{
-											throw new Exception(str1);
+											throw new Exception(sErr);
 										}
 									}
-									oDsAttachments.Tables[0].Rows.Remove(dataRowArray[0]);
+									oDsAttachments.Tables[0].Rows.Remove(drRows[0]);
 									lsvAttachment.SelectedItems[0].Remove();
 								}
 							}
@@ -178,9 +176,9 @@ namespace Correspondence
 					}
 				}
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
-				MessageBox.Show(exception.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+				MessageBox.Show(ex.Message, oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 			}
 		}
 
@@ -188,42 +186,38 @@ namespace Correspondence
 		{
 			try
 			{
-				int num = -1;
-				bool flag = false;
-				string str = string.Empty;
-				string[] strArray = new string[1];
-				CSecurity cSecurity = new CSecurity(ref oTools);
-				DataSet dataSet = null;
-				DataSet dataSet1 = new DataSet();
-				DataRow[] dataRowArray = null;
+				int iResult = -1;
+				bool bAllowed = false;
+				string sErr = string.Empty;
+				CSecurity oSecurity = new CSecurity(ref oTools);
 				Cursor.Current = Cursors.WaitCursor;
-				CustomProperties.Custom custom = new CustomProperties.Custom(ref oTools);
-				flag = cSecurity.SM_CheckSecurity(NucleusEnumerators.Nucleus_Objects.User_Access_Group_Role_Custom_Properties, iSelectedGenealogy, oTools.LoginName, CSecurity.SecurityAccess.EditMode, ref str);
-				if (!flag)
+				CustomProperties.Custom oCustom = new CustomProperties.Custom(ref oTools);
+				bAllowed = oSecurity.SM_CheckSecurity(NucleusEnumerators.Nucleus_Objects.User_Access_Group_Role_Custom_Properties, iSelectedGenealogy, oTools.LoginName, CSecurity.SecurityAccess.EditMode, ref sErr);
+				if (!bAllowed)
 				{
-					throw new Exception(str);
+					throw new Exception(sErr);
 				}
-				str = "";
-				int num1 = 0;
+				sErr = "";
+				int iOrderId = 0;
 				try
 				{
-					var dataRowArray1 = oDsCorrespondenceProperties.Tables[0].Select("FIELD_NAME='ORDER_ID'");
-					if (dataRowArray1 != null && dataRowArray1.Length != 0)
+					var drOrder = oDsCorrespondenceProperties.Tables[0].Select("FIELD_NAME='ORDER_ID'");
+					if (drOrder != null && drOrder.Length != 0)
 					{
-						num1 = oTools.ConvertToInt(dataRowArray1[0]["DEFAULT_VALUE_INTERNAL"].ToString());
+						iOrderId = oTools.ConvertToInt(drOrder[0]["DEFAULT_VALUE_INTERNAL"].ToString());
 					}
 				}
 				catch
 				{
 				}
-				custom.iOrderID = num1;
-				num = custom.ShowCustomCharValues(iSelectedGenealogy, 0, 0, 0, ref oDsCustomCharValues, 1, 0, false, ref str, false, false);
+				oCustom.iOrderID = iOrderId;
+				iResult = oCustom.ShowCustomCharValues(iSelectedGenealogy, 0, 0, 0, ref oDsCustomCharValues, 1, 0, false, ref sErr, false, false);
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
 				try
 				{
-					oTools.ErrorLog(exception.ToString(), exception.Message, "", this.Name, "WorkOrder");
+					oTools.ErrorLog(ex.ToString(), ex.Message, "", this.Name, "WorkOrder");
 				}
 				catch
 				{
@@ -233,21 +227,21 @@ namespace Correspondence
 
 		private void ViewAttachment()
 		{
-			string str = string.Empty;
+			string sTargetPath = string.Empty;
 			try
 			{
 				try
 				{
-					if ((int)lsvAttachment.SelectedItems.Count > 0)
+					if (lsvAttachment.SelectedItems.Count > 0)
 					{
-						DataRow[] dataRowArray = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
-						DataRow item = dataRowArray[0];
-						if (item != null)
+						DataRow[] drRows = oDsAttachments.Tables[0].Select(string.Concat("FILE_NAME='", lsvAttachment.SelectedItems[0].Text.Replace("'", "''"), "'"));
+						DataRow drAttachment = drRows[0];
+						if (drAttachment != null)
 						{
-							DownloadAttachment(item, ref str);
+							DownloadAttachment(drAttachment, ref sTargetPath);
 						}
-                        Utilities.DocumentTools documentTool = new Utilities.DocumentTools(ref oTools);
-						documentTool.OpenFile(str, ref sErr);
+                        Utilities.DocumentTools oDocTools = new Utilities.DocumentTools(ref oTools);
+						oDocTools.OpenFile(sTargetPath, ref sErr);
 					}
 				}
 				catch (Exception)
@@ -261,60 +255,60 @@ namespace Correspondence
 
 		private void DownloadAttachment(DataRow oRow, ref string sTargetPath)
 		{
-			string empty = string.Empty;
-			int num = 0;
-			string str = string.Empty;
-			string str1 = string.Empty;
-			int.TryParse(oRow["ASSO_ID"].ToString(), out num);
-			str = oRow["FILE_NAME"].ToString();
-			str1 = oRow["FILE_TYPE"].ToString();
+			string sErr = string.Empty;
+			int iAssoId = 0;
+			string sFileName = string.Empty;
+			string sFileType = string.Empty;
+			int.TryParse(oRow["ASSO_ID"].ToString(), out iAssoId);
+			sFileName = oRow["FILE_NAME"].ToString();
+			sFileType = oRow["FILE_TYPE"].ToString();
 			if (oRow["ATTACH_TYPE"].ToString() == "DISK")
 			{
-				sTargetPath = string.Concat(sCorrespondenceAttachmentPath, str);
-				string[] strArray = new string[1];
-				DataSet dataSet = new DataSet();
-				int num1 = 0;
-				strArray[0] = string.Concat("*,SELECT FILE_ID FROM DOC_INFO_ASSO WHERE DOC_ID_ASSO=", num);
-				iRet = oTools.GetData(oTools.Native, strArray, ref dataSet, ref empty);
-				if (dataSet != null && dataSet.Tables.Count > 0 && dataSet.Tables[0].Rows.Count > 0)
+				sTargetPath = string.Concat(sCorrespondenceAttachmentPath, sFileName);
+				string[] saSql = new string[1];
+				DataSet oDs = new DataSet();
+				int iFileId = 0;
+				saSql[0] = string.Concat("*,SELECT FILE_ID FROM DOC_INFO_ASSO WHERE DOC_ID_ASSO=", iAssoId);
+				iRet = oTools.GetData(oTools.Native, saSql, ref oDs, ref sErr);
+				if (oDs != null && oDs.Tables.Count > 0 && oDs.Tables[0].Rows.Count > 0)
 				{
-					int.TryParse(dataSet.Tables[0].Rows[0]["FILE_ID"].ToString(), out num1);
+					int.TryParse(oDs.Tables[0].Rows[0]["FILE_ID"].ToString(), out iFileId);
 				}
-				FileManager.FileManager fileManager = new FileManager.FileManager(ref oTools);
-				fileManager.Copy(num1, sTargetPath, ref empty, 0);
+				FileManager.FileManager oFileManager = new FileManager.FileManager(ref oTools);
+				oFileManager.Copy(iFileId, sTargetPath, ref sErr, 0);
 			}
 			else if (oRow["ATTACH_TYPE"].ToString() == "WRENCH")
 			{
-				sTargetPath = string.Concat(sCorrespondenceAttachmentPath, str, str1);
-				if (oRow["ROW_STATUS"].ToString() == "O") int.TryParse(oRow["IDOC_ID"].ToString(), out num);
-				DataSet dataSet1 = new DataSet();
-				NucleusEnumerators.ReturnCode_Nucleus success = NucleusEnumerators.ReturnCode_Nucleus.Success;
-				Nucleus_GateWay.cDocument nucleusGateWay = new Nucleus_GateWay.cDocument(ref oTools);
-				if (nucleusGateWay.GetSchema_Document(NucleusEnumerators.Document.Operations.Copy, ref dataSet1, ref empty) != NucleusEnumerators.ReturnCode_Nucleus.Success)
+				sTargetPath = string.Concat(sCorrespondenceAttachmentPath, sFileName, sFileType);
+				if (oRow["ROW_STATUS"].ToString() == "O") int.TryParse(oRow["IDOC_ID"].ToString(), out iAssoId);
+				DataSet oDsCopy = new DataSet();
+				NucleusEnumerators.ReturnCode_Nucleus eReturnCode = NucleusEnumerators.ReturnCode_Nucleus.Success;
+				Nucleus_GateWay.cDocument oDocument = new Nucleus_GateWay.cDocument(ref oTools);
+				if (oDocument.GetSchema_Document(NucleusEnumerators.Document.Operations.Copy, ref oDsCopy, ref sErr) != NucleusEnumerators.ReturnCode_Nucleus.Success)
 				{
-					throw new Exception(empty);
+					throw new Exception(sErr);
 				}
-				DataRow newRow = dataSet1.Tables["INPUT_MAIN"].NewRow();
+				DataRow newRow = oDsCopy.Tables["INPUT_MAIN"].NewRow();
 				newRow["PROCESS_ID"] = 1;
-				newRow["FILE_ID"] = num;
-				dataSet1.Tables["INPUT_MAIN"].Rows.Add(newRow);
-				dataSet1.AcceptChanges();
-				success = nucleusGateWay.CopyDocument(ref dataSet1, ref empty);
-				if ((int)success == -1)
+				newRow["FILE_ID"] = iAssoId;
+				oDsCopy.Tables["INPUT_MAIN"].Rows.Add(newRow);
+				oDsCopy.AcceptChanges();
+				eReturnCode = oDocument.CopyDocument(ref oDsCopy, ref sErr);
+				if (eReturnCode == NucleusEnumerators.ReturnCode_Nucleus.Failure)
 				{
-					if (empty != "Physical file not yet uploaded.")
+					if (sErr != "Physical file not yet uploaded.")
 					{
-						throw new Exception(empty);
+						throw new Exception(sErr);
 					}
 				}
 				else
 				{
-					if (dataSet1 == null || dataSet1.Tables.Count < 1 || dataSet1.Tables[0].Rows.Count < 1)
+					if (oDsCopy == null || oDsCopy.Tables.Count < 1 || oDsCopy.Tables[0].Rows.Count < 1)
 					{
 						throw new Exception("Failed to get document details");
 					}
-					string item = dataSet1.Tables[0].Rows[0]["FILE_URL"].ToString();
-					Nucleus_GateWay.cFileManager nucleusGateWayFileManager = new Nucleus_GateWay.cFileManager(ref oTools);
+					string sFileUrl = oDsCopy.Tables[0].Rows[0]["FILE_URL"].ToString();
+					Nucleus_GateWay.cFileManager oNucFileManager = new Nucleus_GateWay.cFileManager(ref oTools);
 					try
 					{
 						if (File.Exists(sTargetPath))
@@ -325,9 +319,9 @@ namespace Correspondence
 					catch
 					{
 					}
-					if (nucleusGateWayFileManager.DownloadFile(item, sTargetPath, ref empty, num, null) != 1)
+					if (oNucFileManager.DownloadFile(sFileUrl, sTargetPath, ref sErr, iAssoId, null) != 1)
 					{
-						throw new Exception(empty);
+						throw new Exception(sErr);
 					}
 				}
 			}
@@ -335,189 +329,187 @@ namespace Correspondence
 
 		private bool Get_SendUsers_List(string sTextBox, ref string sLoginNames, ref string srErr)
 		{
-			string str = sTextBox;
-			DataSet dataSet = new DataSet();
-			DataSet dataSet1 = new DataSet();
-			DataSet dataSet2 = new DataSet();
-			DataTable dataTable = new DataTable();
-			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder();
-			ArrayList arrayLists = new ArrayList();
-			string str1 = string.Empty;
-			string str2 = string.Empty;
-			string[] strArray = new string[1];
-			string str3 = string.Empty;
-			string str4 = string.Empty;
-			string str5 = string.Empty;
-			string str6 = string.Empty;
-			string str7 = string.Empty;
-			string str8 = string.Empty;
-			DataRow[] dataRowArray = null;
-			DataRow[] dataRowArray1 = null;
-			string[] strArray1;
-			bool flag = false;
-			strArray1 = str.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
+			DataSet oDsUsers = new DataSet();
+			DataSet oDsProjectGroups = new DataSet();
+			DataTable oDtProjectGroups = new DataTable();
+			System.Text.StringBuilder sbSQL = new System.Text.StringBuilder();
+			ArrayList alGroups = new ArrayList();
+			string sUserEntries = string.Empty;
+			string sLoginList = string.Empty;
+			string[] saSql = new string[1];
+			string sErr = string.Empty;
+			string sProjectGroupUsersSQL = string.Empty;
+			string sGroupName = string.Empty;
+			string sGroupUsersSQL = string.Empty;
+			string sProjectGroups = string.Empty;
+			string sOtherGroups = string.Empty;
+			DataRow[] drGroups = null;
+			DataRow[] drUsers = null;
+			string[] saEntries;
+			bool bHasGroups = false;
+			saEntries = sTextBox.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
 			try
 			{
-				if ((int)strArray1.Length != 0)
+				if (saEntries.Length != 0)
 				{
 					if (oDsActiveUsers != null && oDsActiveUsers.Tables.Count > 0 && oDsActiveUsers.Tables[0].Rows.Count > 0)
 					{
-						for (int i = 0; i < strArray1.Length; i++)
+						for (int i = 0; i < saEntries.Length; i++)
 						{
-							dataRowArray = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(strArray1[i].Trim().ToString()), "' AND USER_NAME='1' "));
-							dataRowArray1 = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(strArray1[i].Trim().ToString()), "' AND USER_NAME <>'1'"));
-							if (dataRowArray.Length != 0 && dataRowArray1.Length == 0)
+							drGroups = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(saEntries[i].Trim().ToString()), "' AND USER_NAME='1' "));
+							drUsers = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(saEntries[i].Trim().ToString()), "' AND USER_NAME <>'1'"));
+							if (drGroups.Length != 0 && drUsers.Length == 0)
 							{
-								flag = true;
-								if (arrayLists.Contains(strArray1[i].Trim()))
+								bHasGroups = true;
+								if (alGroups.Contains(saEntries[i].Trim()))
 								{
 									throw new Exception(WMsg.MsgManager.GetMessage("M_17061"));
 								}
-								arrayLists.Capacity++;
-								arrayLists.Add(strArray1[i].Trim());
+								alGroups.Capacity++;
+								alGroups.Add(saEntries[i].Trim());
 							}
 						}
 					}
-					if (flag)
+					if (bHasGroups)
 					{
 						if (iOrder_id != -2)
 						{
-							stringBuilder.Append("*,SELECT DISTINCT USER_GROUP_MSTR.GROUP_CODE,USER_GROUP_MSTR.GROUP_DESC ");
-							stringBuilder.Append(" FROM ORDER_RES_GROUP INNER JOIN USERS_IN_GROUP ON ORDER_RES_GROUP.LOGIN_NAME = USERS_IN_GROUP.LOGIN_NAME");
-							stringBuilder.Append(" and ORDER_RES_GROUP.USER_GROUP_ID=USERS_IN_GROUP.GROUP_CODE ");
-							stringBuilder.Append(" INNER JOIN USER_GROUP_MSTR ON USERS_IN_GROUP.GROUP_CODE = USER_GROUP_MSTR.GROUP_CODE ");
-							stringBuilder.Append(string.Concat(" WHERE ORDER_RES_GROUP.ORDER_ID =", iOrder_id) ?? "");
-							strArray[0] = stringBuilder.ToString();
-							oTools.GetData(oTools.Native, strArray, ref dataSet2, ref str3);
-							if (dataSet2 != null && dataSet2.Tables.Count > 0 && dataSet2.Tables[0].Rows.Count > 0)
+							sbSQL.Append("*,SELECT DISTINCT USER_GROUP_MSTR.GROUP_CODE,USER_GROUP_MSTR.GROUP_DESC ");
+							sbSQL.Append(" FROM ORDER_RES_GROUP INNER JOIN USERS_IN_GROUP ON ORDER_RES_GROUP.LOGIN_NAME = USERS_IN_GROUP.LOGIN_NAME");
+							sbSQL.Append(" and ORDER_RES_GROUP.USER_GROUP_ID=USERS_IN_GROUP.GROUP_CODE ");
+							sbSQL.Append(" INNER JOIN USER_GROUP_MSTR ON USERS_IN_GROUP.GROUP_CODE = USER_GROUP_MSTR.GROUP_CODE ");
+							sbSQL.Append(string.Concat(" WHERE ORDER_RES_GROUP.ORDER_ID =", iOrder_id));
+							saSql[0] = sbSQL.ToString();
+							oTools.GetData(oTools.Native, saSql, ref oDsProjectGroups, ref sErr);
+							if (oDsProjectGroups != null && oDsProjectGroups.Tables.Count > 0 && oDsProjectGroups.Tables[0].Rows.Count > 0)
 							{
-								dataTable = dataSet2.Tables[0];
-								dataTable.PrimaryKey = new DataColumn[] { dataTable.Columns["GROUP_DESC"] };
+								oDtProjectGroups = oDsProjectGroups.Tables[0];
+								oDtProjectGroups.PrimaryKey = new DataColumn[] { oDtProjectGroups.Columns["GROUP_DESC"] };
 							}
-							stringBuilder.Clear();
+							sbSQL.Clear();
 						}
-						strArray[0] = string.Empty;
-						for (int j = 0; j < strArray1.Length; j++)
+						saSql[0] = string.Empty;
+						for (int j = 0; j < saEntries.Length; j++)
 						{
-							strArray1[j] = strArray1[j].Trim();
+							saEntries[j] = saEntries[j].Trim();
 							if (oDsActiveUsers != null && oDsActiveUsers.Tables.Count > 0 && oDsActiveUsers.Tables[0].Rows.Count > 0)
 							{
-								dataRowArray = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(strArray1[j].Trim().ToString()), "' AND USER_NAME='1' "));
-								if (dataRowArray.Length != 0 && oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(strArray1[j].Trim().ToString()), "' AND USER_NAME <>'1'")).Length == 0)
+								drGroups = oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(saEntries[j].Trim().ToString()), "' AND USER_NAME='1' "));
+								if (drGroups.Length != 0 && oDsActiveUsers.Tables[0].Select(string.Concat("DISPLAY_NAME ='", oTools.CompileSQL(saEntries[j].Trim().ToString()), "' AND USER_NAME <>'1'")).Length == 0)
 								{
-									str5 = dataRowArray[0]["LOGIN_NAME"].ToString();
-									if (dataTable == null || dataTable.Rows.Count <= 0)
+									sGroupName = drGroups[0]["LOGIN_NAME"].ToString();
+									if (oDtProjectGroups == null || oDtProjectGroups.Rows.Count <= 0)
 									{
-										str8 = string.Concat(str8, "N'", oTools.CompileSQL(str5), "',");
+										sOtherGroups = string.Concat(sOtherGroups, "N'", oTools.CompileSQL(sGroupName), "',");
 									}
-									else if (dataTable.Rows.Contains(str5))
+									else if (oDtProjectGroups.Rows.Contains(sGroupName))
 									{
-										str7 = string.Concat(str7, "N'", oTools.CompileSQL(str5), "',");
+										sProjectGroups = string.Concat(sProjectGroups, "N'", oTools.CompileSQL(sGroupName), "',");
 									}
 									else
 									{
-										str8 = string.Concat(str8, "N'", oTools.CompileSQL(str5), "',");
+										sOtherGroups = string.Concat(sOtherGroups, "N'", oTools.CompileSQL(sGroupName), "',");
 									}
 								}
-								else if (strArray1[j].Length > 0)
+								else if (saEntries[j].Length > 0)
 								{
-									str1 = string.Concat(str1, "N'", oTools.CompileSQL(strArray1[j].ToString()), "',");
-									str2 = string.Concat(str2, " ", oTools.CompileSQL(strArray1[j].ToString()), ";");
+									sUserEntries = string.Concat(sUserEntries, "N'", oTools.CompileSQL(saEntries[j].ToString()), "',");
+									sLoginList = string.Concat(sLoginList, " ", oTools.CompileSQL(saEntries[j].ToString()), ";");
 								}
 							}
 						}
-						if (str1.Length > 0 && str1.EndsWith(","))
+						if (sUserEntries.Length > 0 && sUserEntries.EndsWith(","))
 						{
-							str1 = str1.Substring(0, str1.Length - 1);
+							sUserEntries = sUserEntries.Substring(0, sUserEntries.Length - 1);
 						}
-						if (str7.Length > 0 && str7.EndsWith(","))
+						if (sProjectGroups.Length > 0 && sProjectGroups.EndsWith(","))
 						{
-							str7 = str7.Substring(0, str7.Length - 1);
+							sProjectGroups = sProjectGroups.Substring(0, sProjectGroups.Length - 1);
 						}
-						if (str8.Length > 0 && str8.EndsWith(","))
+						if (sOtherGroups.Length > 0 && sOtherGroups.EndsWith(","))
 						{
-							str8 = str8.Substring(0, str8.Length - 1);
+							sOtherGroups = sOtherGroups.Substring(0, sOtherGroups.Length - 1);
 						}
-						if (iOrder_id != -2 && str7.Length > 0)
+						if (iOrder_id != -2 && sProjectGroups.Length > 0)
 						{
-							stringBuilder.Append(" SELECT  UN.USER_NAME FROM ");
-							stringBuilder.Append(" (SELECT DISTINCT USER_MSTR.LOGIN_NAME+'('+USER_MSTR.USER_NAME+')' AS USER_NAME ");
-							stringBuilder.Append(" FROM   ORDER_RES_GROUP\t");
-							stringBuilder.Append(" INNER JOIN USERS_IN_GROUP ON ORDER_RES_GROUP.LOGIN_NAME = USERS_IN_GROUP.LOGIN_NAME  and  ORDER_RES_GROUP.USER_GROUP_ID=USERS_IN_GROUP.GROUP_CODE ");
-							stringBuilder.Append(" INNER JOIN  USER_MSTR ON USER_MSTR.LOGIN_NAME=ORDER_RES_GROUP.LOGIN_NAME");
-							stringBuilder.Append(" INNER JOIN USER_GROUP_MSTR ON USERS_IN_GROUP.GROUP_CODE = USER_GROUP_MSTR.GROUP_CODE ");
-							stringBuilder.Append(string.Concat(" WHERE  USER_MSTR.USERDISABLED =0 AND ORDER_RES_GROUP.ORDER_ID =", iOrder_id, " AND USER_GROUP_MSTR.GROUP_DESC in (", str7, ") )AS UN "));
-							if (str1.Length > 0)
+							sbSQL.Append(" SELECT  UN.USER_NAME FROM ");
+							sbSQL.Append(" (SELECT DISTINCT USER_MSTR.LOGIN_NAME+'('+USER_MSTR.USER_NAME+')' AS USER_NAME ");
+							sbSQL.Append(" FROM   ORDER_RES_GROUP\t");
+							sbSQL.Append(" INNER JOIN USERS_IN_GROUP ON ORDER_RES_GROUP.LOGIN_NAME = USERS_IN_GROUP.LOGIN_NAME  and  ORDER_RES_GROUP.USER_GROUP_ID=USERS_IN_GROUP.GROUP_CODE ");
+							sbSQL.Append(" INNER JOIN  USER_MSTR ON USER_MSTR.LOGIN_NAME=ORDER_RES_GROUP.LOGIN_NAME");
+							sbSQL.Append(" INNER JOIN USER_GROUP_MSTR ON USERS_IN_GROUP.GROUP_CODE = USER_GROUP_MSTR.GROUP_CODE ");
+							sbSQL.Append(string.Concat(" WHERE  USER_MSTR.USERDISABLED =0 AND ORDER_RES_GROUP.ORDER_ID =", iOrder_id, " AND USER_GROUP_MSTR.GROUP_DESC in (", sProjectGroups, ") )AS UN "));
+							if (sUserEntries.Length > 0)
 							{
-								stringBuilder.Append(string.Concat(" where UN.USER_NAME not in(", str1, ")"));
+								sbSQL.Append(string.Concat(" where UN.USER_NAME not in(", sUserEntries, ")"));
 							}
-							if (stringBuilder != null)
+							if (sbSQL != null)
 							{
-								str4 = stringBuilder.ToString();
-							}
-						}
-						stringBuilder.Clear();
-						if (str8.Length > 0)
-						{
-							stringBuilder.Append(" SELECT  UN.USER_NAME FROM ");
-							stringBuilder.Append(" (SELECT DISTINCT UM.LOGIN_NAME+'('+UM.USER_NAME+')' AS USER_NAME ");
-							stringBuilder.Append(" FROM USER_MSTR UM LEFT OUTER JOIN USERS_IN_GROUP UG ON UG.LOGIN_NAME = UM.LOGIN_NAME \t");
-							stringBuilder.Append(" LEFT OUTER JOIN USER_GROUP_MSTR UGM ON UG.GROUP_CODE = UGM.GROUP_CODE ");
-							stringBuilder.Append(string.Concat(" WHERE UM.USERDISABLED =0 AND UGM.GROUP_DESC in (", str8, ") )AS UN "));
-							if (str1.Length > 0)
-							{
-								stringBuilder.Append(string.Concat("  where UN.USER_NAME not in(", str1, ") "));
-							}
-							if (stringBuilder != null)
-							{
-								str6 = stringBuilder.ToString();
+								sProjectGroupUsersSQL = sbSQL.ToString();
 							}
 						}
-						stringBuilder.Clear();
-						stringBuilder.Append("*,SELECT(  SELECT (';'+USER_NAME)  FROM  (");
-						if (str4.Length > 0)
+						sbSQL.Clear();
+						if (sOtherGroups.Length > 0)
 						{
-							stringBuilder.Append(str4);
-						}
-						if (str4.Length > 0 && str6.Length > 0)
-						{
-							stringBuilder.Append("UNION ");
-						}
-						if (str6.Length > 0)
-						{
-							stringBuilder.Append(str6);
-						}
-						stringBuilder.Append(")as TBL ORDER BY USER_NAME  FOR XML PATH (''))USER_NAME");
-						if (stringBuilder != null)
-						{
-							strArray[0] = stringBuilder.ToString();
-						}
-						if ((int)strArray.Length != 0)
-						{
-							oTools.GetData(oTools.Native, strArray, ref dataSet, ref str3);
-						}
-						if (dataSet != null && dataSet.Tables.Count > 0)
-						{
-							string str9 = string.Empty;
-							if (dataSet.Tables[0].Rows.Count > 0)
+							sbSQL.Append(" SELECT  UN.USER_NAME FROM ");
+							sbSQL.Append(" (SELECT DISTINCT UM.LOGIN_NAME+'('+UM.USER_NAME+')' AS USER_NAME ");
+							sbSQL.Append(" FROM USER_MSTR UM LEFT OUTER JOIN USERS_IN_GROUP UG ON UG.LOGIN_NAME = UM.LOGIN_NAME \t");
+							sbSQL.Append(" LEFT OUTER JOIN USER_GROUP_MSTR UGM ON UG.GROUP_CODE = UGM.GROUP_CODE ");
+							sbSQL.Append(string.Concat(" WHERE UM.USERDISABLED =0 AND UGM.GROUP_DESC in (", sOtherGroups, ") )AS UN "));
+							if (sUserEntries.Length > 0)
 							{
-								str9 = string.Concat(dataSet.Tables[0].Rows[0]["USER_NAME"].ToString(), ";");
-								if (str9.Length > 0 && str9.StartsWith(";"))
+								sbSQL.Append(string.Concat("  where UN.USER_NAME not in(", sUserEntries, ") "));
+							}
+							if (sbSQL != null)
+							{
+								sGroupUsersSQL = sbSQL.ToString();
+							}
+						}
+						sbSQL.Clear();
+						sbSQL.Append("*,SELECT(  SELECT (';'+USER_NAME)  FROM  (");
+						if (sProjectGroupUsersSQL.Length > 0)
+						{
+							sbSQL.Append(sProjectGroupUsersSQL);
+						}
+						if (sProjectGroupUsersSQL.Length > 0 && sGroupUsersSQL.Length > 0)
+						{
+							sbSQL.Append("UNION ");
+						}
+						if (sGroupUsersSQL.Length > 0)
+						{
+							sbSQL.Append(sGroupUsersSQL);
+						}
+						sbSQL.Append(")as TBL ORDER BY USER_NAME  FOR XML PATH (''))USER_NAME");
+						if (sbSQL != null)
+						{
+							saSql[0] = sbSQL.ToString();
+						}
+						if (saSql.Length != 0)
+						{
+							oTools.GetData(oTools.Native, saSql, ref oDsUsers, ref sErr);
+						}
+						if (oDsUsers != null && oDsUsers.Tables.Count > 0)
+						{
+							string sGroupUsers = string.Empty;
+							if (oDsUsers.Tables[0].Rows.Count > 0)
+							{
+								sGroupUsers = string.Concat(oDsUsers.Tables[0].Rows[0]["USER_NAME"].ToString(), ";");
+								if (sGroupUsers.Length > 0 && sGroupUsers.StartsWith(";"))
 								{
-									str9 = str9.Substring(1, str9.Length - 1);
+									sGroupUsers = sGroupUsers.Substring(1, sGroupUsers.Length - 1);
 								}
-								if (str2.Length > 0)
+								if (sLoginList.Length > 0)
 								{
-									str2 = string.Concat(str2, str9);
+									sLoginList = string.Concat(sLoginList, sGroupUsers);
 								}
 							}
-							if (str2.Length > 0)
+							if (sLoginList.Length > 0)
 							{
-								sLoginNames = str2;
+								sLoginNames = sLoginList;
 							}
 							else
 							{
-								sLoginNames = str9;
+								sLoginNames = sGroupUsers;
 							}
 						}
 					}
@@ -527,25 +519,25 @@ namespace Correspondence
 					}
 				}
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
-				srErr = exception.Message;
-				flag = false;
+				srErr = ex.Message;
+				bHasGroups = false;
 			}
-			return flag;
+			return bHasGroups;
 		}
 
 		private void File_DragDrop(object sender, DragEventArgs e)
 		{
-			string str = string.Empty;
-			Enumerators.AddFileType addFileType = new Enumerators.AddFileType();
+			string sDropPath = string.Empty;
+			Enumerators.AddFileType eAddFileType = new Enumerators.AddFileType();
 			try
 			{
 				try
 				{
-					if (IsaFile(sender, e, ref str, ref addFileType))
+					if (IsaFile(sender, e, ref sDropPath, ref eAddFileType))
 					{
-						if (addFileType != Enumerators.AddFileType.Folder)
+						if (eAddFileType != Enumerators.AddFileType.Folder)
 						{
 							iDocObjectType = 0;
 						}
@@ -553,39 +545,39 @@ namespace Correspondence
 						{
 							iDocObjectType = 1;
 						}
-						if (str.Length > 0)
+						if (sDropPath.Length > 0)
 						{
-							DataRow dataRow = oDsAttachments.Tables[0].NewRow();
-							sFilePath = str;
+							DataRow drAttachment = oDsAttachments.Tables[0].NewRow();
+							sFilePath = sDropPath;
 							string fileName = Path.GetFileName(sFilePath);
-							string str1 = Path.GetExtension(fileName);
-							dataRow["SOURCE_LOCATION"] = sFilePath;
-							dataRow["FILE_NAME"] = fileName;
-							dataRow["FILE_TYPE"] = str1;
-							dataRow["ASSO_ID"] = 0;
-							dataRow["ROW_STATUS"] = "A";
-							dataRow["ATTACH_TYPE"] = "DISK";
-							oDsAttachments.Tables[0].Rows.Add(dataRow);
+							string sFileType = Path.GetExtension(fileName);
+							drAttachment["SOURCE_LOCATION"] = sFilePath;
+							drAttachment["FILE_NAME"] = fileName;
+							drAttachment["FILE_TYPE"] = sFileType;
+							drAttachment["ASSO_ID"] = 0;
+							drAttachment["ROW_STATUS"] = "A";
+							drAttachment["ATTACH_TYPE"] = "DISK";
+							oDsAttachments.Tables[0].Rows.Add(drAttachment);
 						}
-						if (str.EndsWith(".msg"))
+						if (sDropPath.EndsWith(".msg"))
 						{
-							Document.DocumentTools documentTool = new Document.DocumentTools(ref oTools);
-							documentTool.FrmCalledFrom = this;
-							int num = -1;
-							string empty = string.Empty;
-							int num1 = -1;
-							num1 = documentTool.PromptMailChoice(oDsOutlookMail, iSelectedGenealogy, ref num, ref iDocID, ref imail_ID, WBizLogics.CEnum.MultipleDocumentAccessMode.View, ref empty);
-							if (num1 == -1)
+							Document.DocumentTools oDocTools = new Document.DocumentTools(ref oTools);
+							oDocTools.FrmCalledFrom = this;
+							int iMailOption = -1;
+							string sErr = string.Empty;
+							int iResult = -1;
+							iResult = oDocTools.PromptMailChoice(oDsOutlookMail, iSelectedGenealogy, ref iMailOption, ref iDocID, ref imail_ID, WBizLogics.CEnum.MultipleDocumentAccessMode.View, ref sErr);
+							if (iResult == -1)
 							{
-								throw new Exception(empty);
+								throw new Exception(sErr);
 							}
-							if (num1 == 1)
+							if (iResult == 1)
 							{
 								Close();
 							}
 							else
 							{
-								iMailDragDropOption = num;
+								iMailDragDropOption = iMailOption;
 								if (iMailDragDropOption == 1)
 								{
 									for (int i = 0; i < oDsOutlookMail.Tables["Attachments"].Rows.Count; i++)
@@ -597,11 +589,11 @@ namespace Correspondence
 						}
 					}
 				}
-				catch (Exception exception)
+				catch (Exception ex)
 				{
 					try
 					{
-						oTools.ErrorLog(exception.ToString(), exception.Message, "pnlFileandFolders_DragDrop", Name, "Correspondence");
+						oTools.ErrorLog(ex.ToString(), ex.Message, "pnlFileandFolders_DragDrop", Name, "Correspondence");
 					}
 					catch
 					{
@@ -616,44 +608,42 @@ namespace Correspondence
 		private bool IsaFile(object sender, DragEventArgs e, ref string filePath, ref Enumerators.AddFileType eAddFileType)
 		{
 			string[] data = null;
-			int length = 0;
-			bool dragItemType = false;
-			string[] strArrays = null;
-			bool flag = false;
+			int iDragItemCount = 0;
+			bool bDragItemType = false;
+			string[] saDragItems = null;
+			bool bDragItems = false;
 			try
 			{
 				if (bDropfromApplication)
 				{
-					dragItemType = GetDragItemType(sender, e, ref eAddFileType, ref strArrays, ref length);
-					if (strArrays != null && (int)strArrays.Length != 0)
+					bDragItemType = GetDragItemType(sender, e, ref eAddFileType, ref saDragItems, ref iDragItemCount);
+					if (saDragItems != null && saDragItems.Length != 0)
 					{
 						bDropfromApplication = false;
-						flag = true;
+						bDragItems = true;
 					}
 				}
 				if (bDropfromApplication)
 				{
 					return true;
 				}
-				if (flag)
+				if (bDragItems)
 				{
-					data = strArrays;
+					data = saDragItems;
 				}
 				else
 				{
 					data = (string[])e.Data.GetData(DataFormats.FileDrop);
 				}
-				int num = (int)data.Length;
-				if ((int)data.Length > 1)
+				if (data.Length > 1)
 				{
 					MessageBox.Show(WMsg.MsgManager.GetMessage("M_2015"), oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					return false;
 				}
-				string[] strArray = data;
-				int num1 = 0;
-				while (num1 < (int)strArray.Length)
+				int iIndex = 0;
+				while (iIndex < data.Length)
 				{
-					string path = strArray[num1];
+					string path = data[iIndex];
 					filePath = path;
 					break;
 				}
@@ -671,11 +661,11 @@ namespace Correspondence
 				eAddFileType = Enumerators.AddFileType.Folder;
 				return true;
 			}
-			catch (Exception exception1)
+			catch (Exception ex)
 			{
 				try
 				{
-					oTools.ErrorLog(exception1.ToString(), exception1.Message, "IsaFile", Name, "Correspondence");
+					oTools.ErrorLog(ex.ToString(), ex.Message, "IsaFile", Name, "Correspondence");
 				}
 				catch
 				{
@@ -689,64 +679,60 @@ namespace Correspondence
 
 		private bool GetDragItemType(object sender, DragEventArgs e, ref Enumerators.AddFileType eAddFileType, ref string[] sDragItems, ref int iDragItemCount)
 		{
-			bool flag = false;
-			bool flag1 = false;
-			string empty = string.Empty;
-			string str = string.Empty;
-			string str1 = string.Empty;
-			bool flag2;
+			bool bFolder = false;
+			bool bFile = false;
+			string sTempFile = string.Empty;
 			try
 			{
 				string[] data = (string[])e.Data.GetData(DataFormats.FileDrop);
-				if (data != null && (int)data.Length != 0)
+				if (data != null && data.Length != 0)
 				{
 					sDragItems = data;
-					iDragItemCount = (int)data.Length;
-					string[] strArray = data;
-					for (int i = 0; i < (int)strArray.Length; i++)
+					iDragItemCount = data.Length;
+					for (int i = 0; i < data.Length; i++)
 					{
-						string path = strArray[i];
+						string path = data[i];
 						try
 						{
 							if (Directory.Exists(path))
 							{
-								flag = true;
+								bFolder = true;
 							}
 							else if (File.Exists(path))
 							{
-								flag1 = true;
+								bFile = true;
 							}
 							else
 							{
-								flag = false;
-								flag1 = false;
+								bFolder = false;
+								bFile = false;
 							}
 						}
-						catch (Exception exception)
+						catch (Exception ex)
 						{
 							try
 							{
-								oTools.ErrorLog(exception.ToString(), exception.Message, "GetDragItemType", Name, "Correspondence");
+								oTools.ErrorLog(ex.ToString(), ex.Message, "GetDragItemType", Name, "Correspondence");
 							}
 							catch
 							{
 							}
-							flag = false;
-							flag1 = false;
+							bFolder = false;
+							bFile = false;
 							break;
 						}
 					}
-					if (flag && flag1)
+					if (bFolder && bFile)
 					{
 						MessageBox.Show(WMsg.MsgManager.GetMessage("M_4926"), oTools.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 						return false;
 					}
-					if (flag)
+					if (bFolder)
 					{
 						eAddFileType = Enumerators.AddFileType.Folder;
 						return true;
 					}
-					if (flag1)
+					if (bFile)
 					{
 						eAddFileType = Enumerators.AddFileType.File;
 						return true;
@@ -754,50 +740,48 @@ namespace Correspondence
 				}
 				else if (!e.Data.GetDataPresent("RenPrivateMessages"))
 				{
-					Stream data1 = (Stream)e.Data.GetData("FileGroupDescriptor");
-					byte[] numArray = new byte[512];
-					data1.Read(numArray, 0, 512);
-					System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder("");
-					for (int j = 76; j < numArray.Length && numArray[j] != 0; j++)
+					Stream oDescriptor = (Stream)e.Data.GetData("FileGroupDescriptor");
+					byte[] baDescriptor = new byte[512];
+					oDescriptor.Read(baDescriptor, 0, 512);
+					System.Text.StringBuilder sbFileName = new System.Text.StringBuilder("");
+					for (int j = 76; j < baDescriptor.Length && baDescriptor[j] != 0; j++)
 					{
-						stringBuilder.Append(Convert.ToChar(numArray[j]));
+						sbFileName.Append(Convert.ToChar(baDescriptor[j]));
 					}
-					data1.Close();
+					oDescriptor.Close();
 					string tempPath = Path.GetTempPath();
-					string dropFileName = Path.GetFileName(stringBuilder.ToString());
-					empty = string.Concat(tempPath, dropFileName);
-					if (dropFileName.Length == 0 || !string.Equals(Path.GetDirectoryName(Path.GetFullPath(empty)), Path.GetFullPath(tempPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar), StringComparison.OrdinalIgnoreCase))
+					string dropFileName = Path.GetFileName(sbFileName.ToString());
+					sTempFile = string.Concat(tempPath, dropFileName);
+					if (dropFileName.Length == 0 || !string.Equals(Path.GetDirectoryName(Path.GetFullPath(sTempFile)), Path.GetFullPath(tempPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar), StringComparison.OrdinalIgnoreCase))
 					{
 						throw new Exception("Invalid file name.");
 					}
-					str = dropFileName;
 					MemoryStream memoryStream = (MemoryStream)e.Data.GetData("FileContents", true);
-					byte[] numArray1 = new byte[memoryStream.Length];
-					memoryStream.Position = (long)0;
-					memoryStream.Read(numArray1, 0, (int)memoryStream.Length);
-					FileStream fileStream = new FileStream(empty, FileMode.Create);
-					fileStream.Write(numArray1, 0, (int)numArray1.Length);
+					byte[] baContents = new byte[memoryStream.Length];
+					memoryStream.Position = 0;
+					memoryStream.Read(baContents, 0, (int)memoryStream.Length);
+					FileStream fileStream = new FileStream(sTempFile, FileMode.Create);
+					fileStream.Write(baContents, 0, baContents.Length);
 					fileStream.Close();
 					eAddFileType = Enumerators.AddFileType.File;
 					iDragItemCount = 1;
-					data = new string[] { empty };
+					data = new string[] { sTempFile };
 					sDragItems = data;
 					return true;
 				}
 			}
-			catch (Exception exception1)
+			catch (Exception ex)
 			{
 				try
 				{
-					this.oTools.ErrorLog(exception1.ToString(), exception1.Message, "GetDragItemType", this.Name, "Correspondence");
+					this.oTools.ErrorLog(ex.ToString(), ex.Message, "GetDragItemType", this.Name, "Correspondence");
 				}
 				catch
 				{
 				}
 				return false;
 			}
-			flag2 = true;
-			return flag2;
+			return true;
 		}
     }
 }
