@@ -85,10 +85,7 @@ namespace Desktop.Tests
         {
             Tools oTools = Db.NewTools(sLoginName);
             oTools.MailPickupDirectory = sPickup;   // App.config's MailPickupDirectory
-            Form oForm = Program.OpenForm(ref oTools, args);
-            oForm.Show();
-            Application.DoEvents();
-            return oForm;
+            return Open(oTools, args);
         }
 
         /// <summary>The property grid's row of the field.</summary>

@@ -5,10 +5,19 @@ using Xunit;
 
 namespace Desktop.Tests
 {
-    /// <summary>What the tests of the forms share: a form's controls and tool strip buttons, the forms' temp folder,
+    /// <summary>What the tests of the forms share: opening a form, a form's controls and tool strip buttons, the forms' temp folder,
     /// files in the file store.</summary>
     public abstract class FormTests
     {
+        /// <summary>Opens the form that the program's start opens with these arguments, as oTools's user, and shows it.</summary>
+        protected static Form Open(Tools oTools, params string[] args)
+        {
+            Form oForm = Correspondence.Program.OpenForm(ref oTools, args);
+            oForm.Show();
+            Application.DoEvents();
+            return oForm;
+        }
+
         protected static T Find<T>(Form oForm, string sName) where T : Control
         {
             return (T)oForm.Controls.Find(sName, true)[0];

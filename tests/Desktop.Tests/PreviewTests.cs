@@ -16,11 +16,7 @@ namespace Desktop.Tests
     {
         static Form Open(string sLoginName, int iDocId)
         {
-            Tools oTools = Db.NewTools(sLoginName);
-            Form oForm = Program.OpenForm(ref oTools, new[] { "preview", iDocId.ToString() });
-            oForm.Show();
-            Application.DoEvents();
-            return oForm;
+            return Open(Db.NewTools(sLoginName), "preview", iDocId.ToString());
         }
 
         /// <summary>Selects the attachment and clicks its context menu item (View or Copy Out).</summary>

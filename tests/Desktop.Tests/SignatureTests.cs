@@ -37,11 +37,7 @@ namespace Desktop.Tests
 
         static Form Open(string sLoginName, params string[] args)
         {
-            Tools oTools = Db.NewTools(sLoginName);
-            Form oForm = Program.OpenForm(ref oTools, args);
-            oForm.Show();
-            Application.DoEvents();
-            return oForm;
+            return Open(Db.NewTools(sLoginName), args);
         }
 
         /// <summary>Stores a signature file through the file store and gives it a CORRESPONDENCE_SIGNATURE row.</summary>

@@ -8,7 +8,7 @@ using Xunit;
 namespace Desktop.Tests
 {
     /// <summary>Read tracking through frmCorrespondenceTracking, opened as the program's start opens it.</summary>
-    public class TrackingTests : IDisposable
+    public class TrackingTests : FormTests, IDisposable
     {
         const string sCleanup = "DELETE FROM CORRESPONDENCE_RECIPIENTS WHERE CORR_ID=990301; DELETE FROM DOC_CORRESPONDENCE WHERE CORR_ID=990301";
 
@@ -19,10 +19,7 @@ namespace Desktop.Tests
 
         static Form Open(int iCorrId, out string sInfo, out DataTable oRows)
         {
-            Tools oTools = Db.NewTools();
-            Form oForm = Program.OpenForm(ref oTools, new[] { "tracking", iCorrId.ToString() });
-            oForm.Show();
-            Application.DoEvents();
+            Form oForm = Open(Db.NewTools(), "tracking", iCorrId.ToString());
             sInfo = oForm.Controls.Find("lblInfo", true)[0].Text;
             oRows = (DataTable)((DevExpress.XtraGrid.GridControl)oForm.Controls.Find("grdCorrTracking", true)[0]).DataSource;
             return oForm;
