@@ -70,6 +70,7 @@ Partial Public Class UL_CorrespondenceView
         Try
             Dim intIndex As Integer
             Dim strOldValue As Object
+            If IsNothing(ColnEntVar) Then Exit Function
             For intIndex = 0 To UBound(ColnEntVar)
                 If ColnEntVar(intIndex).Item("NAME") = ItemName Then
                     strOldValue = ColnEntVar(intIndex).Item("INNERTEXT")
