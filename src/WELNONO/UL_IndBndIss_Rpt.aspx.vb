@@ -503,12 +503,12 @@ Partial Public Class UL_IndBndIss_Rpt
             If dsMnu.Tables.Count > 0 Then
                 With dsMnu.Tables(0).Rows(0)
                     pQryStrVal = HdnPageQryStrVal.Value
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim, "String")
-                    StrLink = FnChkDBNull(.Item("link").Trim, "String")
-                    strMnuType = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
+                    StrLink = FnChkDBNull(.Item("link"), "String")
+                    strMnuType = FnChkDBNull(.Item("MnuType"), "String")
                     If strMnuType = "M" Then
                         StrUrl = StrLink
                     Else
@@ -546,12 +546,12 @@ Partial Public Class UL_IndBndIss_Rpt
             If dsMnu.Tables.Count > 0 Then
                 With dsMnu.Tables(0).Rows(0)
                     pQryStrVal = HdnPageQryStrVal.Value
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim, "String")
-                    StrLink = FnChkDBNull(.Item("link").Trim, "String")
-                    strMnuType = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
+                    StrLink = FnChkDBNull(.Item("link"), "String")
+                    strMnuType = FnChkDBNull(.Item("MnuType"), "String")
                     If strMnuType = "M" Then
                         StrUrl = StrLink
                     Else
@@ -838,7 +838,7 @@ Partial Public Class UL_IndBndIss_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim StrScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim StrScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrScript)
         Catch ex As Exception
             Throw
