@@ -506,14 +506,14 @@ Partial Public Class UL_JLNotice1_Rpt
 
                 strHdnValue = HdnPageQryStrVal.Value
 
-                HdnPageQryStrVal.Value = Me.FnChkDBNull(drBtRow("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = Me.FnChkDBNull(drBtRow("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("AccessRights"), "String")
 
 
-                strReportName = Me.FnChkDBNull((drBtRow("link").Trim), "String")
-                strMenuType = Me.FnChkDBNull(drBtRow("MnuType").Trim, "String")
+                strReportName = Me.FnChkDBNull((drBtRow("link")), "String")
+                strMenuType = Me.FnChkDBNull(drBtRow("MnuType"), "String")
 
                 If strMenuType = "M" Then
                     strNavUrl = strReportName
@@ -551,14 +551,14 @@ Partial Public Class UL_JLNotice1_Rpt
                 drBtRow = dsBtnUp.Tables(0).Rows(0)
                 strHdnValue = HdnPageQryStrVal.Value
 
-                HdnPageQryStrVal.Value = Me.FnChkDBNull(drBtRow("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = Me.FnChkDBNull(drBtRow("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += Me.FnChkDBNull(drBtRow("AccessRights"), "String")
 
 
-                strReportName = Me.FnChkDBNull((drBtRow("link").Trim), "String")
-                strMenuType = Me.FnChkDBNull(drBtRow("MnuType").Trim, "String")
+                strReportName = Me.FnChkDBNull((drBtRow("link")), "String")
+                strMenuType = Me.FnChkDBNull(drBtRow("MnuType"), "String")
 
                 If strMenuType = "M" Then
                     strNavUrl = strReportName
@@ -824,7 +824,7 @@ Partial Public Class UL_JLNotice1_Rpt
         Dim strScripts As String
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            strScripts = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Me.FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            strScripts = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(Me.FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
 
             RegisterStartupScript("OpenCorrespondence", strScripts)
         Catch
