@@ -575,12 +575,12 @@ Public Class UL_JLNotice2_Rpt
             If DsUpMenu.Tables.Count > 0 Then
                 Dim drUp As DataRow = DsUpMenu.Tables(0).Rows(0)
                 Dim strBeforeCtxt As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drUp("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drUp("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drUp("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drUp("AccessRights").Trim, "String")
-                strLink = FnChkDBNull(drUp("link").Trim, "String")
-                strPageType = FnChkDBNull(drUp("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drUp("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drUp("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drUp("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drUp("AccessRights"), "String")
+                strLink = FnChkDBNull(drUp("link"), "String")
+                strPageType = FnChkDBNull(drUp("MnuType"), "String")
 
                 If strPageType = "M" Then
                     strFinLink = strLink
@@ -610,12 +610,12 @@ Public Class UL_JLNotice2_Rpt
             If DsCloseMenu.Tables.Count > 0 Then
                 Dim dr As DataRow = DsCloseMenu.Tables(0).Rows(0)
                 Dim strBeforeCtxt As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
-                strLink = FnChkDBNull(dr("link").Trim, "String")
-                strPageType = FnChkDBNull(dr("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")
+                strLink = FnChkDBNull(dr("link"), "String")
+                strPageType = FnChkDBNull(dr("MnuType"), "String")
                 If strPageType = "M" Then
                     strFinLink = strLink
                 Else
@@ -846,7 +846,7 @@ Public Class UL_JLNotice2_Rpt
         Try
             Dim StrClientInit As String
             StrReportPath = StrReportPath.Replace("\", "\\")
-            StrClientInit = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            StrClientInit = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrClientInit)
 
         Catch
