@@ -137,23 +137,24 @@ Public Class UL_LON_ExpInt_Rpt
                         Session.Remove("PrntIDs")
 
                         Dim StrPrntActn As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If StrPrntActn = "" Then Exit Sub
-                        FnChangeColValues("evOprtnTag", StrPrntActn)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
+                        If StrPrntActn <> "" Then
+                            FnChangeColValues("evOprtnTag", StrPrntActn)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
 
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
 
-                        FnExecuteTask()
-                        FnRetriveFromDs()
+                            FnExecuteTask()
+                            FnRetriveFromDs()
 
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
 
-                        FnToolbarActions(ToolTxt.Value, True)
+                            FnToolbarActions(ToolTxt.Value, True)
 
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
                 'To Execute the default Pageinit functions.
@@ -496,14 +497,14 @@ Public Class UL_LON_ExpInt_Rpt
                 Dim drwMenuInfo As DataRow = dsMenuDetl.Tables(0).Rows(0)
                 Dim StrMnuVal As String = HdnPageQryStrVal.Value
 
-                HdnPageQryStrVal.Value = FnChkDBNull(drwMenuInfo("MId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("ScrId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("MenuPath").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drwMenuInfo("MId"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("ScrId"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("MenuPath"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("AccessRights"), "String")
 
-                StrLink = FnChkDBNull(drwMenuInfo("link").Trim, "String")
+                StrLink = FnChkDBNull(drwMenuInfo("link"), "String")
 
-                StrMnuType = FnChkDBNull(drwMenuInfo("MnuType").Trim, "String")
+                StrMnuType = FnChkDBNull(drwMenuInfo("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrLinkOrMsg = StrLink
                 Else
@@ -791,7 +792,7 @@ Public Class UL_LON_ExpInt_Rpt
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
 
-            Dim StrTarget As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim StrTarget As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrTarget)
         Catch
             Throw
