@@ -507,14 +507,14 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
                     Dim backstr1 As String
                     backstr1 = HdnPageQryStrVal.Value
 
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim(), "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim(), "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim(), "String") + "|"
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
 
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim(), "String")
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
 
-                    strUpLink = FnChkDBNull(.Item(("link")).Trim(), "String")
-                    strUpMenu = FnChkDBNull(.Item(("MnuType")).Trim(), "String")
+                    strUpLink = FnChkDBNull(.Item(("link")), "String")
+                    strUpMenu = FnChkDBNull(.Item(("MnuType")), "String")
 
                     If strUpMenu = "M" Then
                         StrMnuPath = strUpLink
@@ -544,14 +544,14 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
                     Dim backstr1 As String
                     backstr1 = HdnPageQryStrVal.Value
 
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim(), "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim(), "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim(), "String") + "|"
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
 
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim(), "String")
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
 
-                    strUpLink = FnChkDBNull(.Item(("link")).Trim(), "String")
-                    strUpMenu = FnChkDBNull(.Item(("MnuType")).Trim(), "String")
+                    strUpLink = FnChkDBNull(.Item(("link")), "String")
+                    strUpMenu = FnChkDBNull(.Item(("MnuType")), "String")
 
                     If strUpMenu = "M" Then
                         StrMnuPath = strUpLink
@@ -820,7 +820,7 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
             Dim strScript As String
             StrReportPath = StrReportPath.Replace("\", "\\")
             strScript = "<script language='javascript'>" & _
-                        "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')" & _
+                        "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')" & _
                         "</script>"
             RegisterStartupScript("OpenCorrespondence", strScript)
         Catch
