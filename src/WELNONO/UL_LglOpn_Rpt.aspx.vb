@@ -541,12 +541,12 @@ Public Class UL_LglOpn_Rpt
             If dsMnuDetl.Tables.Count > 0 Then
                 drList = dsMnuDetl.Tables(0).Rows(0)
                 StrFromMnuLink = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drList("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("AccessRights").Trim, "String")
-                strMnuLink = FnChkDBNull(drList("link").Trim, "String")
-                StrMnuType = FnChkDBNull(drList("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drList("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("AccessRights"), "String")
+                strMnuLink = FnChkDBNull(drList("link"), "String")
+                StrMnuType = FnChkDBNull(drList("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrPagePath = strMnuLink
                 Else
@@ -573,12 +573,12 @@ Public Class UL_LglOpn_Rpt
             If dsMnuDetl.Tables.Count > 0 Then
                 drList = dsMnuDetl.Tables(0).Rows(0)
                 StrFromMnuLink = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drList("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drList("AccessRights").Trim, "String")
-                strMnuLink = FnChkDBNull(drList("link").Trim, "String")
-                StrMnuType = FnChkDBNull(drList("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drList("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drList("AccessRights"), "String")
+                strMnuLink = FnChkDBNull(drList("link"), "String")
+                StrMnuType = FnChkDBNull(drList("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrPagePath = strMnuLink
                 Else
@@ -815,7 +815,7 @@ Public Class UL_LglOpn_Rpt
             ''open a new window
             StrReportPath = StrReportPath.Replace("\", "\\")
             Dim strStp As String
-            strStp = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            strStp = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             Page.RegisterStartupScript("OpenCorrespondence", strStp)
         Catch
             Throw
