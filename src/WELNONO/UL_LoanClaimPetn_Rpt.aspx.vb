@@ -517,12 +517,12 @@ Public Class UL_LoanClaimPetn_Rpt
                 Dim dr As DataRow
                 dr = DsUpmnu.Tables(0).Rows(0)
                 Dim tmpValue As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
-                StrUplink = FnChkDBNull(dr("link").Trim, "String")
-                Dim StrType As String = FnChkDBNull(dr("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")
+                StrUplink = FnChkDBNull(dr("link"), "String")
+                Dim StrType As String = FnChkDBNull(dr("MnuType"), "String")
                 If StrType = "M" Then
                     StrAccRgt = "" & StrUplink & ""
                 Else
@@ -791,7 +791,7 @@ Public Class UL_LoanClaimPetn_Rpt
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
             Dim strScript As String
-            strScript = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            strScript = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", strScript)
         Catch
             Throw
@@ -991,7 +991,7 @@ Public Class UL_LoanClaimPetn_Rpt
                         StrDefEvent = "ok"
                 End Select
             End If
-            strscript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+            strscript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
             If AfterTbAction = True And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) = True Then
                 If Me.ViewState("ScrType") <> Nothing Then
                     StrScrType = Me.ViewState("ScrType")
