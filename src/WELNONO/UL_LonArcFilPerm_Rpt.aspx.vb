@@ -492,13 +492,13 @@ Partial Public Class UL_LonArcFilPerm_Rpt
             If dsUpMnuDetl.Tables.Count > 0 Then
                 With dsUpMnuDetl.Tables(0).Rows(0)
                     strMnuPth = HdnPageQryStrVal.Value
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
 
-                    StrMnuLink = FnChkDBNull(.Item("link").Trim, "String")
-                    StrMnuTyp = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    StrMnuLink = FnChkDBNull(.Item("link"), "String")
+                    StrMnuTyp = FnChkDBNull(.Item("MnuType"), "String")
 
                     If StrMnuTyp = "M" Then
                         StrUpmnu = StrMnuLink
@@ -531,13 +531,13 @@ Partial Public Class UL_LonArcFilPerm_Rpt
                 With dsTopMnuDetl.Tables(0).Rows(0)
                     strMnuPth = HdnPageQryStrVal.Value
 
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value += FnChkDBNull(.Item("AccessRights"), "String")
 
-                    StrMnuLink = FnChkDBNull(.Item("link").Trim, "String")
-                    StrMnuTyp = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    StrMnuLink = FnChkDBNull(.Item("link"), "String")
+                    StrMnuTyp = FnChkDBNull(.Item("MnuType"), "String")
 
                     If StrMnuTyp = "M" Then
                         StrUpmnu = StrMnuLink
@@ -787,7 +787,7 @@ Partial Public Class UL_LonArcFilPerm_Rpt
         Try
             Dim StrOpenReport As String
             StrReportPath = StrReportPath.Replace("\", "\\")
-            StrOpenReport = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            StrOpenReport = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrOpenReport)
 
 
