@@ -529,13 +529,13 @@ Public Class UL_LonCorrArbFiling_Rpt
                 Dim dr As DataRow
                 dr = DSContTbl.Tables(0).Rows(0)
                 Dim varMnuId As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")
                 Dim StrLinkPath, StrMnuPath, strMnuType As String
-                StrLinkPath = FnChkDBNull(dr("link").Trim, "String")
-                strMnuType = FnChkDBNull(dr("MnuType").Trim, "String")
+                StrLinkPath = FnChkDBNull(dr("link"), "String")
+                strMnuType = FnChkDBNull(dr("MnuType"), "String")
                 'Link for Menu Type is added so as to display home screen in case of access violation
                 If strMnuType = "M" Then
                     StrMnuPath = StrLinkPath
@@ -561,13 +561,13 @@ Public Class UL_LonCorrArbFiling_Rpt
                 Dim dr As DataRow
                 dr = DSContTbl.Tables(0).Rows(0)
                 Dim varMnuId As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")
                 Dim StrLinkPath, StrMnuPath, strMnuType As String
-                StrLinkPath = FnChkDBNull(dr("link").Trim, "String")
-                strMnuType = FnChkDBNull(dr("MnuType").Trim, "String")
+                StrLinkPath = FnChkDBNull(dr("link"), "String")
+                strMnuType = FnChkDBNull(dr("MnuType"), "String")
                 'Link for Menu Type is added so as to display home screen in case of access violation
                 If strMnuType = "M" Then
                     StrMnuPath = StrLinkPath
@@ -803,7 +803,7 @@ Public Class UL_LonCorrArbFiling_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim strScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim strScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", strScript)
         Catch
             Throw
