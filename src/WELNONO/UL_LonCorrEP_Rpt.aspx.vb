@@ -504,13 +504,13 @@ Public Class UL_LonCorrEP_Rpt
 
                 Dim StrScreenId, StrMenuPath, StrAccessRights, StrMenuId As String
                 Dim OrgLinkPath As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(objDataRow("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("ScrId").Trim(), "String") + "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("MenuPath").Trim(), "String") + "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("AccessRights").Trim(), "String"))
-                Dim StrRequestPath As String = FnChkDBNull(objDataRow("link").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(objDataRow("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("ScrId"), "String") + "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("MenuPath"), "String") + "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("AccessRights"), "String"))
+                Dim StrRequestPath As String = FnChkDBNull(objDataRow("link"), "String")
 
-                Dim strMenuType As String = FnChkDBNull(objDataRow("MnuType").Trim, "String")
+                Dim strMenuType As String = FnChkDBNull(objDataRow("MnuType"), "String")
                 If strMenuType = "M" Then
                     StrMenuId = StrRequestPath
                 Else
@@ -769,7 +769,7 @@ Public Class UL_LonCorrEP_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim Script As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim Script As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", Script)
         Catch
             Throw
@@ -960,7 +960,7 @@ Public Class UL_LonCorrEP_Rpt
                 End Select
             End If
             StrMsg = "<SCRIPT language='javascript'>" & _
-                     "FnDispMsg('" & StrRtnErrMsg & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefEvent & "','" & StrDefFocus & "');"
+                     "FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefEvent & "','" & StrDefFocus & "');"
 
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If Me.ViewState("ScrType") <> Nothing Then
