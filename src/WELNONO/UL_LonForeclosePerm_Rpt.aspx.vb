@@ -846,7 +846,7 @@ Public Class UL_LonForeclosePerm_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim strOpenCorrespondence As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim strOpenCorrespondence As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", strOpenCorrespondence)
 
         Catch
