@@ -655,12 +655,12 @@ Public Class UL_LonRemndrNotice1_Rpt
                 Dim StrQryStrfrMnuRtn, StrMenuPath, StrParCtrlName, StrQry As String
 
                 StrParCtrlName = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drParentInfo.Item("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("ScrId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("AccessRights").Trim(), "String")
-                StrQry = FnChkDBNull(drParentInfo.Item("link").Trim(), "String")
-                StrMenuPath = FnChkDBNull(drParentInfo.Item("MnuType").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drParentInfo.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("AccessRights"), "String")
+                StrQry = FnChkDBNull(drParentInfo.Item("link"), "String")
+                StrMenuPath = FnChkDBNull(drParentInfo.Item("MnuType"), "String")
                 If StrMenuPath = "M" Then
                     StrQryStrfrMnuRtn = StrQry
                 Else
@@ -974,7 +974,7 @@ Public Class UL_LonRemndrNotice1_Rpt
             StrReportPath = StrReportPath.Replace("\", "\\")
             Dim StrScript As String
             StrScript = "<script language='javascript'>" & _
-                        "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & _
+                        "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & HttpUtility.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & _
                         "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')" & _
                         "</script>"
             Me.RegisterStartupScript("OpenCorrespondence", StrScript)
@@ -1189,7 +1189,7 @@ Public Class UL_LonRemndrNotice1_Rpt
             End If
 
             StrOnClickScript = "<SCRIPT language='javascript'>" & _
-                                "FnDispMsg('" & StrRtnErrMsg & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+                                "FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
 
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If Me.ViewState("ScrType") <> Nothing Then
