@@ -638,12 +638,12 @@ Public Class UL_LonRemndrNotice2_Rpt
                 With LdsMnuDet.Tables(0).Rows(0)
                     'MenuPath=;ScrTitle
                     StrTmpPgQueryStr = HdnPageQryStrVal.Value
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("AccessRights").Trim, "String")
-                    MenuLink = FnChkDBNull(.Item("link").Trim, "String")
-                    MenuType = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("AccessRights"), "String")
+                    MenuLink = FnChkDBNull(.Item("link"), "String")
+                    MenuType = FnChkDBNull(.Item("MnuType"), "String")
 
                     If MenuType = "M" Then
                         StrRegScrpt = MenuLink
@@ -672,12 +672,12 @@ Public Class UL_LonRemndrNotice2_Rpt
                 With LdsMnuDet.Tables(0).Rows(0)
                     'MenuPath=;ScrTitle
                     StrTmpPgQueryStr = HdnPageQryStrVal.Value
-                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("ScrId").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("MenuPath").Trim, "String") + "|"
-                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("AccessRights").Trim, "String")
-                    MenuLink = FnChkDBNull(.Item("link").Trim, "String")
-                    MenuType = FnChkDBNull(.Item("MnuType").Trim, "String")
+                    HdnPageQryStrVal.Value = FnChkDBNull(.Item("MId"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("ScrId"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("MenuPath"), "String") + "|"
+                    HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnChkDBNull(.Item("AccessRights"), "String")
+                    MenuLink = FnChkDBNull(.Item("link"), "String")
+                    MenuType = FnChkDBNull(.Item("MnuType"), "String")
 
                     If MenuType = "M" Then
                         StrRegScrpt = MenuLink
@@ -952,7 +952,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         Dim StrRegScrpt As String
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            StrRegScrpt = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            StrRegScrpt = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + Server.UrlEncode(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
 
             RegisterStartupScript("OpenCorrespondence", StrRegScrpt)
 
