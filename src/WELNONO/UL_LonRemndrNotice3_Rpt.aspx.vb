@@ -530,14 +530,14 @@ Partial Class UL_LonRemndrNotice3_Rpt
                 Dim DRowFormID As DataRow
                 DRowFormID = dsFormID.Tables(0).Rows(0)
                 Dim strHold = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(DRowFormID("MId").Trim(), "String") & "|"
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("ScrId").Trim(), "String") & "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("MenuPath").Trim(), "String") & "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("AccessRights").Trim(), "String"))
+                HdnPageQryStrVal.Value = FnChkDBNull(DRowFormID("MId"), "String") & "|"
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("ScrId"), "String") & "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("MenuPath"), "String") & "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("AccessRights"), "String"))
 
                 'Call Up path
-                Dim strupaction As String = FnChkDBNull(DRowFormID("link").Trim(), "String")
-                Dim strMnuType As String = FnChkDBNull(DRowFormID("MnuType").Trim(), "String")
+                Dim strupaction As String = FnChkDBNull(DRowFormID("link"), "String")
+                Dim strMnuType As String = FnChkDBNull(DRowFormID("MnuType"), "String")
                 If strMnuType = "M" Then
                     StrUpLink = strupaction
                 Else
@@ -570,14 +570,14 @@ Partial Class UL_LonRemndrNotice3_Rpt
                 Dim DRowFormID As DataRow
                 DRowFormID = dsFormID.Tables(0).Rows(0)
                 Dim strHold = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(DRowFormID("MId").Trim(), "String") & "|"
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("ScrId").Trim(), "String") & "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("MenuPath").Trim(), "String") & "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("AccessRights").Trim(), "String"))
+                HdnPageQryStrVal.Value = FnChkDBNull(DRowFormID("MId"), "String") & "|"
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("ScrId"), "String") & "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("MenuPath"), "String") & "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(DRowFormID("AccessRights"), "String"))
 
                 'Call Up path
-                Dim strupaction As String = FnChkDBNull(DRowFormID("link").Trim(), "String")
-                Dim strMnuType As String = FnChkDBNull(DRowFormID("MnuType").Trim(), "String")
+                Dim strupaction As String = FnChkDBNull(DRowFormID("link"), "String")
+                Dim strMnuType As String = FnChkDBNull(DRowFormID("MnuType"), "String")
                 If strMnuType = "M" Then
                     StrUpLink = strupaction
                 Else
@@ -836,7 +836,7 @@ Partial Class UL_LonRemndrNotice3_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim StrScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            Dim StrScript As String = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrScript)
         Catch
             Throw
