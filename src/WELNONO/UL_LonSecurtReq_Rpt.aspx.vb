@@ -551,12 +551,12 @@ Public Class UL_LonSecurtReq_Rpt
             If dsUpMenu.Tables.Count > 0 Then
                 Dim drvUpmenu As DataRow = dsUpMenu.Tables(0).Rows(0)
                 temp = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drvUpmenu("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("ScrId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("MenuPath").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("AccessRights").Trim(), "String")
-                StrLink = FnChkDBNull(drvUpmenu("link").Trim(), "String")
-                MnuType = FnChkDBNull(drvUpmenu("MnuType").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drvUpmenu("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("AccessRights"), "String")
+                StrLink = FnChkDBNull(drvUpmenu("link"), "String")
+                MnuType = FnChkDBNull(drvUpmenu("MnuType"), "String")
                 If MnuType = "M" Then
                     StrFullLink = StrLink
                 Else
@@ -589,12 +589,12 @@ Public Class UL_LonSecurtReq_Rpt
             If dsUpMenu.Tables.Count > 0 Then
                 Dim drvUpmenu As DataRow = dsUpMenu.Tables(0).Rows(0)
                 temp = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drvUpmenu("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("ScrId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("MenuPath").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("AccessRights").Trim(), "String")
-                StrLink = FnChkDBNull(drvUpmenu("link").Trim(), "String")
-                MnuType = FnChkDBNull(drvUpmenu("MnuType").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drvUpmenu("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drvUpmenu("AccessRights"), "String")
+                StrLink = FnChkDBNull(drvUpmenu("link"), "String")
+                MnuType = FnChkDBNull(drvUpmenu("MnuType"), "String")
                 If MnuType = "M" Then
                     StrFullLink = StrLink
                 Else
@@ -808,7 +808,7 @@ Public Class UL_LonSecurtReq_Rpt
     Private Sub ProcGenerateRpt(ByVal StrReportPath As String)
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            Dim StrScript As String = "<script language='javascript'>" & "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</" & "script>"
+            Dim StrScript As String = "<script language='javascript'>" & "window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</" & "script>"
             Me.RegisterStartupScript("OpenCorrespondence", StrScript)
         Catch
             Throw
