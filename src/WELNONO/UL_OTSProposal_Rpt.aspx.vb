@@ -489,12 +489,12 @@ Partial Public Class UL_OTSProposal_Rpt
                 Dim StrPath As String
                 Dim StrTgt As String
                 Dim StrMnuType As String
-                HdnPageQryStrVal.Value = FnChkDBNull(dtrowUpLink.Item("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("AccessRights").Trim, "String")
-                StrPath = FnChkDBNull(dtrowUpLink.Item("link").Trim, "String")
-                StrMnuType = FnChkDBNull(dtrowUpLink.Item("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dtrowUpLink.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowUpLink.Item("AccessRights"), "String")
+                StrPath = FnChkDBNull(dtrowUpLink.Item("link"), "String")
+                StrMnuType = FnChkDBNull(dtrowUpLink.Item("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrTgt = StrPath
                 Else
@@ -757,7 +757,7 @@ Partial Public Class UL_OTSProposal_Rpt
         Try
             Dim StrWindowSet As String
             StrReportPath = StrReportPath.Replace("\", "\\")
-            StrWindowSet = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            StrWindowSet = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
             RegisterStartupScript("OpenCorrespondence", StrWindowSet)
         Catch ex As Exception
             Throw
@@ -951,7 +951,7 @@ Partial Public Class UL_OTSProposal_Rpt
                         StrDefEvent = "ok"
                 End Select
             End If
-            StrTmpMsg = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & StrDefBtn & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+            StrTmpMsg = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrDefBtn & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 Dim Scrtype As String
                 If Me.ViewState("ScrType") <> Nothing Then
