@@ -517,12 +517,12 @@ Partial Public Class UL_RemitConfirm_Rpt
                 dtrDetail = DsMnu.Tables(0).Rows(0)
 
                 StrSessVals = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dtrDetail.Item("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("AccessRights").Trim, "String")
-                StrLink = FnChkDBNull(dtrDetail.Item("link").Trim, "String")
-                MnuType = FnChkDBNull(dtrDetail.Item("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dtrDetail.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("AccessRights"), "String")
+                StrLink = FnChkDBNull(dtrDetail.Item("link"), "String")
+                MnuType = FnChkDBNull(dtrDetail.Item("MnuType"), "String")
 
                 If MnuType = "M" Then
                     StrParentLink = StrLink
@@ -553,12 +553,12 @@ Partial Public Class UL_RemitConfirm_Rpt
                 Dim dtrDetail As DataRow
                 dtrDetail = DsMnu.Tables(0).Rows(0)
                 StrSessVals = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dtrDetail.Item("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("AccessRights").Trim, "String")
-                StrLink = FnChkDBNull(dtrDetail.Item("link").Trim, "String")
-                MnuType = FnChkDBNull(dtrDetail.Item("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dtrDetail.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrDetail.Item("AccessRights"), "String")
+                StrLink = FnChkDBNull(dtrDetail.Item("link"), "String")
+                MnuType = FnChkDBNull(dtrDetail.Item("MnuType"), "String")
 
                 If MnuType = "M" Then
                     StrParentLink = StrLink
@@ -788,7 +788,7 @@ Partial Public Class UL_RemitConfirm_Rpt
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
 
-            StrOpenCorrespondence = "<script language='javascript'>window.open('" & "/Correspondence/UL_CorrespondenceView.aspx?" & "ScrId=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</" & "script>"
+            StrOpenCorrespondence = "<script language='javascript'>window.open('" & "/Correspondence/UL_CorrespondenceView.aspx?" & "ScrId=" & Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) & "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</" & "script>"
             RegisterStartupScript("OpenCorrespondence", StrOpenCorrespondence)
         Catch
             Throw
