@@ -534,14 +534,14 @@ Public Class UL_LON_ExpInt_Rpt
                 Dim drwMenuInfo As DataRow = dsMenuDetl.Tables(0).Rows(0)
                 Dim StrMnuVal As String = HdnPageQryStrVal.Value
 
-                HdnPageQryStrVal.Value = FnChkDBNull(drwMenuInfo("MId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("ScrId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("MenuPath").Trim, "String") & "|"
-                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drwMenuInfo("MId"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("ScrId"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("MenuPath"), "String") & "|"
+                HdnPageQryStrVal.Value = HdnPageQryStrVal.Value & FnChkDBNull(drwMenuInfo("AccessRights"), "String")
 
-                StrLink = FnChkDBNull(drwMenuInfo("link").Trim, "String")
+                StrLink = FnChkDBNull(drwMenuInfo("link"), "String")
 
-                StrMnuType = FnChkDBNull(drwMenuInfo("MnuType").Trim, "String")
+                StrMnuType = FnChkDBNull(drwMenuInfo("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrLinkOrMsg = StrLink
                 Else

@@ -550,12 +550,12 @@ Public Class UL_LoanClaimPetn_Rpt
                 dr = Dstopmnu.Tables(0).Rows(0)
                 Dim strtemp As String
                 strtemp = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") & "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
-                StrUplink = FnChkDBNull(dr("link").Trim, "String")
-                StrType = FnChkDBNull(dr("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") & "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")
+                StrUplink = FnChkDBNull(dr("link"), "String")
+                StrType = FnChkDBNull(dr("MnuType"), "String")
                 If StrType = "M" Then
                     StrAccRgt = "" & StrUplink & ""
                 Else

@@ -535,13 +535,13 @@ Public Class UL_LonCorrEP_Rpt
 
                 Dim StrScreenId, StrMenuPath, StrAccessRights, StrMenuId As String
                 Dim OrgLinkPath As String = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(objDataRow("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("ScrId").Trim(), "String") + "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("MenuPath").Trim(), "String") + "|")
-                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("AccessRights").Trim(), "String"))
-                Dim StrRequestPath As String = FnChkDBNull(objDataRow("link").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(objDataRow("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("ScrId"), "String") + "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("MenuPath"), "String") + "|")
+                HdnPageQryStrVal.Value += (FnChkDBNull(objDataRow("AccessRights"), "String"))
+                Dim StrRequestPath As String = FnChkDBNull(objDataRow("link"), "String")
 
-                Dim strMenuType As String = FnChkDBNull(objDataRow("MnuType").Trim, "String")
+                Dim strMenuType As String = FnChkDBNull(objDataRow("MnuType"), "String")
                 If strMenuType = "M" Then
                     StrMenuId = StrRequestPath
                 Else

@@ -567,13 +567,13 @@ Public Class UL_LonForeclosePerm_Rpt
 
                 '--- The following code will increment level  by one , helps closing multiple windows
                 temp_qrystr = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|" 'in menuid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"  'in screenid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"  'in screenid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")  ' in screenaxn
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") + "|" 'in menuid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") + "|"  'in screenid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") + "|"  'in screenid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")  ' in screenaxn
 
-                full_path = FnChkDBNull(dr("link").Trim, "String")
-                MenuType = FnChkDBNull(dr("MnuType").Trim, "String")
+                full_path = FnChkDBNull(dr("link"), "String")
+                MenuType = FnChkDBNull(dr("MnuType"), "String")
                 If MenuType = "M" Then
                     strMen = full_path
                 Else
@@ -608,13 +608,13 @@ Public Class UL_LonForeclosePerm_Rpt
                 '--- The following code will increment level  by one , helps closing multiple windows
 
                 temp_qrystr = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|" 'in menuid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"  'in screenid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"  'in screenid
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")  ' in screenaxn
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId"), "String") + "|" 'in menuid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId"), "String") + "|"  'in screenid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath"), "String") + "|"  'in screenid
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights"), "String")  ' in screenaxn
 
-                full_path = FnChkDBNull(dr("link").Trim, "String")
-                MenuType = FnChkDBNull(dr("MnuType").Trim, "String")
+                full_path = FnChkDBNull(dr("link"), "String")
+                MenuType = FnChkDBNull(dr("MnuType"), "String")
 
                 If MenuType = "M" Then
                     strMen = full_path

@@ -693,12 +693,12 @@ Public Class UL_LonRemndrNotice1_Rpt
                 Dim StrQryStrfrMnuRtn, StrMenuPath, StrParCtrlName, StrQry As String
 
                 StrParCtrlName = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(drParentInfo.Item("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("ScrId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("AccessRights").Trim(), "String")
-                StrQry = FnChkDBNull(drParentInfo.Item("link").Trim(), "String")
-                StrMenuPath = FnChkDBNull(drParentInfo.Item("MnuType").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drParentInfo.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drParentInfo.Item("AccessRights"), "String")
+                StrQry = FnChkDBNull(drParentInfo.Item("link"), "String")
+                StrMenuPath = FnChkDBNull(drParentInfo.Item("MnuType"), "String")
                 If StrMenuPath = "M" Then
                     StrQryStrfrMnuRtn = StrQry
                 Else

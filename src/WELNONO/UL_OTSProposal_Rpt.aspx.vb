@@ -520,12 +520,12 @@ Partial Public Class UL_OTSProposal_Rpt
                 Dim StrPath As String
                 Dim StrTgt As String
                 Dim StrMnuType As String
-                HdnPageQryStrVal.Value = FnChkDBNull(dtrowTopLink.Item("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("AccessRights").Trim, "String")
-                StrPath = FnChkDBNull(dtrowTopLink.Item("link").Trim, "String")
-                StrMnuType = FnChkDBNull(dtrowTopLink.Item("MnuType").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dtrowTopLink.Item("MId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("ScrId"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("MenuPath"), "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dtrowTopLink.Item("AccessRights"), "String")
+                StrPath = FnChkDBNull(dtrowTopLink.Item("link"), "String")
+                StrMnuType = FnChkDBNull(dtrowTopLink.Item("MnuType"), "String")
                 If StrMnuType = "M" Then
                     StrTgt = StrPath
                 Else
