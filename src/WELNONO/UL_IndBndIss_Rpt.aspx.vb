@@ -1069,7 +1069,7 @@ Partial Public Class UL_IndBndIss_Rpt
                         StrMsgBoxBtnType = "ok"
                 End Select
             End If
-            Strscripttxt = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & StrMsgBoxBtnType & "', 'Alert',true,'" & StrMsgBoxDefFocus & "','" & StrMsgBoxDefEvent & "');"
+            Strscripttxt = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrMsgBoxBtnType & "', 'Alert',true,'" & StrMsgBoxDefFocus & "','" & StrMsgBoxDefEvent & "');"
             If AfterTbAction And (FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process"))) Then
                 If Me.ViewState.Item("ScrType") <> Nothing Then
                     StrScrtType = Me.ViewState.Item("ScrType")

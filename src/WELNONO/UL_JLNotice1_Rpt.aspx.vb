@@ -1045,7 +1045,7 @@ Partial Public Class UL_JLNotice1_Rpt
                         BtnType = "ok" : DefFocus = "ok" : DefEvent = "ok"
                 End Select
             End If
-            StrScripts = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & BtnType & "', 'Alert',true,'" & DefFocus & "','" & DefEvent & "');"
+            StrScripts = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & BtnType & "', 'Alert',true,'" & DefFocus & "','" & DefEvent & "');"
 
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If Me.ViewState("ScrType") <> Nothing Then

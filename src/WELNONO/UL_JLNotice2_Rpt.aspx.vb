@@ -1086,7 +1086,7 @@ Public Class UL_JLNotice2_Rpt
                 End Select
             End If
 
-            StrClientInit = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & strBtnType & "', 'Alert',true,'" & strDefaultFocus & "','" & strDefaultEvent & "');"
+            StrClientInit = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strBtnType & "', 'Alert',true,'" & strDefaultFocus & "','" & strDefaultEvent & "');"
             If AfterTbAction = True And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 Dim ScrType As String
                 If Not Me.ViewState("ScrType") = Nothing Then

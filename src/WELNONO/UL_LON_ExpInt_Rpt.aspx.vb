@@ -1024,7 +1024,7 @@ GetOutOfLoop:
                 End Select
             End If
 
-            StrScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & strBtnSet & "', 'Alert',true,'" & strDefFocus & "','" & strDefAction & "');"
+            StrScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strBtnSet & "', 'Alert',true,'" & strDefFocus & "','" & strDefAction & "');"
             Dim StrTBTYPE As String
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
 

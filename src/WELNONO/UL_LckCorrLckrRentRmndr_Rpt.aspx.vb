@@ -1025,7 +1025,7 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
                 End Select
             End If
 
-            strScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & strDefFocus & "', 'Alert',true,'" & StrDefEvent & "','" & StrBtnType & "');"
+            strScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strDefFocus & "', 'Alert',true,'" & StrDefEvent & "','" & StrBtnType & "');"
             If AfterTbAction = True And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
 
                 If ViewState("ScrType") <> Nothing Then

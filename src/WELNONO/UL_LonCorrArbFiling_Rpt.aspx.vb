@@ -1000,7 +1000,7 @@ Public Class UL_LonCorrArbFiling_Rpt
                 End Select
             End If
 
-            StrMsg = "<SCRIPT language='javascript'>FnDispMsg('" + StrRtnErrMsg + "','','','" + StrBtnType + "', 'Alert',true,'" + StrDefFocus + "','" + StrDefEvent + "');"
+            StrMsg = "<SCRIPT language='javascript'>FnDispMsg('" + StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") + "','','','" + StrBtnType + "', 'Alert',true,'" + StrDefFocus + "','" + StrDefEvent + "');"
             'USECASE:    IdType: PB is added of the Problem 21654
             'DESCRIPTION:No need to pass msgtype in UI validation, only error type need to be sent, instead of Process|Validation - PB
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then

@@ -1051,7 +1051,7 @@ Public Class UL_LonForeclosePerm_Rpt
                         strDefEvent = "ok"
                 End Select
             End If
-            strShowMsgPage = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & strBtnType & "', 'Alert',true,'" & strDefFocus & "','" & strDefEvent & "');"
+            strShowMsgPage = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strBtnType & "', 'Alert',true,'" & strDefFocus & "','" & strDefEvent & "');"
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If Me.ViewState("ScrType") <> Nothing Then
                     tmpScrType = Me.ViewState("ScrType")

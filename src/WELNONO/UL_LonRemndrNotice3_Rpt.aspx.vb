@@ -1044,7 +1044,7 @@ Partial Class UL_LonRemndrNotice3_Rpt
                         StrDefEvent = "ok"
                 End Select
             End If
-            Dim StrScript As String = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+            Dim StrScript As String = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
             'If the Results XML contain any Error Message the corresponding error message is passed to the MessageBox Function.
             'This part of code add the Call back function FnAfterTBaction to ErrorMessage Script When After TBAction
             If AfterTbAction = True And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then

@@ -1002,7 +1002,7 @@ Public Class UL_LonSecurtReq_Rpt
 
             '*** Building the UserDefined Message....
 
-            strScripts = "<SCRIPT language='javascript'>" & "FnDispMsg('" & StrRtnErrMsg & "','','','" & strBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+            strScripts = "<SCRIPT language='javascript'>" & "FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 '*** Among Various Error/Information messages, the purpose of this code is to execute the perform the 
                 '*** action specified under PROCESS tag if the received message through XML has the tag 

@@ -987,7 +987,7 @@ Partial Public Class UL_RemitConfirm_Rpt
                         StrDefEvent = "ok"
                 End Select
             End If
-            strErrMsg = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
+            strErrMsg = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
             If (AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process"))) Then
                 If Me.ViewState("ScrType") <> Nothing Then
                     StrScrType = Me.ViewState("ScrType")
