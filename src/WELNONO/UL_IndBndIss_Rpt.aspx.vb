@@ -132,9 +132,7 @@ Partial Public Class UL_IndBndIss_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim StrTlAxn As String = Session.Item(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "PrntTlBarAXN")
-                        If (StrTlAxn = "") Then
-                            Exit Sub
-                        Else
+                        If (StrTlAxn <> "") Then
                             FnChangeColValues("evOprtnTag", StrTlAxn)
                             GetEntColFrmStorage()
                             GetDsfldsFrmSession()

@@ -128,9 +128,7 @@ Partial Public Class UL_JLNotice1_Rpt
                         Session.Remove("PrntIDs")
 
                         Dim strPrevTBAction As String = Session(Me.FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "PrntTlBarAXN")
-                        If strPrevTBAction = "" Then
-                            Exit Sub
-                        Else
+                        If strPrevTBAction <> "" Then
                             Call FnChangeColValues("evOprtnTag", strPrevTBAction)
                             GetEntColFrmStorage()
                             GetDsfldsFrmSession()

@@ -238,23 +238,22 @@ Public Class UL_JLNotice2_Rpt
 
                         Dim strPrntTlBarAXN As String
                         strPrntTlBarAXN = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If strPrntTlBarAXN = "" Then
-                            Exit Sub
+                        If strPrntTlBarAXN <> "" Then
+
+                            FnChangeColValues("evOprtnTag", strPrntTlBarAXN)
+                            GetEntColFrmStorage()
+
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
                         End If
-
-                        FnChangeColValues("evOprtnTag", strPrntTlBarAXN)
-                        GetEntColFrmStorage()
-
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
                     End If
                 End If
 

@@ -136,22 +136,21 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim strPrntTlBarAXN As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If strPrntTlBarAXN = "" Then
-                            Exit Sub
+                        If strPrntTlBarAXN <> "" Then
+                            FnChangeColValues("evOprtnTag", strPrntTlBarAXN)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            'Re-retrieving from Session
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = CType(Session("Dsflds"), DataSet)
+                            Session.Remove("Dsflds")
+                            'Retrieving values to form controls from Dataset
+                            FnRetriveFromDs()
                         End If
-                        FnChangeColValues("evOprtnTag", strPrntTlBarAXN)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        'Re-retrieving from Session
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = CType(Session("Dsflds"), DataSet)
-                        Session.Remove("Dsflds")
-                        'Retrieving values to form controls from Dataset
-                        FnRetriveFromDs()
                     End If
                 End If
                 'Calling user defined page initialization before any events in form take effect

@@ -204,18 +204,19 @@ Public Class UL_LglOpn_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim PrntTlBarAXN As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If PrntTlBarAXN = "" Then Exit Sub
-                        FnChangeColValues("evOprtnTag", PrntTlBarAXN)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                        If PrntTlBarAXN <> "" Then
+                            FnChangeColValues("evOprtnTag", PrntTlBarAXN)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
                 Dim PageInitFuncsRes As Object

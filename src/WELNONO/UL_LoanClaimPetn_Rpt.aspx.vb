@@ -212,20 +212,19 @@ Public Class UL_LoanClaimPetn_Rpt
                     Session.Remove("PrntIDs")
                     Dim StrPTBAXN As String
                     StrPTBAXN = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                    If StrPTBAXN = "" Then
-                        Exit Sub
+                    If StrPTBAXN <> "" Then
+                        FnChangeColValues("evOprtnTag", StrPTBAXN)
+                        GetEntColFrmStorage()
+                        GetDsfldsFrmSession()
+                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                        FnExecuteTask()
+                        FnRetriveFromDs()
+                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                        FnToolbarActions(ToolTxt.Value, True)
+                        dsFlds = Session("Dsflds")
+                        Session.Remove("Dsflds")
+                        FnRetriveFromDs()
                     End If
-                    FnChangeColValues("evOprtnTag", StrPTBAXN)
-                    GetEntColFrmStorage()
-                    GetDsfldsFrmSession()
-                    Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                    FnExecuteTask()
-                    FnRetriveFromDs()
-                    ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                    FnToolbarActions(ToolTxt.Value, True)
-                    dsFlds = Session("Dsflds")
-                    Session.Remove("Dsflds")
-                    FnRetriveFromDs()
                 End If
                 Dim objValue As Object
 

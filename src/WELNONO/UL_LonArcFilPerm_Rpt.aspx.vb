@@ -149,20 +149,19 @@ Partial Public Class UL_LonArcFilPerm_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         StrUpmnu = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If StrUpmnu = "" Then
-                            Exit Sub
+                        If StrUpmnu <> "" Then
+                            FnChangeColValues("evOprtnTag", StrUpmnu)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = CType(Session("Dsflds"), DataSet)
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
                         End If
-                        FnChangeColValues("evOprtnTag", StrUpmnu)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = CType(Session("Dsflds"), DataSet)
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
                     End If
 
                 End If

@@ -216,18 +216,19 @@ Public Class UL_LonCorrArbFiling_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim StrPrntWndAction As String = CStr(Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "PrntTlBarAXN"))
-                        If StrPrntWndAction = "" Then Exit Sub
-                        FnChangeColValues("evOprtnTag", StrPrntWndAction)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs() 'Retrieve the values from the dataset to controls
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = CType(Session("Dsflds"), DataSet)
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                        If StrPrntWndAction <> "" Then
+                            FnChangeColValues("evOprtnTag", StrPrntWndAction)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs() 'Retrieve the values from the dataset to controls
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = CType(Session("Dsflds"), DataSet)
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
 

@@ -175,18 +175,19 @@ Public Class UL_LonCorrEP_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim strProcessTask As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If strProcessTask = "" Then Exit Sub
-                        FnChangeColValues("evOprtnTag", strProcessTask)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                        If strProcessTask <> "" Then
+                            FnChangeColValues("evOprtnTag", strProcessTask)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
                 Dim objPageCtn As Object = FnPageInitFuncs()

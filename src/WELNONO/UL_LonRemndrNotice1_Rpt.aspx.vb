@@ -227,9 +227,7 @@ Public Class UL_LonRemndrNotice1_Rpt
                         Dim StrParentBarAction As String
                         StrParentBarAction = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
 
-                        If StrParentBarAction = "" Then
-                            Exit Sub
-                        Else
+                        If StrParentBarAction <> "" Then
                             FnChangeColValues("evOprtnTag", StrParentBarAction)
                             GetEntColFrmStorage()
                             GetDsfldsFrmSession()

@@ -245,20 +245,19 @@ Public Class UL_LonRemndrNotice2_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         StrPrntTlBarAXN = CStr(Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "PrntTlBarAXN"))
-                        If StrPrntTlBarAXN = "" Then
-                            Exit Sub
+                        If StrPrntTlBarAXN <> "" Then
+                            FnChangeColValues("evOprtnTag", StrPrntTlBarAXN)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "Dsflds")
+                            FnExecuteTask(False)
+                            FnRetriveFromDs()
+                            ToolTxt.Value = CStr(Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "PrntTlBarAXN"))
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = CType(Session("Dsflds"), DataSet)
+                            Session.Remove("Dsflds")
+                            Call FnRetriveFromDs()
                         End If
-                        FnChangeColValues("evOprtnTag", StrPrntTlBarAXN)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "Dsflds")
-                        FnExecuteTask(False)
-                        FnRetriveFromDs()
-                        ToolTxt.Value = CStr(Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "PrntTlBarAXN"))
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = CType(Session("Dsflds"), DataSet)
-                        Session.Remove("Dsflds")
-                        Call FnRetriveFromDs()
                     End If
                 End If
 

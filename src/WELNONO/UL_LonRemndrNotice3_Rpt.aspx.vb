@@ -159,22 +159,21 @@ Partial Class UL_LonRemndrNotice3_Rpt
                         Session.Remove("PrntIDs")
                         Dim StrTlbrAction As String
                         StrTlbrAction = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If StrTlbrAction = "" Then
-                            Exit Sub
+                        If StrTlbrAction <> "" Then
+                            FnChangeColValues("evOprtnTag", StrTlbrAction)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            'CLEARING HIDDEN FIELD FOR DSFLDS
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            'CLEARING HIDDEN FIELD FOR DSFLDS
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
                         End If
-                        FnChangeColValues("evOprtnTag", StrTlbrAction)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        'CLEARING HIDDEN FIELD FOR DSFLDS
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        'CLEARING HIDDEN FIELD FOR DSFLDS
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
                     End If
                 End If
                 Dim strScrStartValue

@@ -205,19 +205,20 @@ Public Class UL_LonSecurtReq_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim ParentTlBarAction As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If ParentTlBarAction = "" Then Exit Sub
-                        FnChangeColValues("evOprtnTag", ParentTlBarAction)
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = CType(Session("Dsflds"), DataSet)
+                        If ParentTlBarAction <> "" Then
+                            FnChangeColValues("evOprtnTag", ParentTlBarAction)
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = CType(Session("Dsflds"), DataSet)
 
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
 

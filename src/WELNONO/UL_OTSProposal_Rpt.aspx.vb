@@ -137,21 +137,22 @@ Partial Public Class UL_OTSProposal_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim strAction As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If strAction = "" Then Exit Sub
-                        FnChangeColValues(ObjWELNONO.C_EVOPRTNTAG, strAction)
-                        ''To Retrieve from Session
-                        GetEntColFrmStorage()
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = (Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds"))
+                        If strAction <> "" Then
+                            FnChangeColValues(ObjWELNONO.C_EVOPRTNTAG, strAction)
+                            ''To Retrieve from Session
+                            GetEntColFrmStorage()
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = (Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds"))
 
-                        FnExecuteTask() ''New Addition
-                        FnRetriveFromDs()
-                        ToolTxt.Value = (Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN"))
-                        FnToolbarActions(ToolTxt.Value, True)
-                        ''Retrieve from Session 
-                        dsFlds = CType(Session("Dsflds"), DataSet)
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                            FnExecuteTask() ''New Addition
+                            FnRetriveFromDs()
+                            ToolTxt.Value = (Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN"))
+                            FnToolbarActions(ToolTxt.Value, True)
+                            ''Retrieve from Session 
+                            dsFlds = CType(Session("Dsflds"), DataSet)
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
                     End If
                 End If
                 Dim strError As Object = FnPageInitFuncs()

@@ -144,22 +144,21 @@ Partial Public Class UL_RemitConfirm_Rpt
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
                         Dim StrActNAcr As String = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        If StrActNAcr = "" Then
-                            Exit Sub
-                        End If
-                        FnChangeColValues("evOprtnTag", StrActNAcr)
-                        GetEntColFrmStorage()
-                        'Get the DS to get the Acc,Br,Prd (keys) values to fetch the record
-                        GetDsfldsFrmSession()
-                        Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
-                        FnExecuteTask()
-                        FnRetriveFromDs()
+                        If StrActNAcr <> "" Then
+                            FnChangeColValues("evOprtnTag", StrActNAcr)
+                            GetEntColFrmStorage()
+                            'Get the DS to get the Acc,Br,Prd (keys) values to fetch the record
+                            GetDsfldsFrmSession()
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
+                            FnExecuteTask()
+                            FnRetriveFromDs()
 
-                        ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
-                        FnToolbarActions(ToolTxt.Value, True)
-                        dsFlds = Session("Dsflds")
-                        Session.Remove("Dsflds")
-                        FnRetriveFromDs()
+                            ToolTxt.Value = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN")
+                            FnToolbarActions(ToolTxt.Value, True)
+                            dsFlds = Session("Dsflds")
+                            Session.Remove("Dsflds")
+                            FnRetriveFromDs()
+                        End If
 
                     End If
                 End If
