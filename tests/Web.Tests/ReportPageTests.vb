@@ -46,6 +46,7 @@ Public Class ReportPageTests
         Dim StrAgain As String = objScreen.FnOpenedWindow()
         Assert.Contains("Dear Sir/Madam", StrAgain)
         Assert.DoesNotContain("Meena Iyer", StrAgain)
+        Assert.Contains("<title>Letter</title>", New WebScreen("manager").FnGet("/Correspondence/UL_CorrespondenceView.aspx?ScrId=S1013"))
     End Sub
 
     <Fact>
@@ -55,6 +56,18 @@ Public Class ReportPageTests
         objScreen.FnPost("btnToolHidden", "ToolTxt=P", "TXTBrID=101", "TXTPrdID=HL", "TXTAcctID=9999")
         Assert.Contains("FnDispMsg('<ERRMSG><VALIDATIONS><MSGCODE>V102</MSGCODE><MSGVALUE>Account ID 9999 does not exist in branch 101 for product HL.", objScreen.StrHtml)
         Assert.Null(objScreen.FnOpenedWindow())
+        objScreen.FnPost("btnToolHidden", "ToolTxt=P", "TXTBrID=101", "TXTPrdID=HL", "TXTAcctID=O'Neil")
+        Assert.Contains("<MSGVALUE>Account ID O\'Neil does not exist in branch 101 for product HL.", objScreen.StrHtml)
+    End Sub
+
+    <Fact>
+    Public Sub ParentGoesToTheMenuAndTheScreenOpenedNextStillPrints()
+        Dim objScreen As New WebScreen("manager")
+        objScreen.FnGet(objScreen.FnMenuLink("UL_IndBndIss_Rpt"))
+        Assert.Contains("FnLinkUp('/UI_login.aspx')", objScreen.FnPost("BtnParent"))
+        objScreen.FnGet(objScreen.FnMenuLink("UL_LonCorrEP_Rpt"))
+        objScreen.FnPost("btnToolHidden", "ToolTxt=P", "TXTBrID=101", "TXTPrdID=PL", "TXTAcctID=1002", "TTDAsOnDate=27/03/2025")
+        Assert.Contains("Meena Iyer", objScreen.FnOpenedWindow())
     End Sub
 
     <Fact>
