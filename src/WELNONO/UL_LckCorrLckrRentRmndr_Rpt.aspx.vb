@@ -1013,7 +1013,7 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
             xmlDoc.LoadXml(StrRtnErrMsg)
             xmlNode = xmlDoc.SelectSingleNode("ERRMSG")
             If xmlNode.SelectNodes("MSGBOXSET").Count > 0 Then
-                FnMsgBoxSettings(xmlDoc, strDefFocus, StrDefEvent, StrBtnType)
+                FnMsgBoxSettings(xmlDoc, StrBtnType, strDefFocus, StrDefEvent)
             Else
                 'Setting message display settings when not available in StrRtnErrMsg
                 Select Case Action
@@ -1024,7 +1024,7 @@ Public Class UL_LckCorrLckrRentRmndr_Rpt
                 End Select
             End If
 
-            strScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & strDefFocus & "', 'Alert',true,'" & StrDefEvent & "','" & StrBtnType & "');"
+            strScript = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & strDefFocus & "','" & StrDefEvent & "');"
             If AfterTbAction = True And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
 
                 If ViewState("ScrType") <> Nothing Then

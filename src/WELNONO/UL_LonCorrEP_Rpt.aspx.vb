@@ -951,7 +951,7 @@ Public Class UL_LonCorrEP_Rpt
             Dim XNodeErrMsg As XmlNode = XDoc.SelectSingleNode("ERRMSG")
             'Checking whether the same has any MsgBoxSettings Deatil
             If XNodeErrMSg.SelectNodes("MSGBOXSET").Count > 0 Then
-                FnMsgBoxSettings(XDoc, StrBtnType, StrDefEvent, StrDefFocus)
+                FnMsgBoxSettings(XDoc, StrBtnType, StrDefFocus, StrDefEvent)
             Else
                 Select Case Action
                     Case "E", "PB", "Z"
@@ -961,7 +961,7 @@ Public Class UL_LonCorrEP_Rpt
                 End Select
             End If
             StrMsg = "<SCRIPT language='javascript'>" & _
-                     "FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefEvent & "','" & StrDefFocus & "');"
+                     "FnDispMsg('" & StrRtnErrMsg.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "','','','" & StrBtnType & "', 'Alert',true,'" & StrDefFocus & "','" & StrDefEvent & "');"
 
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If Me.ViewState("ScrType") <> Nothing Then
