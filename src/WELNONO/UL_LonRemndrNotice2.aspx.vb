@@ -193,7 +193,7 @@ Public Class UL_LonRemndrNotice2_Rpt
             End If
 
             Session("UNQID") = Session.SessionID
-            ArrErrMsg = objSecurity.FuncisMnuValid(CStr(Session("UNQID")), CStr(Session("evUsrId")), FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), Format(Now.Date, Global_asax.DateFormat) & "  " & Now.TimeOfDay.ToString, CStr(Session("evBrId")), CStr(Session("evJobRole")), StrErrMsg)
+            ArrErrMsg = objSecurity.FuncisMnuValid(CStr(Session("UNQID")), CStr(Session("evUsrId")), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Format(Now.Date, Global_asax.DateFormat) & "  " & Now.TimeOfDay.ToString, CStr(Session("evBrId")), CStr(Session("evJobRole")), StrErrMsg)
             If ArrErrMsg(0) <> "-1" Then
                 If Me.ViewState("IsFromPostBack") = "True" Then
                     Call ProcBtnUp()
@@ -234,7 +234,7 @@ Public Class UL_LonRemndrNotice2_Rpt
                 objOMan.ScrXmlSchema = StrDetXmlSchema
                 Me.ViewState("StrDetXmlSchema") = StrDetXmlSchema
 
-                objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), Format(Now.Date, Global_asax.DateFormat), "PageLoad")
+                objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Format(Now.Date, Global_asax.DateFormat), "PageLoad")
                 Dim dtTemp As String = Format(TTDLonExprDate.Text, Global_asax.DateFormat)
 
                 If Session("BtnTriggered") IsNot Nothing Then
@@ -244,15 +244,15 @@ Public Class UL_LonRemndrNotice2_Rpt
                     ElseIf Session("BtnTriggered") = "BtnParent" Or Session("BtnTriggered") = "BtnUp" Then
                         Session.Remove("BtnTriggered")
                         Session.Remove("PrntIDs")
-                        StrPrntTlBarAXN = CStr(Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "PrntTlBarAXN"))
+                        StrPrntTlBarAXN = CStr(Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN"))
                         If StrPrntTlBarAXN <> "" Then
                             FnChangeColValues("evOprtnTag", StrPrntTlBarAXN)
                             GetEntColFrmStorage()
                             GetDsfldsFrmSession()
-                            Session("Dsflds") = Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "Dsflds")
+                            Session("Dsflds") = Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "Dsflds")
                             FnExecuteTask(False)
                             FnRetriveFromDs()
-                            ToolTxt.Value = CStr(Session(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "PrntTlBarAXN"))
+                            ToolTxt.Value = CStr(Session(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "PrntTlBarAXN"))
                             FnToolbarActions(ToolTxt.Value, True)
                             dsFlds = CType(Session("Dsflds"), DataSet)
                             Session.Remove("Dsflds")
@@ -297,7 +297,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         Dim StrPNm As String
 
         Try
-            StrPNm = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            StrPNm = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
 
             If Not IsPostBack Then
                 If Not (Session(StrPNm & "PrntTlBarAXN") Is Nothing) Then
@@ -536,11 +536,11 @@ Public Class UL_LonRemndrNotice2_Rpt
             ColnEntVar(3).Add("evLogTime", "NAME")
 
             ColnEntVar(4) = New VB.Collection
-            ColnEntVar(4).Add(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), "INNERTEXT")
+            ColnEntVar(4).Add(FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), "INNERTEXT")
             ColnEntVar(4).Add("evMnuId", "NAME")
 
             ColnEntVar(5) = New VB.Collection
-            ColnEntVar(5).Add(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2), "INNERTEXT")
+            ColnEntVar(5).Add(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2), "INNERTEXT")
             ColnEntVar(5).Add("evScrId", "NAME")
 
             ColnEntVar(6) = New VB.Collection
@@ -576,7 +576,7 @@ Public Class UL_LonRemndrNotice2_Rpt
             ColnEntVar(13).Add("evBrDefLangId", "NAME")
 
             ColnEntVar(14) = New VB.Collection
-            ColnEntVar(14).Add(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 4), "INNERTEXT")
+            ColnEntVar(14).Add(FnRetPageHdnVal(HdnPageQryStrVal.Value, 4), "INNERTEXT")
             ColnEntVar(14).Add("evAccessRights", "NAME")
 
             ColnEntVar(15) = New VB.Collection
@@ -632,7 +632,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         Dim StrRegScrpt As String
         Dim StrTmpPgQueryStr As String
         Try
-            LdsMnuDet = ObjOmMgr.FnGetUpMenuDetl(CStr(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), CStr(Session("evUsrId")), CStr(Session("evJobRole")))
+            LdsMnuDet = ObjOmMgr.FnGetUpMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), CStr(Session("evUsrId")), CStr(Session("evJobRole")))
             If LdsMnuDet.Tables.Count > 0 Then
                 With LdsMnuDet.Tables(0).Rows(0)
                     'MenuPath=;ScrTitle
@@ -647,7 +647,7 @@ Public Class UL_LonRemndrNotice2_Rpt
                     If MenuType = "M" Then
                         StrRegScrpt = MenuLink
                     Else
-                        StrRegScrpt = MenuLink & "?ACR=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 4) & "&MID=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1) & "&SCR=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "&MPT=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 3)
+                        StrRegScrpt = MenuLink & "?ACR=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 4) & "&MID=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 1) & "&SCR=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "&MPT=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 3)
                     End If
                     HdnPageQryStrVal.Value = StrTmpPgQueryStr
                 End With
@@ -666,7 +666,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         Dim StrRegScrpt As String
         Dim StrTmpPgQueryStr As String
         Try
-            LdsMnuDet = ObjOmMgr.FnGetTopMenuDetl(CStr(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), CStr(Session("evUsrId")), CStr(Session("evJobRole")))
+            LdsMnuDet = ObjOmMgr.FnGetTopMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), CStr(Session("evUsrId")), CStr(Session("evJobRole")))
             If LdsMnuDet.Tables.Count > 0 Then
                 With LdsMnuDet.Tables(0).Rows(0)
                     'MenuPath=;ScrTitle
@@ -681,7 +681,7 @@ Public Class UL_LonRemndrNotice2_Rpt
                     If MenuType = "M" Then
                         StrRegScrpt = MenuLink
                     Else
-                        StrRegScrpt = MenuLink & "?ACR=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 4) & "&MID=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1) & "&SCR=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2) & "&MPT=" & FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 3)
+                        StrRegScrpt = MenuLink & "?ACR=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 4) & "&MID=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 1) & "&SCR=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) & "&MPT=" & FnRetPageHdnVal(HdnPageQryStrVal.Value, 3)
                     End If
                     HdnPageQryStrVal.Value = StrTmpPgQueryStr
                 End With
@@ -697,7 +697,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         'This function stores the ColnEntVar values in the session
 
         Try
-            Dim PageID As String = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            Dim PageID As String = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
 
             If Session(PageID & "EntColl") Is Nothing Then
                 Session.Add(PageID & "EntColl", ColnEntVar)
@@ -715,7 +715,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         'This fn. is to reassign back the stored session values to the ColnEntVar variables
 
         Try
-            Dim PageID As String = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            Dim PageID As String = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
 
             If Not Session(PageID & "EntColl") Is Nothing Then
                 ColnEntVar = CType(Session(PageID & "EntColl"), VB.Collection())
@@ -732,7 +732,7 @@ Public Class UL_LonRemndrNotice2_Rpt
     Private Sub AsgnDsfldsintoSession()
 
         Try
-            Dim PageID As String = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            Dim PageID As String = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
 
             If Session(PageID & "Dsflds") Is Nothing Then
                 Session.Add(PageID & "Dsflds", dsFlds)
@@ -748,7 +748,7 @@ Public Class UL_LonRemndrNotice2_Rpt
 
     Private Sub GetDsfldsFrmSession()
         Try
-            Dim PageID As String = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            Dim PageID As String = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
 
             If Not Session(PageID & "Dsflds") Is Nothing Then
                 dsFlds = CType(Session(PageID & "Dsflds"), DataSet)
@@ -779,9 +779,9 @@ Public Class UL_LonRemndrNotice2_Rpt
 
     Private Sub ProcAsgnEntValues()
         Try
-            HdnMenuID.Value = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1)
-            HdnScreenID.Value = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
-            tdMenuPath.InnerText = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 3)
+            HdnMenuID.Value = FnRetPageHdnVal(HdnPageQryStrVal.Value, 1)
+            HdnScreenID.Value = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
+            tdMenuPath.InnerText = FnRetPageHdnVal(HdnPageQryStrVal.Value, 3)
             tdBankName.InnerText = Session("evBnkName") & "-" & Session("evBrName")
             LBLCmpName.Text = CStr(Session("evCmpName"))
             tdPrdDesc.InnerText = CStr(Session("evPrdDesc"))
@@ -951,7 +951,7 @@ Public Class UL_LonRemndrNotice2_Rpt
         Dim StrRegScrpt As String
         Try
             StrReportPath = StrReportPath.Replace("\", "\\")
-            StrRegScrpt = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + Server.UrlEncode(FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
+            StrRegScrpt = "<script language='javascript'>window.open('/Correspondence/UL_CorrespondenceView.aspx?ScrId=" + Server.UrlEncode(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) + "','','width=450,height=400,menubar=yes,resizable=yes,status=no,location=no,titlebar=no,scrollbars=yes,modal=yes')</script>"
 
             RegisterStartupScript("OpenCorrespondence", StrRegScrpt)
 
@@ -965,7 +965,7 @@ Public Class UL_LonRemndrNotice2_Rpt
     Private Sub ProcAsgnValToCaptn(ByRef xmlDoc As XmlDocument)
         Try
             Dim StrReportName As String
-            StrReportName = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1)
+            StrReportName = FnRetPageHdnVal(HdnPageQryStrVal.Value, 1)
 
             LTXTPGCaption.Text = FnAsgnCaptn(xmlDoc, "Loan Reminder Notice 2", "PGCaption", objTdll.FNReadResource(StrReportName & "_" & "PGCaption", strlang, "CAPTION"))
             LTXTBrID.Text = FnAsgnCaptn(xmlDoc, "Branch ID", "BrID", objTdll.FNReadResource(StrReportName & "_" & "BrID", strlang, "CAPTION"))
@@ -990,25 +990,25 @@ Public Class UL_LonRemndrNotice2_Rpt
     Private Function FnToolbarActions(ByVal Action As String, Optional ByVal blnFrmShowMsg As Boolean = False)
         Try 'This  section will process all 
             Me.ViewState("PreTBAction") = Right(FnRtnColValue("evOprtnTag"), 1)
-            Dim StrScrId As String = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1)
+            Dim StrScrId As String = FnRetPageHdnVal(HdnPageQryStrVal.Value, 1)
 
             Select Case Action
                 Case "L"
                     If Not blnFrmShowMsg Then
-                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), Format(Now.Date, Global_asax.DateFormat), "Clear")
+                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Format(Now.Date, Global_asax.DateFormat), "Clear")
                     End If
                     Call FnChangeColValues("evOprtnTag", Action)
                     Call ProcClearAction()
                 Case "P"
                     If Not blnFrmShowMsg Then
-                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), Format(Now.Date, Global_asax.DateFormat), "Print")
+                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Format(Now.Date, Global_asax.DateFormat), "Print")
                     End If
                     Call FnChangeColValues("evOprtnTag", Action)
                     Call ProcPrintAction()
                     Call FnChangeColValues("evOprtnTag", CStr(Me.ViewState("PreTBAction")))
                 Case "E"
                     If Not blnFrmShowMsg Then
-                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 1), Format(Now.Date, Global_asax.DateFormat), "Execute")
+                        objAudTrl.FnCallFrmUIInsertAudit(CStr(Session("UNQID")), "Screen", CStr(Session("evUsrId")), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Format(Now.Date, Global_asax.DateFormat), "Execute")
                     End If
                     Call FnChangeColValues("evOprtnTag", Action)
                     Call ProcExecuteAction()
@@ -1036,7 +1036,7 @@ Public Class UL_LonRemndrNotice2_Rpt
             StrhdnGetIt = Request.Form("txtGetIt").ToUpper
 
             resultCol = New VB.Collection
-            resultCol = objUIFunctions.FnGetItCommon(StrhdnGetIt, FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2), Session("evUsrId"), Session("evJobRole"))
+            resultCol = objUIFunctions.FnGetItCommon(StrhdnGetIt, FnRetPageHdnVal(HdnPageQryStrVal.Value, 2), Session("evUsrId"), Session("evJobRole"))
             If IsNothing(resultCol) Then
                 Call SetFocus("txtGetIt")
                 Exit Function
@@ -1264,8 +1264,8 @@ Public Class UL_LonRemndrNotice2_Rpt
                 HdnPageQryStrVal.Value = HdnPageQryStrVal.Value + FnRetPageHdnVal(StrTempQryStr, 4)
             End If
 
-            If FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 4) <> "" Then
-                HdnStrTag.Value = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 4)
+            If FnRetPageHdnVal(HdnPageQryStrVal.Value, 4) <> "" Then
+                HdnStrTag.Value = FnRetPageHdnVal(HdnPageQryStrVal.Value, 4)
             End If
             If Request.QueryString("ReportId") <> "" Then
                 strRptCode = Request.QueryString("ReportId")
@@ -1334,7 +1334,7 @@ Public Class UL_LonRemndrNotice2_Rpt
     Private Function FnGetItAction()
         Dim strScrId As String
         Try
-            strScrId = FnRetPageHdnVal(CStr(HdnPageQryStrVal.Value), 2)
+            strScrId = FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)
             If Not Session(strScrId & "PrntTlBarAXN") Is Nothing Then
                 If Not Session(strScrId & "CALLED") Is Nothing Then
                     Call FnChangeColValues("evOprtnTag", CStr(Session(strScrId & "PrntTlBarAXN")))

@@ -483,7 +483,7 @@ Partial Public Class UL_OTSProposal_Rpt
     Private Sub ProcBtnUp()
         Try
             Dim DsUpLink As New DataSet
-            DsUpLink = ObjOmMgr.FnGetUpMenuDetl(CStr(CStr(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) + Session("evUsrId") + Now.TimeOfDay.ToString), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
+            DsUpLink = ObjOmMgr.FnGetUpMenuDetl(CStr(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString), FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
             If DsUpLink.Tables.Count > 0 Then
                 Dim dtrowUpLink As DataRow = DsUpLink.Tables(0).Rows(0)
                 Dim StrOldVal As String = HdnPageQryStrVal.Value
@@ -514,7 +514,7 @@ Partial Public Class UL_OTSProposal_Rpt
     Private Sub ProcBtnClose()
         Try
             Dim DsTopLink As New DataSet
-            DsTopLink = ObjOmMgr.FnGetTopMenuDetl(CStr(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2)) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
+            DsTopLink = ObjOmMgr.FnGetTopMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
             If DsTopLink.Tables.Count > 0 Then
                 Dim dtrowTopLink As DataRow = DsTopLink.Tables(0).Rows(0)
                 Dim StrOldVal As String = HdnPageQryStrVal.Value
