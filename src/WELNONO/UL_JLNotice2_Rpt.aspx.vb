@@ -1223,7 +1223,7 @@ Public Class UL_JLNotice2_Rpt
     Private Function FnOMTaskGroupsProp(ByVal dsFlds As DataSet) As String
         Try
             Dim _CntCtl As Integer
-            Dim strDisable As String
+            Dim strCtlClear As String
             Dim strClearCtl As String
             Dim strFocusCtl As String
             Dim strCtlId, strCtlEnable, strVisible, strCtlReadonly, strCtlRowHide As String
@@ -1236,10 +1236,10 @@ Public Class UL_JLNotice2_Rpt
                     strVisible = LCase(Trim(FnChkDBNull(.Item("VISIBLE"), "String")))
                     strCtlReadonly = LCase(Trim(FnChkDBNull(.Item("READONLY"), "String")))
                     strCtlRowHide = LCase(Trim(FnChkDBNull(.Item("ROWHIDE"), "String")))
-                    strDisable = LCase(Trim(FnChkDBNull(.Item("CLEARCTL"), "String")))
+                    strCtlClear = LCase(Trim(FnChkDBNull(.Item("CLEARCTL"), "String")))
                     strFocusCtl = Trim(FnChkDBNull(.Item("FOCUSTOCTRL"), "String"))
                     If Not strCtlId = "" Then
-                        strOMTaskGroup = strOMTaskGroup & "FnTaskGroupsProp('" & strCtlId & "','" & strCtlEnable & "','" & strVisible & "','" & strCtlReadonly & "','" & strCtlRowHide & "','" & strDisable & "')" & vbCrLf
+                        strOMTaskGroup = strOMTaskGroup & "FnTaskGroupsProp('" & strCtlId & "','" & strCtlEnable & "','" & strVisible & "','" & strCtlReadonly & "','" & strCtlRowHide & "','" & strCtlClear & "')" & vbCrLf
                         If Not strFocusCtl = "" Then
                             Me.ViewState("FocusToCtrl") = strFocusCtl
                             SetFocus(strFocusCtl)

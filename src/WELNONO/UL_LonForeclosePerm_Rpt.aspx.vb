@@ -1214,8 +1214,8 @@ Public Class UL_LonForeclosePerm_Rpt
             Dim strRtnTask As String
             Dim intLoop As Integer
             Dim dr As DataRow
-            Dim strProbVal As String
-            Dim strplexVal As String
+            Dim strEnableVal As String
+            Dim strClearCtlVal As String
             Dim strVisiVal As String
             Dim strReadnlyVal As String
             Dim strRowhide As String
@@ -1224,14 +1224,14 @@ Public Class UL_LonForeclosePerm_Rpt
                 dr = dsFlds.Tables("TBLOMTASK").Rows(intLoop)
                 strCtlName = ""
                 strCtlName = Trim(FnChkDBNull(dr("CTLID"), "String"))
-                strProbVal = LCase(Trim(FnChkDBNull(dr("ENABLE"), "String")))
+                strEnableVal = LCase(Trim(FnChkDBNull(dr("ENABLE"), "String")))
                 strVisiVal = LCase(Trim(FnChkDBNull(dr("VISIBLE"), "String")))
                 strReadnlyVal = LCase(Trim(FnChkDBNull(dr("READONLY"), "String")))
                 strRowhide = LCase(Trim(FnChkDBNull(dr("ROWHIDE"), "String")))
-                strplexVal = LCase(Trim(FnChkDBNull(dr("CLEARCTL"), "String")))
+                strClearCtlVal = LCase(Trim(FnChkDBNull(dr("CLEARCTL"), "String")))
                 strFocusToCtrl = Trim(FnChkDBNull(dr("FOCUSTOCTRL"), "String"))
                 If strCtlName <> "" Then
-                    strRtnTask = strRtnTask & "FnTaskGroupsProp('" & strCtlName & "','" & strProbVal & "','" & strVisiVal & "','" & strReadnlyVal & "','" & strRowhide & "','" & strplexVal & "')" & vbCrLf
+                    strRtnTask = strRtnTask & "FnTaskGroupsProp('" & strCtlName & "','" & strEnableVal & "','" & strVisiVal & "','" & strReadnlyVal & "','" & strRowhide & "','" & strClearCtlVal & "')" & vbCrLf
                     If strFocusToCtrl <> "" Then
                         ViewState("FocusToCtrl") = strFocusToCtrl
                         SetFocus(strFocusToCtrl)
